@@ -1,0 +1,2 @@
+Namespace PlaceholderDotNetBar
+End Namespace
