@@ -1,2 +1,0 @@
-Namespace PlaceholderDotNetBar
-End Namespace
