@@ -21,16 +21,13 @@ Namespace Autodesk.Revit.UI
         Private ReadOnly s As UISession
         Private shown As Boolean = True
 
-        Friend Sub New(s As UISession, id As DockablePaneId, title As String, data As DockablePaneProviderData)
+        Friend Sub New(s As UISession, id As DockablePaneId, data As DockablePaneProviderData)
             Me.s = s
             Me.Id = id
-            Me.Title = title
             Me.Data = data
         End Sub
 
         Public ReadOnly Property Id As DockablePaneId
-        ''' <summary>The title given at registration (host).</summary>
-        Public ReadOnly Property Title As String
         ''' <summary>What the provider set up at registration (host).</summary>
         Public ReadOnly Property Data As DockablePaneProviderData
 

@@ -254,7 +254,7 @@ Namespace Autodesk.Revit.UI
             If s.Panes.ContainsKey(id.Guid) Then Throw New ArgumentException("A dockable pane with this id is already registered.")
             Dim data As New DockablePaneProviderData()
             provider.SetupDockablePane(data)
-            s.Panes(id.Guid) = New DockablePane(s, id, title, data)
+            s.Panes(id.Guid) = New DockablePane(s, id, data)
         End Sub
 
         Public Custom Event Idling As EventHandler(Of IdlingEventArgs)
