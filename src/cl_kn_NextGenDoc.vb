@@ -6,7 +6,7 @@ Public Class cl_kn_NextGenDoc
     Public Property KeynoteNo As String = ""
     Public Property KeynoteText As String = ""
     ''' <summary>
-    ''' GUID of the parent keynote, or "Root" at the top level.
+    ''' KeynoteNo of the parent keynote, or "Root" at the top level.
     ''' </summary>
     Public Property KeynoteParant As String = ""
     Public Property KeynoteGUID As String = ""
