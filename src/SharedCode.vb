@@ -44,8 +44,14 @@ Partial Public Module SharedCode
         Throw New NotImplementedException()
     End Function
 
+    ''' <summary>
+    ''' Gathers the user statistics the service calls send: brand, add-in version, Revit and OS.
+    ''' </summary>
     Public Sub createVerInfo(ByVal app As ControlledApplication)
-        Throw New NotImplementedException()
+        SharedVars.UserStat_MasterKeyBrand = "MasterKey"
+        SharedVars.UserStat_MasterKeyVersion = System.Reflection.Assembly.GetExecutingAssembly.GetName.Version.ToString
+        SharedVars.UserStat_CADDesc = app.VersionName
+        SharedVars.UserStat_OS = Environment.OSVersion.ToString
     End Sub
 
     Public Sub setUpdaterTriggers()

@@ -39,6 +39,13 @@ Public Module SharedVars
     Public isDocOpening As Boolean = False
     Public docNeedsSaved As Boolean = False
     Public DocStateIni As Boolean = False
+    ''' <summary>
+    ''' Sent with every service call (SharedCode.createVerInfo).
+    ''' </summary>
+    Public UserStat_MasterKeyBrand As String = "MasterKey"
+    Public UserStat_MasterKeyVersion As String = ""
+    Public UserStat_CADDesc As String = ""
+    Public UserStat_OS As String = ""
 #End Region
 
 #Region "External events"
