@@ -7,8 +7,7 @@ Namespace DevComponents.DotNetBar
     ''' A borderless alert window shown at its Location.
     Public Class Balloon
         Inherits Form
-        Private ReadOnly m_close As New Button With {.Text = "×", .FlatStyle = FlatStyle.Flat, .Size = New Size(20, 20), .TabStop = False,
-                                                      .Anchor = AnchorStyles.Top Or AnchorStyles.Right, .BackColor = Color.Transparent}
+        Private ReadOnly m_close As New GlyphButton With {.Cross = True, .Size = New Size(18, 18), .BackColor = Color.Transparent}
         Private ReadOnly m_timer As New Timer
 
         ''' Creates the balloon with its close button.
@@ -18,7 +17,6 @@ Namespace DevComponents.DotNetBar
             StartPosition = FormStartPosition.Manual
             TopMost = True
             SetStyle(ControlStyles.ResizeRedraw, True)
-            m_close.FlatAppearance.BorderSize = 0
             m_close.Location = New Point(ClientSize.Width - m_close.Width - 2, 2)
             Controls.Add(m_close)
             AddHandler m_close.Click, Sub(s, e) PerformCloseButtonClick()

@@ -65,6 +65,62 @@ Namespace DevComponents.DotNetBar
         End Sub
     End Class
 
+    ''' A small flat button drawing its image, or a cross, itself (tiny WinForms buttons lose their text under Mono).
+    Friend Class GlyphButton
+        Inherits Control
+        Private m_image As Image
+        Private m_hot As Boolean
+
+        Public Sub New()
+            SetStyle(ControlStyles.UserPaint Or ControlStyles.AllPaintingInWmPaint Or ControlStyles.OptimizedDoubleBuffer Or ControlStyles.ResizeRedraw Or ControlStyles.SupportsTransparentBackColor, True)
+            SetStyle(ControlStyles.Selectable, False)
+            Size = New Size(20, 20)
+            Cursor = Cursors.Hand
+        End Sub
+
+        ''' Draws a cross when True and there is no image.
+        Public Property Cross As Boolean
+
+        Public Property Image As Image
+            Get
+                Return m_image
+            End Get
+            Set(value As Image)
+                m_image = value
+                Invalidate()
+            End Set
+        End Property
+
+        Protected Overrides Sub OnMouseEnter(e As EventArgs)
+            MyBase.OnMouseEnter(e)
+            m_hot = True
+            Invalidate()
+        End Sub
+
+        Protected Overrides Sub OnMouseLeave(e As EventArgs)
+            MyBase.OnMouseLeave(e)
+            m_hot = False
+            Invalidate()
+        End Sub
+
+        Protected Overrides Sub OnPaint(e As PaintEventArgs)
+            MyBase.OnPaint(e)
+            Dim g = e.Graphics
+            Dim r = ClientRectangle
+            If m_hot Then g.FillRectangle(SystemBrushes.ControlLight, r)
+            If m_image IsNot Nothing Then
+                Dim w = Math.Min(m_image.Width, r.Width - 2), h = Math.Min(m_image.Height, r.Height - 2)
+                g.DrawImage(m_image, (r.Width - w) \ 2, (r.Height - h) \ 2, w, h)
+            ElseIf Cross Then
+                Dim c = r.Width \ 2, d = Math.Max(3, Math.Min(r.Width, r.Height) \ 4)
+                Using p As New Pen(ForeColor, 2)
+                    g.DrawLine(p, c - d, r.Height \ 2 - d, c + d, r.Height \ 2 + d)
+                    g.DrawLine(p, c - d, r.Height \ 2 + d, c + d, r.Height \ 2 - d)
+                End Using
+            End If
+        End Sub
+    End Class
+
     ''' A colour given directly or by a colour-scheme part.
     Public Class StyleColor
         Public Property Color As Color = Color.Empty
@@ -112,7 +168,7 @@ Namespace DevComponents.DotNetBar.Controls
 
     ''' Settings of a button inside a MaskedTextBoxAdv; they apply to the button shown.
     Public Class InputButtonSettings
-        Friend ReadOnly Button As New Button With {.Dock = DockStyle.Right, .Width = 20, .Visible = False, .FlatStyle = FlatStyle.Flat, .TabStop = False}
+        Friend ReadOnly Button As New DevComponents.DotNetBar.GlyphButton With {.Dock = DockStyle.Right, .Width = 20, .Visible = False, .BackColor = SystemColors.Window}
         Private m_visible As Boolean
 
         Public Property Visible As Boolean
@@ -134,15 +190,6 @@ Namespace DevComponents.DotNetBar.Controls
             End Set
         End Property
 
-        Public Property Text As String
-            Get
-                Return Button.Text
-            End Get
-            Set(value As String)
-                Button.Text = value
-            End Set
-        End Property
-
         ''' Key combination (a Keys value) that clicks the button while the text box has focus.
         Public Property Shortcut As DevComponents.DotNetBar.eShortcut
     End Class
@@ -154,9 +201,7 @@ Namespace DevComponents.DotNetBar.Controls
 
         ''' Creates the text box and its two buttons.
         Public Sub New()
-            ButtonClear.Text = "×"
-            ButtonClear.Button.FlatAppearance.BorderSize = 0
-            ButtonCustom.Button.FlatAppearance.BorderSize = 0
+            ButtonClear.Button.Cross = True
             Controls.Add(m_box)
             Controls.Add(ButtonCustom.Button)
             Controls.Add(ButtonClear.Button)

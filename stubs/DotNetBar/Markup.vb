@@ -19,6 +19,7 @@ Namespace DevComponents.DotNetBar
             Public Color As Color
             Public Width As Integer
             Public IsSpace As Boolean
+            Public Lines As FontStyle
         End Class
 
         ''' The text without its markup tags (a <br/> becomes a line break).
@@ -36,10 +37,10 @@ Namespace DevComponents.DotNetBar
         Friend Function Render(g As Graphics, text As String, font As Font, color As Color, bounds As Rectangle,
                                wrap As Boolean, hAlign As StringAlignment, vAlign As StringAlignment) As Size
             Dim fonts As New Dictionary(Of FontStyle, Font) From {{font.Style, font}}
-            Dim lines As New List(Of List(Of Piece))
+            Dim rows As New List(Of List(Of Piece))
             Dim line As New List(Of Piece)
             Dim lineW = 0
-            lines.Add(line)
+            rows.Add(line)
             Dim colors As New Stack(Of Color)
             colors.Push(color)
             Dim style As FontStyle = font.Style
@@ -50,26 +51,28 @@ Namespace DevComponents.DotNetBar
             For k = 0 To matches.Count
                 Dim chunkEnd = If(k < matches.Count, matches(k).Index, src.Length)
                 If chunkEnd > pos Then
+                    Dim lines As FontStyle = style And (FontStyle.Underline Or FontStyle.Strikeout)
+                    Dim plain As FontStyle = style And Not lines
                     Dim f As Font = Nothing
-                    If Not fonts.TryGetValue(style, f) Then
-                        f = New Font(font, style)
-                        fonts(style) = f
+                    If Not fonts.TryGetValue(plain, f) Then
+                        f = New Font(font, plain)
+                        fonts(plain) = f
                     End If
                     For Each tok As Match In TokenRx.Matches(src.Substring(pos, chunkEnd - pos))
                         If tok.Value.EndsWith(vbLf) Then
-                            line = New List(Of Piece) : lines.Add(line) : lineW = 0
+                            line = New List(Of Piece) : rows.Add(line) : lineW = 0
                             Continue For
                         End If
-                        Dim p As New Piece With {.Text = tok.Value, .Font = f, .Color = colors.Peek(), .IsSpace = tok.Value.Trim() = ""}
+                        Dim p As New Piece With {.Text = tok.Value, .Font = f, .Color = colors.Peek(), .IsSpace = tok.Value.Trim() = "", .Lines = lines}
                         p.Width = TextWidth(p.Text, f)
                         If wrap AndAlso Not p.IsSpace AndAlso line.Count > 0 AndAlso lineW + p.Width > bounds.Width Then
                             While line.Count > 0 AndAlso line(line.Count - 1).IsSpace
                                 lineW -= line(line.Count - 1).Width
                                 line.RemoveAt(line.Count - 1)
                             End While
-                            line = New List(Of Piece) : lines.Add(line) : lineW = 0
+                            line = New List(Of Piece) : rows.Add(line) : lineW = 0
                         End If
-                        If p.IsSpace AndAlso wrap AndAlso line.Count = 0 AndAlso lines.Count > 1 Then Continue For
+                        If p.IsSpace AndAlso wrap AndAlso line.Count = 0 AndAlso rows.Count > 1 Then Continue For
                         line.Add(p)
                         lineW += p.Width
                     Next
@@ -85,7 +88,7 @@ Namespace DevComponents.DotNetBar
                     Case "u", "a" : flag = FontStyle.Underline
                     Case "s", "strike" : flag = FontStyle.Strikeout
                     Case "br"
-                        line = New List(Of Piece) : lines.Add(line) : lineW = 0
+                        line = New List(Of Piece) : rows.Add(line) : lineW = 0
                     Case "font"
                         If closing Then
                             If colors.Count > 1 Then colors.Pop()
@@ -104,16 +107,23 @@ Namespace DevComponents.DotNetBar
 
             Dim lineH = font.Height
             Dim maxW = 0
-            For Each l In lines
+            For Each l In rows
                 maxW = Math.Max(maxW, l.Sum(Function(p) p.Width))
             Next
-            Dim total As New Size(maxW, lines.Count * lineH)
+            Dim total As New Size(maxW, rows.Count * lineH)
             If g IsNot Nothing Then
                 Dim y = bounds.Top + Offset(bounds.Height - total.Height, vAlign)
-                For Each l In lines
+                For Each l In rows
                     Dim x = bounds.Left + Offset(bounds.Width - l.Sum(Function(p) p.Width), hAlign)
                     For Each p In l
-                        If Not p.IsSpace Then TextRenderer.DrawText(g, p.Text, p.Font, New Point(x, y + (lineH - p.Font.Height) \ 2), p.Color, Flags)
+                        Dim ty = y + (lineH - p.Font.Height) \ 2
+                        If Not p.IsSpace Then TextRenderer.DrawText(g, p.Text, p.Font, New Point(x, ty), p.Color, Flags)
+                        If p.Lines <> FontStyle.Regular Then
+                            Using pen As New Pen(p.Color)
+                                If (p.Lines And FontStyle.Underline) <> 0 Then g.DrawLine(pen, x, ty + p.Font.Height - 2, x + p.Width, ty + p.Font.Height - 2)
+                                If (p.Lines And FontStyle.Strikeout) <> 0 Then g.DrawLine(pen, x, ty + p.Font.Height \ 2 + 1, x + p.Width, ty + p.Font.Height \ 2 + 1)
+                            End Using
+                        End If
                         x += p.Width
                     Next
                     y += lineH

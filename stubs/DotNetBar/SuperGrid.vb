@@ -206,9 +206,9 @@ Namespace DevComponents.DotNetBar.SuperGrid
 
         ''' Creates an empty grid.
         Public Sub New()
-            Controls.Add(m_view)
             PrimaryGrid = New GridPanel(m_view)
             AddHandler PrimaryGrid.Columns.Changed, Sub(s, e) ShowColumns()
+            Controls.Add(m_view)
             Size = New Size(200, 150)
         End Sub
 
@@ -225,6 +225,7 @@ Namespace DevComponents.DotNetBar.SuperGrid
         End Sub
 
         Private Sub FitColumns()
+            If PrimaryGrid Is Nothing Then Return
             Dim cols = PrimaryGrid.Columns
             If m_view.Columns.Count <> cols.Count Then Return
             Dim fixedW = 0, fills = 0
