@@ -17,6 +17,7 @@ Namespace DevComponents.AdvTree
         Private ReadOnly m_levels As New Dictionary(Of Node, Integer)
         Private m_layoutValid As Boolean
         Private m_update As Integer
+        Private m_init As Boolean
         Private m_selected As Node
         Private m_downNode As Node
         Private m_downPoint As Point
@@ -103,10 +104,13 @@ Namespace DevComponents.AdvTree
             End Get
         End Property
 
+        ''' Starts designer initialisation: expanding raises no BeforeExpand until EndInit.
         Public Sub BeginInit() Implements ISupportInitialize.BeginInit
+            m_init = True
         End Sub
 
         Public Sub EndInit() Implements ISupportInitialize.EndInit
+            m_init = False
             NodesChanged()
         End Sub
 
@@ -264,6 +268,7 @@ Namespace DevComponents.AdvTree
         End Sub
 
         Friend Function OnBeforeExpand(node As Node) As Boolean
+            If m_init Then Return True
             Dim e As New AdvTreeNodeCancelEventArgs(node)
             RaiseEvent BeforeExpand(Me, e)
             Return Not e.Cancel
@@ -279,9 +284,7 @@ Namespace DevComponents.AdvTree
 
         Friend Sub NodesChanged()
             m_layoutValid = False
-            If m_update > 0 Then Return
-            EnsureLayout()
-            Invalidate()
+            If m_update = 0 Then Invalidate()
         End Sub
 
         Private Sub EnsureLayout()
@@ -290,6 +293,10 @@ Namespace DevComponents.AdvTree
             m_rows.Clear()
             m_levels.Clear()
             AddRows(Nodes, 0)
+            If m_editCell IsNot Nothing AndAlso (m_editCell.Parent Is Nothing OrElse Not m_levels.ContainsKey(m_editCell.Parent)) Then
+                m_editCell = Nothing
+                m_editor.Visible = False
+            End If
             Dim h = m_rows.Count * RowHeight
             If AutoScrollMinSize.Height <> h Then AutoScrollMinSize = New Size(0, h)
         End Sub
@@ -306,6 +313,10 @@ Namespace DevComponents.AdvTree
             EnsureLayout()
             Dim i = m_rows.IndexOf(node)
             If i < 0 Then Return Rectangle.Empty
+            Return RowBounds(node, i)
+        End Function
+
+        Private Function RowBounds(node As Node, i As Integer) As Rectangle
             Dim x = TextLeft(node)
             Dim w = 0
             For Each c In node.Cells
@@ -368,7 +379,7 @@ Namespace DevComponents.AdvTree
                 Dim level = m_levels(node)
                 Dim gx = AutoScrollPosition.X + level * Indent
                 If node.HasChildNodes Then DrawGlyph(g, New Rectangle(gx + 3, y + (rh - 9) \ 2, 9, 9), node.Expanded)
-                Dim r = GetNodeBounds(node)
+                Dim r = RowBounds(node, i)
                 If node Is SelectedNode Then
                     Using b As New SolidBrush(Color.FromArgb(204, 232, 255))
                         g.FillRectangle(b, r)

@@ -43,9 +43,44 @@ Namespace DevComponents.DotNetBar.SuperGrid
     ''' A column of the grid.
     Public Class GridColumn
         Inherits Component
-        Public Property Name As String = ""
-        Public Property Width As Integer = 100
-        Public Property AutoSizeMode As ColumnAutoSizeMode = ColumnAutoSizeMode.NotSet
+        Private m_name As String = ""
+        Private m_width As Integer = 100
+        Private m_mode As ColumnAutoSizeMode = ColumnAutoSizeMode.NotSet
+
+        ''' Raised when something shown changes.
+        Friend Event Changed As EventHandler
+
+        ''' The column's name, shown as its header.
+        Public Property Name As String
+            Get
+                Return m_name
+            End Get
+            Set(value As String)
+                m_name = If(value, "")
+                RaiseEvent Changed(Me, EventArgs.Empty)
+            End Set
+        End Property
+
+        Public Property Width As Integer
+            Get
+                Return m_width
+            End Get
+            Set(value As Integer)
+                m_width = value
+                RaiseEvent Changed(Me, EventArgs.Empty)
+            End Set
+        End Property
+
+        ''' Fill shares the width left by the other columns.
+        Public Property AutoSizeMode As ColumnAutoSizeMode
+            Get
+                Return m_mode
+            End Get
+            Set(value As ColumnAutoSizeMode)
+                m_mode = value
+                RaiseEvent Changed(Me, EventArgs.Empty)
+            End Set
+        End Property
         Public Property AllowEdit As Boolean = True
         Public Property [ReadOnly] As Boolean
         Public Property EditorType As Type
@@ -157,16 +192,25 @@ Namespace DevComponents.DotNetBar.SuperGrid
 
         Protected Overrides Sub InsertItem(index As Integer, item As GridColumn)
             MyBase.InsertItem(index, item)
-            RaiseEvent Changed(Me, EventArgs.Empty)
+            AddHandler item.Changed, AddressOf ColumnChanged
+            ColumnChanged(item, EventArgs.Empty)
         End Sub
 
         Protected Overrides Sub RemoveItem(index As Integer)
+            RemoveHandler Me(index).Changed, AddressOf ColumnChanged
             MyBase.RemoveItem(index)
-            RaiseEvent Changed(Me, EventArgs.Empty)
+            ColumnChanged(Me, EventArgs.Empty)
         End Sub
 
         Protected Overrides Sub ClearItems()
+            For Each c In Me
+                RemoveHandler c.Changed, AddressOf ColumnChanged
+            Next
             MyBase.ClearItems()
+            ColumnChanged(Me, EventArgs.Empty)
+        End Sub
+
+        Private Sub ColumnChanged(sender As Object, e As EventArgs)
             RaiseEvent Changed(Me, EventArgs.Empty)
         End Sub
     End Class
