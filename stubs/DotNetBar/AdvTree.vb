@@ -206,7 +206,7 @@ Namespace DevComponents.AdvTree
             If node Is Nothing OrElse node.TreeControl IsNot Me OrElse Not CellEdit OrElse Not node.Editable OrElse
                Not cell.Editable OrElse Not cell.Enabled Then Return False
             If m_editCell IsNot Nothing Then FinishCellEdit(m_editCell, m_editor.Text)
-            Dim e As New CellEditEventArgs(cell, cell.Text)
+            Dim e As New CellEditEventArgs(cell)
             RaiseEvent BeforeCellEdit(Me, e)
             If e.Cancel Then Return False
             m_editCell = cell
@@ -226,7 +226,7 @@ Namespace DevComponents.AdvTree
             m_editCell = Nothing
             m_editor.Visible = False
             cell.Text = newText
-            RaiseEvent AfterCellEditComplete(Me, New CellEditEventArgs(cell, newText))
+            RaiseEvent AfterCellEditComplete(Me, New CellEditEventArgs(cell))
         End Sub
 
         ' ---- the actions themselves ----

@@ -21,11 +21,6 @@ Namespace DevComponents.AdvTree
         Public Sub New()
         End Sub
 
-        ''' Creates a cell holding text.
-        Public Sub New(text As String)
-            m_text = If(text, "")
-        End Sub
-
         ''' The text, markup included; drawn without the tags.
         Public Property Text As String
             Get
@@ -39,7 +34,6 @@ Namespace DevComponents.AdvTree
 
         Public Property Name As String = ""
         Public Property Tooltip As String = ""
-        Public Property Tag As Object
         ''' Whether the user may edit the cell in place (the tree's CellEdit must be on too).
         Public Property Editable As Boolean = True
 
@@ -78,13 +72,6 @@ Namespace DevComponents.AdvTree
             m_owner.Changed()
         End Sub
 
-        Protected Overrides Sub SetItem(index As Integer, item As Cell)
-            Me(index).m_parent = Nothing
-            MyBase.SetItem(index, item)
-            item.m_parent = m_owner
-            m_owner.Changed()
-        End Sub
-
         Protected Overrides Sub RemoveItem(index As Integer)
             Me(index).m_parent = Nothing
             MyBase.RemoveItem(index)
@@ -113,12 +100,6 @@ Namespace DevComponents.AdvTree
             Cells = New CellCollection(Me)
             Nodes = New NodeCollection(Me, Nothing)
             Cells.Add(New Cell())
-        End Sub
-
-        ''' Creates a node with its text.
-        Public Sub New(text As String)
-            Me.New()
-            Me.Text = text
         End Sub
 
         ''' Raised (sender = this node) when the user clicks the node.
@@ -303,11 +284,6 @@ Namespace DevComponents.AdvTree
             Changed()
         End Sub
 
-        Protected Overrides Sub SetItem(index As Integer, item As Node)
-            RemoveItem(index)
-            InsertItem(index, item)
-        End Sub
-
         Protected Overrides Sub RemoveItem(index As Integer)
             Dim tree = Owner()
             Detach(Me(index))
@@ -371,27 +347,22 @@ Namespace DevComponents.AdvTree
         Public ReadOnly Property Node As Node
     End Class
 
-    ''' Arguments of BeforeCellEdit and AfterCellEditComplete.
+    ''' Arguments of BeforeCellEdit and AfterCellEditComplete: the cell, and Cancel to stop the edit.
     Public Class CellEditEventArgs
         Inherits CancelEventArgs
-        Public Sub New(cell As Cell, newText As String)
+        Public Sub New(cell As Cell)
             Me.Cell = cell
-            Me.NewText = newText
         End Sub
         Public ReadOnly Property Cell As Cell
-        ''' The text the editor holds (after editing: the text the cell got).
-        Public Property NewText As String
     End Class
 
-    ''' Arguments of BeforeNodeDrop: the node dropped and its new parent.
+    ''' Arguments of BeforeNodeDrop: the node dropped.
     Public Class TreeDragDropEventArgs
         Inherits CancelEventArgs
-        Public Sub New(node As Node, newParentNode As Node)
+        Public Sub New(node As Node)
             Me.Node = node
-            Me.NewParentNode = newParentNode
         End Sub
         Public ReadOnly Property Node As Node
-        Public ReadOnly Property NewParentNode As Node
     End Class
 
 End Namespace

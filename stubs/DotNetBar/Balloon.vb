@@ -38,18 +38,6 @@ Namespace DevComponents.DotNetBar
         Public Property BackColor2 As Color = Color.Empty
         Public Property BorderColor As Color = Color.Empty
         Public Property Style As eBallonStyle
-        Public Property CaptionText As String = ""
-        Public Property CaptionFont As Font
-
-        ''' Whether the close button shows.
-        Public Property CloseButtonVisible As Boolean
-            Get
-                Return m_close.Visible
-            End Get
-            Set(value As Boolean)
-                m_close.Visible = value
-            End Set
-        End Property
 
         ''' Shows the balloon at its Location (the argument says whether it takes the focus); starts the auto-close time.
         Public Overloads Sub Show(balloonFocus As Boolean)

@@ -21,7 +21,6 @@ Namespace DevComponents.DotNetBar
 
         Public Property Name As String = ""
         Public Property GlobalItem As Boolean = True
-        Public Property Tag As Object
         Public ReadOnly Property SubItems As SubItemsCollection
 
         Public Property Text As String
@@ -106,16 +105,6 @@ Namespace DevComponents.DotNetBar
     Public Class ButtonItem
         Inherits BaseItem
         Private m_image As Image
-
-        ''' Creates a button.
-        Public Sub New()
-        End Sub
-
-        ''' Creates a button with its name and text.
-        Public Sub New(name As String, text As String)
-            Me.Name = name
-            Me.Text = text
-        End Sub
 
         Public Property Image As Image
             Get

@@ -162,7 +162,6 @@ Namespace DevComponents.DotNetBar
         Public Property PaddingBottom As Integer
         Public Property PaddingLeft As Integer
         Public Property PaddingRight As Integer
-        Public Property TextAlignment As eStyleTextAlignment
         Public Property TextLineAlignment As eStyleTextAlignment
         Public Property WordWrap As Boolean
     End Class
@@ -179,8 +178,6 @@ Namespace DevComponents.DotNetBar
         Public Sub New(container As IContainer)
             If container IsNot Nothing Then container.Add(Me)
         End Sub
-        Public Sub New()
-        End Sub
         Public Property ManagerStyle As eStyle
         Public Property MetroColorParameters As Metro.ColorTables.MetroColorGeneratorParameters
     End Class
@@ -188,8 +185,6 @@ Namespace DevComponents.DotNetBar
     ''' Arguments of a click on a link inside tooltip markup.
     Public Class MarkupLinkClickEventArgs
         Inherits EventArgs
-        Public Property HRef As String = ""
-        Public Property Name As String = ""
     End Class
 
 End Namespace

@@ -69,7 +69,6 @@ Namespace DevComponents.DotNetBar
     Friend Class GlyphButton
         Inherits Control
         Private m_image As Image
-        Private m_hot As Boolean
 
         Public Sub New()
             SetStyle(ControlStyles.UserPaint Or ControlStyles.AllPaintingInWmPaint Or ControlStyles.OptimizedDoubleBuffer Or ControlStyles.ResizeRedraw Or ControlStyles.SupportsTransparentBackColor, True)
@@ -91,23 +90,10 @@ Namespace DevComponents.DotNetBar
             End Set
         End Property
 
-        Protected Overrides Sub OnMouseEnter(e As EventArgs)
-            MyBase.OnMouseEnter(e)
-            m_hot = True
-            Invalidate()
-        End Sub
-
-        Protected Overrides Sub OnMouseLeave(e As EventArgs)
-            MyBase.OnMouseLeave(e)
-            m_hot = False
-            Invalidate()
-        End Sub
-
         Protected Overrides Sub OnPaint(e As PaintEventArgs)
             MyBase.OnPaint(e)
             Dim g = e.Graphics
             Dim r = ClientRectangle
-            If m_hot Then g.FillRectangle(SystemBrushes.ControlLight, r)
             If m_image IsNot Nothing Then
                 Dim w = Math.Min(m_image.Width, r.Width - 2), h = Math.Min(m_image.Height, r.Height - 2)
                 g.DrawImage(m_image, (r.Width - w) \ 2, (r.Height - h) \ 2, w, h)
@@ -282,15 +268,13 @@ Namespace DevComponents.DotNetBar.Controls
         Public Property ChunkColor As Color = Color.LimeGreen
         Public Property ChunkColor2 As Color = Color.Empty
         Public Property TextVisible As Boolean
-        Public Property Minimum As Integer
-        Public Property Maximum As Integer = 100
 
         Public Property Value As Integer
             Get
                 Return m_value
             End Get
             Set(value As Integer)
-                m_value = Math.Max(Minimum, Math.Min(Maximum, value))
+                m_value = Math.Max(0, Math.Min(100, value))
                 Invalidate()
             End Set
         End Property
@@ -324,8 +308,7 @@ Namespace DevComponents.DotNetBar.Controls
             If m_type = DevComponents.DotNetBar.eProgressItemType.Marquee Then
                 chunk = New Rectangle(m_marquee - r.Width \ 4, 0, r.Width \ 4, r.Height)
             Else
-                Dim span = Math.Max(1, Maximum - Minimum)
-                chunk = New Rectangle(0, 0, CInt(r.Width * CLng(m_value - Minimum) / span), r.Height)
+                chunk = New Rectangle(0, 0, r.Width * m_value \ 100, r.Height)
             End If
             Using b As New SolidBrush(ChunkColor)
                 g.FillRectangle(b, chunk)

@@ -178,11 +178,6 @@ Namespace DevComponents.DotNetBar.SuperGrid
             View.Items.Clear()
             MyBase.ClearItems()
         End Sub
-
-        Protected Overrides Sub SetItem(index As Integer, item As GridRow)
-            RemoveItem(index)
-            InsertItem(index, item)
-        End Sub
     End Class
 
     ''' The columns of a grid panel.

@@ -113,9 +113,10 @@ Namespace DevComponents.DotNetBar
             Invalidate()
         End Sub
 
+        ''' Tabs on the left (as the add-in has them); any other alignment puts them on top.
         Private ReadOnly Property Vertical As Boolean
             Get
-                Return TabAlignment = eTabStripAlignment.Left OrElse TabAlignment = eTabStripAlignment.Right
+                Return TabAlignment = eTabStripAlignment.Left
             End Get
         End Property
 
@@ -130,12 +131,8 @@ Namespace DevComponents.DotNetBar
             Get
                 Dim r = ClientRectangle
                 Dim s = StripSize
-                Select Case TabAlignment
-                    Case eTabStripAlignment.Left : Return New Rectangle(r.X + s, r.Y, Math.Max(0, r.Width - s), r.Height)
-                    Case eTabStripAlignment.Right : Return New Rectangle(r.X, r.Y, Math.Max(0, r.Width - s), r.Height)
-                    Case eTabStripAlignment.Bottom : Return New Rectangle(r.X, r.Y, r.Width, Math.Max(0, r.Height - s))
-                    Case Else : Return New Rectangle(r.X, r.Y + s, r.Width, Math.Max(0, r.Height - s))
-                End Select
+                If Vertical Then Return New Rectangle(r.X + s, r.Y, Math.Max(0, r.Width - s), r.Height)
+                Return New Rectangle(r.X, r.Y + s, r.Width, Math.Max(0, r.Height - s))
             End Get
         End Property
 
@@ -143,10 +140,9 @@ Namespace DevComponents.DotNetBar
             Dim list As New List(Of Rectangle)
             Dim s = StripSize
             Dim pos = 0
-            Dim across = If(TabAlignment = eTabStripAlignment.Right, ClientSize.Width - s, If(TabAlignment = eTabStripAlignment.Bottom, ClientSize.Height - s, 0))
             For Each t In Tabs
                 Dim len = If(t.Visible, TextRenderer.MeasureText(t.Text, If(SelectedTabFont, If(TabFont, Font))).Width + 2 * TabHorizontalSpacing, 0)
-                list.Add(If(Vertical, New Rectangle(across, pos, s, len), New Rectangle(pos, across, len, s)))
+                list.Add(If(Vertical, New Rectangle(0, pos, s, len), New Rectangle(pos, 0, len, s)))
                 pos += len
             Next
             Return list
@@ -183,14 +179,8 @@ Namespace DevComponents.DotNetBar
 
         Protected Overrides Sub OnPaintBackground(e As PaintEventArgs)
             MyBase.OnPaintBackground(e)
-            Dim r = ClientRectangle
-            Dim d = DisplayRectangle
             Using b As New SolidBrush(TabStripBack())
-                If Vertical Then
-                    e.Graphics.FillRectangle(b, If(d.X > r.X, r.X, d.Right), r.Y, StripSize, r.Height)
-                Else
-                    e.Graphics.FillRectangle(b, r.X, If(d.Y > r.Y, r.Y, d.Bottom), r.Width, StripSize)
-                End If
+                e.Graphics.FillRectangle(b, 0, 0, If(Vertical, StripSize, Width), If(Vertical, Height, StripSize))
             End Using
         End Sub
 
@@ -235,7 +225,6 @@ Namespace DevComponents.DotNetBar.Rendering
     ''' A gradient given by its colours.
     Public Class SuperTabLinearGradientColorTable
         Public Property Colors As Color()
-        Public Property GradientAngle As Integer
     End Class
 
     ''' Colours of one tab.

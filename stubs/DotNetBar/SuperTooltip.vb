@@ -15,10 +15,6 @@ Namespace DevComponents.DotNetBar
 
     ''' What a tooltip shows.
     Public Class SuperTooltipInfo
-        ''' Creates tooltip content.
-        Public Sub New()
-        End Sub
-
         ''' Creates tooltip content with header, footer, body, images and colour.
         Public Sub New(headerText As String, footerText As String, bodyText As String, bodyImage As Image, footerImage As Image, color As eTooltipColor)
             Me.HeaderText = headerText
@@ -54,15 +50,6 @@ Namespace DevComponents.DotNetBar
         Inherits Component
         Private ReadOnly m_infos As New Dictionary(Of Object, SuperTooltipInfo)
         Private m_popup As TooltipPopup
-
-        ''' Creates the component.
-        Public Sub New()
-        End Sub
-
-        ''' Creates the component in a container.
-        Public Sub New(container As IContainer)
-            If container IsNot Nothing Then container.Add(Me)
-        End Sub
 
         ''' Raised when a link in tooltip markup is clicked (not raised by this stand-in).
         Public Event MarkupLinkClick(sender As Object, e As MarkupLinkClickEventArgs)
