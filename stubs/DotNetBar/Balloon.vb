@@ -7,8 +7,7 @@ Namespace DevComponents.DotNetBar
     ''' A borderless alert window shown at its Location.
     Public Class Balloon
         Inherits Form
-        Private ReadOnly m_close As New Button With {.Text = "×", .FlatStyle = FlatStyle.Flat, .Size = New Size(20, 20), .TabStop = False,
-                                                      .Anchor = AnchorStyles.Top Or AnchorStyles.Right, .BackColor = Color.Transparent}
+        Private ReadOnly m_close As New GlyphButton With {.Cross = True, .Size = New Size(18, 18), .BackColor = Color.Transparent}
         Private ReadOnly m_timer As New Timer
 
         ''' Creates the balloon with its close button.
@@ -18,7 +17,6 @@ Namespace DevComponents.DotNetBar
             StartPosition = FormStartPosition.Manual
             TopMost = True
             SetStyle(ControlStyles.ResizeRedraw, True)
-            m_close.FlatAppearance.BorderSize = 0
             m_close.Location = New Point(ClientSize.Width - m_close.Width - 2, 2)
             Controls.Add(m_close)
             AddHandler m_close.Click, Sub(s, e) PerformCloseButtonClick()
@@ -40,18 +38,6 @@ Namespace DevComponents.DotNetBar
         Public Property BackColor2 As Color = Color.Empty
         Public Property BorderColor As Color = Color.Empty
         Public Property Style As eBallonStyle
-        Public Property CaptionText As String = ""
-        Public Property CaptionFont As Font
-
-        ''' Whether the close button shows.
-        Public Property CloseButtonVisible As Boolean
-            Get
-                Return m_close.Visible
-            End Get
-            Set(value As Boolean)
-                m_close.Visible = value
-            End Set
-        End Property
 
         ''' Shows the balloon at its Location (the argument says whether it takes the focus); starts the auto-close time.
         Public Overloads Sub Show(balloonFocus As Boolean)

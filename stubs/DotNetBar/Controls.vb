@@ -65,6 +65,48 @@ Namespace DevComponents.DotNetBar
         End Sub
     End Class
 
+    ''' A small flat button drawing its image, or a cross, itself (tiny WinForms buttons lose their text under Mono).
+    Friend Class GlyphButton
+        Inherits Control
+        Private m_image As Image
+
+        Public Sub New()
+            SetStyle(ControlStyles.UserPaint Or ControlStyles.AllPaintingInWmPaint Or ControlStyles.OptimizedDoubleBuffer Or ControlStyles.ResizeRedraw Or ControlStyles.SupportsTransparentBackColor, True)
+            SetStyle(ControlStyles.Selectable, False)
+            Size = New Size(20, 20)
+            Cursor = Cursors.Hand
+        End Sub
+
+        ''' Draws a cross when True and there is no image.
+        Public Property Cross As Boolean
+
+        Public Property Image As Image
+            Get
+                Return m_image
+            End Get
+            Set(value As Image)
+                m_image = value
+                Invalidate()
+            End Set
+        End Property
+
+        Protected Overrides Sub OnPaint(e As PaintEventArgs)
+            MyBase.OnPaint(e)
+            Dim g = e.Graphics
+            Dim r = ClientRectangle
+            If m_image IsNot Nothing Then
+                Dim w = Math.Min(m_image.Width, r.Width - 2), h = Math.Min(m_image.Height, r.Height - 2)
+                g.DrawImage(m_image, (r.Width - w) \ 2, (r.Height - h) \ 2, w, h)
+            ElseIf Cross Then
+                Dim c = r.Width \ 2, d = Math.Max(3, Math.Min(r.Width, r.Height) \ 4)
+                Using p As New Pen(ForeColor, 2)
+                    g.DrawLine(p, c - d, r.Height \ 2 - d, c + d, r.Height \ 2 + d)
+                    g.DrawLine(p, c - d, r.Height \ 2 + d, c + d, r.Height \ 2 - d)
+                End Using
+            End If
+        End Sub
+    End Class
+
     ''' A colour given directly or by a colour-scheme part.
     Public Class StyleColor
         Public Property Color As Color = Color.Empty
@@ -112,7 +154,7 @@ Namespace DevComponents.DotNetBar.Controls
 
     ''' Settings of a button inside a MaskedTextBoxAdv; they apply to the button shown.
     Public Class InputButtonSettings
-        Friend ReadOnly Button As New Button With {.Dock = DockStyle.Right, .Width = 20, .Visible = False, .FlatStyle = FlatStyle.Flat, .TabStop = False}
+        Friend ReadOnly Button As New DevComponents.DotNetBar.GlyphButton With {.Dock = DockStyle.Right, .Width = 20, .Visible = False, .BackColor = SystemColors.Window}
         Private m_visible As Boolean
 
         Public Property Visible As Boolean
@@ -134,15 +176,6 @@ Namespace DevComponents.DotNetBar.Controls
             End Set
         End Property
 
-        Public Property Text As String
-            Get
-                Return Button.Text
-            End Get
-            Set(value As String)
-                Button.Text = value
-            End Set
-        End Property
-
         ''' Key combination (a Keys value) that clicks the button while the text box has focus.
         Public Property Shortcut As DevComponents.DotNetBar.eShortcut
     End Class
@@ -154,9 +187,7 @@ Namespace DevComponents.DotNetBar.Controls
 
         ''' Creates the text box and its two buttons.
         Public Sub New()
-            ButtonClear.Text = "×"
-            ButtonClear.Button.FlatAppearance.BorderSize = 0
-            ButtonCustom.Button.FlatAppearance.BorderSize = 0
+            ButtonClear.Button.Cross = True
             Controls.Add(m_box)
             Controls.Add(ButtonCustom.Button)
             Controls.Add(ButtonClear.Button)
@@ -237,15 +268,13 @@ Namespace DevComponents.DotNetBar.Controls
         Public Property ChunkColor As Color = Color.LimeGreen
         Public Property ChunkColor2 As Color = Color.Empty
         Public Property TextVisible As Boolean
-        Public Property Minimum As Integer
-        Public Property Maximum As Integer = 100
 
         Public Property Value As Integer
             Get
                 Return m_value
             End Get
             Set(value As Integer)
-                m_value = Math.Max(Minimum, Math.Min(Maximum, value))
+                m_value = Math.Max(0, Math.Min(100, value))
                 Invalidate()
             End Set
         End Property
@@ -279,8 +308,7 @@ Namespace DevComponents.DotNetBar.Controls
             If m_type = DevComponents.DotNetBar.eProgressItemType.Marquee Then
                 chunk = New Rectangle(m_marquee - r.Width \ 4, 0, r.Width \ 4, r.Height)
             Else
-                Dim span = Math.Max(1, Maximum - Minimum)
-                chunk = New Rectangle(0, 0, CInt(r.Width * CLng(m_value - Minimum) / span), r.Height)
+                chunk = New Rectangle(0, 0, r.Width * m_value \ 100, r.Height)
             End If
             Using b As New SolidBrush(ChunkColor)
                 g.FillRectangle(b, chunk)
