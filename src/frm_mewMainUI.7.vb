@@ -161,7 +161,7 @@ Partial Public Class frm_mewMainUI
             Catch ex As Exception
                 MsgBox(ex.Message.ToString & ex.StackTrace.ToString)
             End Try
-        ElseIf BGWType = 3 Then  'Upload KN to NG Server
+        ElseIf BGWType = 3 Or BGWType = 4 Then  'Upload KN to NG Server
             progressMessageTxt = "Uploading Keynote to NextGen Server."
             BackgroundWorker1.ReportProgress(0)
             ' Keep the cell that was edited when this job started.
@@ -441,6 +441,8 @@ Partial Public Class frm_mewMainUI
                     kn3.KeynoteGUID = kn2.KeynoteGUID
                     editNode.Tag = kn3
                     editedSpecKN = editNode
+                    editedCell = celT
+                    editedCellGUID = kn3.KeynoteGUID
                     BGWType = 4
 
                     ' When the worker is already busy, nothing is queued and this request is not

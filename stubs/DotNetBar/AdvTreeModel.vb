@@ -272,6 +272,12 @@ Namespace DevComponents.AdvTree
             Return Items.ToArray()
         End Function
 
+        ''' Sorts the nodes with the comparer (which compares two Nodes).
+        Public Sub Sort(comparer As IComparer)
+            DirectCast(Items, List(Of Node)).Sort(Function(a, b) comparer.Compare(a, b))
+            Changed()
+        End Sub
+
         Protected Overrides Sub InsertItem(index As Integer, item As Node)
             If item.m_owner IsNot Nothing Then
                 Dim old = item.m_owner

@@ -428,6 +428,18 @@ Namespace Autodesk.Revit.UI
         Close = 8
     End Enum
 
+    ''' <summary>The common buttons a task dialog may show.</summary>
+    <Flags>
+    Public Enum TaskDialogCommonButtons
+        None = 0
+        Ok = 1
+        Yes = 2
+        No = 4
+        Cancel = 8
+        Retry = 16
+        Close = 32
+    End Enum
+
     ''' <summary>Revit's message dialog, shown here as a WinForms message box.</summary>
     Public Class TaskDialog
         ''' <summary>When set (tests), called with the title and text instead of showing the dialog; its result is returned.</summary>
@@ -437,6 +449,14 @@ Namespace Autodesk.Revit.UI
             If Answer IsNot Nothing Then Return Answer.Invoke(title, mainInstruction)
             System.Windows.Forms.MessageBox.Show(mainInstruction, title)
             Return TaskDialogResult.Close
+        End Function
+
+        ''' <summary>Shows the dialog with Yes and No (as the buttons ask) or OK; returns the button pressed, or what the Answer hook gives.</summary>
+        Public Shared Function Show(title As String, mainInstruction As String, buttons As TaskDialogCommonButtons) As TaskDialogResult
+            If Answer IsNot Nothing Then Return Answer.Invoke(title, mainInstruction)
+            If (buttons And TaskDialogCommonButtons.Yes) = 0 Then Return Show(title, mainInstruction)
+            Dim r = System.Windows.Forms.MessageBox.Show(mainInstruction, title, System.Windows.Forms.MessageBoxButtons.YesNo)
+            Return If(r = System.Windows.Forms.DialogResult.Yes, TaskDialogResult.Yes, TaskDialogResult.No)
         End Function
     End Class
 
