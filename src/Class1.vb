@@ -432,7 +432,7 @@ Public Class ExtApp
         Dim settingsBtn1 As New PushButtonData("Settings", "Settings", thisAssmPath, "MasterKeyver2_" + SharedVars.revitVer + ".settings")
         Dim btnSettings As PushButton = RibbonPanel.AddItem(settingsBtn1)
         btnSettings.LargeImage = BmpImageSource("MasterKeyver2_" + SharedVars.revitVer + ".settings.png")
-        settingsBtn1.ToolTip = "Settings Dialoge"
+        btnSettings.ToolTip = "Settings Dialoge"
 
 
     End Sub
