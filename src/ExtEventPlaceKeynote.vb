@@ -125,7 +125,7 @@ Public Class ExtEventPlaceKeynote
             Return True
         End If
 
-        If s.StartsWith("Keynotes - [MasterKey 2016://") Then
+        If s.StartsWith("Keynotes - [MasterKey ver 2://") Then
         Else
             Return True
         End If

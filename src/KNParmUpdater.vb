@@ -27,7 +27,7 @@ Public Class KNParmUpdater
 
                 For Each oid In modifiedElementIds
                     Dim keynoteParameter As Parameter = Nothing
-                    Dim e As Element = cDoc().GetElement(oid)
+                    Dim e As Element = doc.GetElement(oid)
 
                     ' Elements without a keynote parameter skip this block. If GetElement returns
                     ' Nothing, the exception is caught by the outer Try, and the remaining ids in

@@ -36,12 +36,38 @@ Partial Public Module SharedCode
         Return get_cDoc()
     End Function
 
+    ''' <summary>
+    ''' The schema of the link data on ProjectInformation: the linked specification's GUID
+    ''' (WS_GUID) and its "Project - Spec" name (WS_DocName). Found in the session, or created.
+    ''' </summary>
     Public Function createPDataSchema() As ExtensibleStorage.Schema
-        Throw New NotImplementedException()
+        Dim schema As ExtensibleStorage.Schema = ExtensibleStorage.Schema.Lookup(New Guid("3c9e6f0a-81d2-4b57-a4e8-5d2f7b91c6a3"))
+        If schema Is Nothing Then
+            Dim sb As New ExtensibleStorage.SchemaBuilder(New Guid("3c9e6f0a-81d2-4b57-a4e8-5d2f7b91c6a3"))
+            sb.SetSchemaName("MasterKeyProjectData")
+            sb.AddSimpleField("WS_GUID", GetType(String))
+            sb.AddSimpleField("WS_DocName", GetType(String))
+            schema = sb.Finish()
+        End If
+        Return schema
     End Function
 
+    ''' <summary>
+    ''' The schema of the link data on keynoted elements (shared_API_mods.writeElementGUIDData):
+    ''' the keynote's parent, GUID, number and text. Found in the session, or created.
+    ''' </summary>
     Public Function createDataSchema() As ExtensibleStorage.Schema
-        Throw New NotImplementedException()
+        Dim schema As ExtensibleStorage.Schema = ExtensibleStorage.Schema.Lookup(New Guid("b7415d2e-6a0c-4f93-8e1b-29c4d8a0f5e7"))
+        If schema Is Nothing Then
+            Dim sb As New ExtensibleStorage.SchemaBuilder(New Guid("b7415d2e-6a0c-4f93-8e1b-29c4d8a0f5e7"))
+            sb.SetSchemaName("MasterKeyElementData")
+            sb.AddSimpleField("KeynoteParant", GetType(String))
+            sb.AddSimpleField("KeynoteGUID", GetType(String))
+            sb.AddSimpleField("KeynoteNo", GetType(String))
+            sb.AddSimpleField("KeynoteText", GetType(String))
+            schema = sb.Finish()
+        End If
+        Return schema
     End Function
 
     ''' <summary>
@@ -54,28 +80,77 @@ Partial Public Module SharedCode
         SharedVars.UserStat_OS = Environment.OSVersion.ToString
     End Sub
 
+    ''' <summary>
+    ''' KNParmUpdater (SharedVars.updaterId) runs when any element of the model is modified.
+    ''' </summary>
     Public Sub setUpdaterTriggers()
-        Throw New NotImplementedException()
+        UpdaterRegistry.AddTrigger(SharedVars.updaterId, New ElementIsElementTypeFilter(True), Element.GetChangeTypeAny())
     End Sub
 
+    ''' <summary>
+    ''' The keynotes of the active document's keynote table; top-level entries get the parent "Root".
+    ''' </summary>
     Public Function get_KN_CurrentDoc() As List(Of cl_kn_NextGenDoc)
-        Throw New NotImplementedException()
+        Dim knLst As New List(Of cl_kn_NextGenDoc)
+        For Each kEntry As KeynoteEntry In KeynoteTable.GetKeynoteTable(get_cDoc()).GetKeyBasedTreeEntries()
+            Dim kn As New cl_kn_NextGenDoc
+            kn.KeynoteNo = kEntry.Key
+            kn.KeynoteText = kEntry.KeynoteText
+            kn.KeynoteParant = If(kEntry.ParentKey = "", "Root", kEntry.ParentKey)
+            knLst.Add(kn)
+        Next
+        Logger("Keynotes in the current document => " + knLst.Count.ToString)
+        Return knLst
     End Function
 
+    ''' <summary>
+    ''' The GUID of the specification linked to the active document (Nothing when none), and its
+    ''' "Project - Spec" name into docName.
+    ''' </summary>
     Public Function readPGUIDData(ByRef docName As String) As String
-        Throw New NotImplementedException()
+        Dim pguid As String = readPGUIDDataFromNamedDoc(get_cDoc())
+        If pguid IsNot Nothing Then docName = readPIDOcNameStr()
+        Return pguid
     End Function
 
+    ''' <summary>
+    ''' The GUID of the specification linked to the document; Nothing when it holds no link data.
+    ''' </summary>
     Public Function readPGUIDDataFromNamedDoc(ByVal doc As Document) As String
-        Throw New NotImplementedException()
+        Try
+            Dim schema As ExtensibleStorage.Schema = createPDataSchema()
+            Dim entity As ExtensibleStorage.Entity = doc.ProjectInformation.GetEntity(schema)
+            Return entity.Get(Of String)(schema.GetField("WS_GUID"))
+        Catch ex As Exception
+            Return Nothing
+        End Try
     End Function
 
+    ''' <summary>
+    ''' The "Project - Spec" name of the specification linked to the active document; Nothing when none.
+    ''' </summary>
     Public Function readPIDOcNameStr() As String
-        Throw New NotImplementedException()
+        Try
+            Dim schema As ExtensibleStorage.Schema = createPDataSchema()
+            Dim entity As ExtensibleStorage.Entity = get_cDoc().ProjectInformation.GetEntity(schema)
+            Return entity.Get(Of String)(schema.GetField("WS_DocName"))
+        Catch ex As Exception
+            Return Nothing
+        End Try
     End Function
 
+    ''' <summary>
+    ''' The keynote file of the open document with this path: the file its keynote table is loaded
+    ''' from, or "" when the table does not come from a file.
+    ''' </summary>
     Public Function getKNFilePath(ByVal docPathName As String) As String
-        Throw New NotImplementedException()
+        For Each doc As Document In SharedVars.formapp.Application.Documents
+            If doc.PathName = docPathName Then
+                Dim extref As ExternalResourceReference = KeynoteTable.GetKeynoteTable(doc).GetExternalResourceReference(ExternalResourceTypes.BuiltInExternalResourceTypes.KeynoteTable)
+                If System.IO.File.Exists(extref.InSessionPath) Then Return extref.InSessionPath
+            End If
+        Next
+        Return ""
     End Function
 
 End Module

@@ -9,7 +9,8 @@ Namespace Autodesk.Revit.ApplicationServices
     Public Class Application
         ''' <summary>The application created last; Revit has one per process.</summary>
         Friend Shared Current As Application
-        Friend ReadOnly Documents As New List(Of Document)
+        ''' <summary>The open documents.</summary>
+        Public ReadOnly Documents As New List(Of Document)
         Friend ReadOnly Controlled As ControlledApplication
         Friend ReadOnly Session As Autodesk.Revit.UI.UISession
 

@@ -54,7 +54,8 @@ Namespace Autodesk.Revit.DB
         Public Function LoadFamily(filename As String) As Boolean
             RequireTransaction()
             If Not IO.File.Exists(filename) Then Return False
-            AddElement(New Element(Me, Nothing, IO.Path.GetFileNameWithoutExtension(filename)))
+            ' Named as on Windows, where a backslash separates folders.
+            AddElement(New Element(Me, Nothing, IO.Path.GetFileNameWithoutExtension(filename.Replace("\"c, IO.Path.DirectorySeparatorChar))))
             Return True
         End Function
 
@@ -136,7 +137,8 @@ Namespace Autodesk.Revit.DB
     ''' <summary>An element of a document: id, name, category, parameters and extensible-storage entities.</summary>
     Public Class Element
         ''' <summary>The parameters a keynote tag has.</summary>
-        Friend Shared ReadOnly TagParameters As BuiltInParameter() = {BuiltInParameter.KEYNOTE_PARAM, BuiltInParameter.KEYNOTE_TEXT, BuiltInParameter.KEYNOTE_NUMBER, BuiltInParameter.KEY_SOURCE_PARAM}
+        ''' <remarks>The TYPE_ parameters are those of the tag's type, reached through the tag here.</remarks>
+        Friend Shared ReadOnly TagParameters As BuiltInParameter() = {BuiltInParameter.KEYNOTE_PARAM, BuiltInParameter.KEYNOTE_TEXT, BuiltInParameter.KEYNOTE_NUMBER, BuiltInParameter.KEY_SOURCE_PARAM, BuiltInParameter.TYPE_KEYNOTE_TEXT, BuiltInParameter.TYPE_UNIFORMAT_CODE, BuiltInParameter.TYPE_OMNICLASS_CODE}
         ''' <summary>The parameters a model element has.</summary>
         Friend Shared ReadOnly ModelParameters As BuiltInParameter() = {BuiltInParameter.ALL_MODEL_KEYNOTE, BuiltInParameter.ALL_MODEL_KEYNOTE_PARAM, BuiltInParameter.ALL_MODEL_KEYNOTE_TEXT, BuiltInParameter.KEYNOTE_PARAM, BuiltInParameter.TYPE_KEYNOTE_TEXT, BuiltInParameter.TYPE_UNIFORMAT_CODE, BuiltInParameter.TYPE_OMNICLASS_CODE}
         Friend ReadOnly Doc As Document
@@ -308,6 +310,7 @@ Namespace Autodesk.Revit.DB
         TYPE_KEYNOTE_TEXT = -1009201
         TYPE_UNIFORMAT_CODE = -1009202
         TYPE_OMNICLASS_CODE = -1009203
+        ELEM_FAMILY_PARAM = -1002002
     End Enum
 
     ''' <summary>The Project Information element of a document.</summary>
@@ -401,6 +404,11 @@ Namespace Autodesk.Revit.DB
             Return Me
         End Function
 
+        ''' <summary>Keeps the elements that are not element types (all of them here).</summary>
+        Public Function WhereElementIsNotElementType() As FilteredElementCollector
+            Return Me
+        End Function
+
         ''' <summary>The collected elements.</summary>
         Public Function ToElements() As IList(Of Element)
             Return elements.ToList()
@@ -431,6 +439,20 @@ Namespace Autodesk.Revit.DB
 
         Friend Overrides Function Passes(e As Element) As Boolean
             Return e IsNot Nothing AndAlso e.Category IsNot Nothing AndAlso e.Category.Id.IntegerValue = CInt(category)
+        End Function
+    End Class
+
+    ''' <summary>Passes element types, or (inverted) all other elements; this stand-in has no element types.</summary>
+    Public Class ElementIsElementTypeFilter
+        Inherits ElementFilter
+        Private ReadOnly inverted As Boolean
+
+        Public Sub New(inverted As Boolean)
+            Me.inverted = inverted
+        End Sub
+
+        Friend Overrides Function Passes(e As Element) As Boolean
+            Return e IsNot Nothing AndAlso inverted
         End Function
     End Class
 
