@@ -13,7 +13,7 @@ Public NotInheritable Class SpecServiceHost
     Public ReadOnly Address As String
 
     Private Sub New()
-        Dim bin As String = IO.Path.GetDirectoryName(GetType(SpecServiceHost).Assembly.Location)
+        Dim bin As String = IO.Path.GetDirectoryName(New Uri(GetType(SpecServiceHost).Assembly.CodeBase).LocalPath)
         DataFolder = IO.Path.Combine(IO.Path.GetTempPath(), "specservice-" & Guid.NewGuid.ToString("N"))
         IO.Directory.CreateDirectory(DataFolder)
         For Each f In IO.Directory.GetFiles(IO.Path.Combine(bin, "data"))
