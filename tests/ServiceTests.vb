@@ -283,7 +283,7 @@ Public Class ServiceTests
     ''' </summary>
     <Fact>
     Public Sub ActivationPasswordDecrypts()
-        Dim strArr() As String = Split("DefaultUser|anna@example.com|" & New EncryptStr("MasterKey").EncryptData("s3cret!"), "|")
+        Dim strArr() As String = Split("DefaultUser|anna@example.com|mU+V9fSJZ0JqNnB1NvSl0A==", "|")
         Assert.Equal("s3cret!", New EncryptStr("MasterKey").DecryptData(strArr(2)))
     End Sub
 End Class

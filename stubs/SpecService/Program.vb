@@ -1,4 +1,4 @@
-' Stand-in for the specification web service (the NextGen SpecDocExport service) that the add-in's
+' Stand-in for the specification web service (SpecDocExport) that the add-in's
 ' MKSvr.SpecDocExportClient calls. It serves the four operations of the contract, SOAP 1.1 over
 ' HTTP on 127.0.0.1, from one XML file per specification in its data folder. Any non-empty user
 ' name and password signs in (a plain sign-in stand-in), and the licence answer is always a
