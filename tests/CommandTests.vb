@@ -1,6 +1,7 @@
 Imports Autodesk.Revit.DB
 Imports Autodesk.Revit.UI
 Imports MasterKeyver2_2022
+Imports MasterKeyver2_2022.My
 Imports Xunit
 
 ''' <summary>
@@ -36,6 +37,52 @@ Public Class CommandTests
 
         Assert.Equal(Result.Succeeded, Run(New ExtCmd_Hide(), session))
         Assert.False(pane.IsShown())
+    End Sub
+
+    <Fact>
+    Public Sub ExtCmd_Show_without_an_account_asks_for_it_checks_the_licence_and_hides_the_pane()
+        Dim session = StartWithPane()
+        MySettings.Default.sUserName = ""
+        MySettings.Default.sPassword = ""
+        ' What setupRibbon leaves when no account is saved.
+        SharedVars.Registered = True
+        Using svc = SpecServiceHost.Start()
+            AnswerModal(Sub() Run(New ExtCmd_Show(), session), "frm_settings",
+                        Sub(f)
+                            CType(f, frm_settings).txt_UserName.Text = "anna@example.com"
+                            CType(f, frm_settings).txt_Password.Text = "secret"
+                            CType(f, frm_settings).btn_Save.PerformClick()
+                        End Sub)
+        End Using
+        Assert.Equal("anna@example.com", MySettings.Default.sUserName)
+        Assert.False(SharedVars.Registered)
+        Assert.False(session.UIApp.GetDockablePane(SharedVars.docPaneID).IsShown())
+    End Sub
+
+    <Fact>
+    Public Sub ExtCmd_Show_with_a_refused_licence_tells_the_user_and_hides_the_pane()
+        Dim session = StartWithPane()
+        MySettings.Default.sUserName = "anna@example.com"
+        MySettings.Default.sPassword = "secret"
+        Dim shown As List(Of String)
+        Using svc = SpecServiceHost.Start()
+            SharedCode.checkLic(1)
+            shown = TaskDialogsShown(Sub() Assert.Equal(Result.Succeeded, Run(New ExtCmd_Show(), session)))
+        End Using
+        Assert.Contains("holds no MasterKey licence", Assert.Single(shown))
+        Assert.False(session.UIApp.GetDockablePane(SharedVars.docPaneID).IsShown())
+    End Sub
+
+    <Fact>
+    Public Sub Settings_command_opens_the_settings_dialog()
+        Dim session = StartWithPane()
+        Dim opened As Boolean = False
+        AnswerModal(Sub() Assert.Equal(Result.Succeeded, Run(New settings(), session)), "frm_settings",
+                    Sub(f)
+                        opened = True
+                        CType(f, frm_settings).btn_Cancel.PerformClick()
+                    End Sub)
+        Assert.True(opened)
     End Sub
 
 End Class
