@@ -1,6 +1,8 @@
 Imports System.ComponentModel
 Imports System.Reflection
 Imports System.Threading
+Imports Autodesk.Revit.DB
+Imports Autodesk.Revit.DB.ExternalService
 Imports DevComponents.AdvTree
 Imports MasterKeyver2_2022
 Imports Xunit
@@ -10,16 +12,29 @@ Imports Xunit
 ''' Its Load and BackgroundWorker1's DoWork name WPF types, so the tests start below them.
 ''' </summary>
 Public Class MainWindowTests
+    Implements IDisposable
+
+    ''' <summary>
+    ''' The windows a test opened, closed after it.
+    ''' </summary>
+    Private ReadOnly windows As New List(Of Form)
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        For Each w In windows
+            w.Dispose()
+        Next
+    End Sub
 
     ''' <summary>
     ''' The main window as frm_NewUIWPF creates it: not top level, without a border.
     ''' </summary>
-    Private Shared Function NewMainUI() As frm_mewMainUI
+    Private Function NewMainUI() As frm_mewMainUI
         SharedVars.WPFWidth = 317
         SharedVars.WPFHeight = 648
         Dim ui As New frm_mewMainUI
         ui.TopLevel = False
         ui.FormBorderStyle = FormBorderStyle.None
+        windows.Add(ui)
         Return ui
     End Function
 
@@ -46,8 +61,8 @@ Public Class MainWindowTests
     End Class
 
     ''' <summary>
-    ''' Runs show, which opens a modal window; when the window of type T is open, answer acts in it
-    ''' as the user does.
+    ''' Runs show, which opens a modal window; once a window of the type named typeName is open,
+    ''' answer acts in it as the user does.
     ''' </summary>
     Private Shared Sub Answer(show As Action, typeName As String, answer As Action(Of Form))
         Dim t As New Windows.Forms.Timer With {.Interval = 100}
@@ -201,24 +216,29 @@ Public Class MainWindowTests
     End Function
 
     <Fact>
-    Public Sub SpecificationLibraryGroupsFiltersAndClears()
-        SharedVars.NxtGenListofProjects = New List(Of List(Of String)) From {
-            New List(Of String) From {"g1", "Harbour Tower", "p1", "Architectural", "Editing"},
-            New List(Of String) From {"g2", "Harbour Tower", "p1", "Structure", "Editing"},
-            New List(Of String) From {"g3", "Riverside School", "p2", "Landscape", "Complete"},
-            New List(Of String) From {"g4", "Old Mill", "p3", "Architectural", "Closed"}}
+    Public Sub SpecificationLibraryGroupsFiltersAndLinksOnDoubleClick()
+        Dim session As New RevitSession()
+        Using service = SpecServiceHost.Start()
+            SignIn()
+            SharedCode.getProjectListFromNextGen(False)
+        End Using
         Dim ui = NewMainUI()
         CallPrivate(ui, "buildProjectTree", SharedVars.NxtGenListofProjects, False)
-        Assert.Equal("Being Edited(Harbour Tower(Architectural,Structure)),Completed(Riverside School(Landscape)),Archived(Old Mill(Architectural))", TreeText(ui.AdvTree_SpecList.Nodes(0).Nodes))
-        Assert.Equal("g2", ui.AdvTree_SpecList.Nodes(0).Nodes(0).Nodes(0).Nodes(1).Tag)
+        Dim specs = ui.AdvTree_SpecList.Nodes(0)
+        Assert.Equal("Being Edited(Harbour Tower(Architectural)),Completed(Riverside School(Landscape)),Archived", TreeText(specs.Nodes))
+        Assert.Equal(HarbourSpec, specs.Nodes(0).Nodes(0).Nodes(0).Tag)
 
         ui.MaskedTextBoxAdv2.Text = "river"
         ui.MaskedTextBoxAdv2.PerformButtonCustomClick()
         Assert.Equal("Being Edited,Completed(<font color='blue'><b>River</b></font>side School(Landscape)),Archived", TreeText(ui.AdvTree_SpecList.Nodes(0).Nodes))
-
         ui.MaskedTextBoxAdv2.PerformButtonClearClick()
         Assert.Equal("", ui.MaskedTextBoxAdv2.Text)
-        Assert.Equal(3, ui.AdvTree_SpecList.Nodes(0).Nodes.Sum(Function(n) n.Nodes.Count))
+        specs = ui.AdvTree_SpecList.Nodes(0)
+        Assert.Equal("Being Edited(Harbour Tower(Architectural)),Completed(Riverside School(Landscape)),Archived", TreeText(specs.Nodes))
+
+        ' Double-clicking a specification starts linking it to the project (BackgroundWorker1).
+        WithoutWorkerEnd(Sub() ui.AdvTree_SpecList.DoubleClickNode(specs.Nodes(0).Nodes(0).Nodes(0)))
+        Assert.True(ui.BackgroundWorker1.IsBusy)
     End Sub
 
     ''' <summary>
@@ -230,6 +250,7 @@ Public Class MainWindowTests
 
     <Fact>
     Public Sub MainWindowShowsItsTabsTreesAndToolbar()
+        Dim session As New RevitSession()
         Dim ui = NewMainUI()
         Dim loadFailure As Exception = Nothing
         Dim onLoadFailure As ThreadExceptionEventHandler = Sub(o, e) loadFailure = e.Exception
@@ -241,10 +262,154 @@ Public Class MainWindowTests
             RemoveHandler Application.ThreadException, onLoadFailure
             ' Its Load names ExtEvent, which holds WPF fields: under Mono that is where it stops.
             Assert.Contains("PresentationFramework", loadFailure.Message)
-            ui.Bar1.Visible = True
+            SharedVars.kn_NextGenDoc = New List(Of cl_kn_NextGenDoc)
+            ui.SuperTabItem2.PerformClick()
+            ui.Timer_RefreshCheck.Stop()
             Application.DoEvents()
-            Assert.True(host.Visible And ui.SuperTabControl1.Visible And ui.AdvTree_SpecList.Visible And ui.Bar1.Visible)
+            Assert.True(host.Visible And ui.SuperTabControl1.Visible And ui.AdvTree_KNTree.Visible And ui.Bar1.Visible)
         End Using
+    End Sub
+
+    Private Const HarbourSpec As String = "3f2a6c1e-8b1d-4e57-9a0c-1d2e3f4a5b01"
+
+    ''' <summary>
+    ''' The main window with the sample specification "Harbour Tower - Architectural" read from
+    ''' the service stand-in as a refresh reads it, and its keynote tree built.
+    ''' </summary>
+    Private Function KeynotesWindow() As frm_mewMainUI
+        Dim s As New RevitSession()
+        Using service = SpecServiceHost.Start()
+            SignIn()
+            Assert.True(SharedCode.downloadNextGenProjectKN(HarbourSpec))
+        End Using
+        SharedVars.kn_NextGenDoc = SharedCode.get_KN_NextGenDoc(HarbourSpec)
+        SharedVars.Searching = False
+        SharedVars.wasReloadSucessfull = True
+        Dim ui = NewMainUI()
+        ui.refreshKBPalletteNew()
+        Return ui
+    End Function
+
+    Private Shared Sub SignIn()
+        MasterKeyver2_2022.My.Settings.sUserName = "anna@harbour.example"
+        MasterKeyver2_2022.My.Settings.sPassword = "pw"
+    End Sub
+
+    ''' <summary>
+    ''' The nodes' numbers (Cells(1)), or their text when they have no number cell.
+    ''' </summary>
+    Private Shared Function Numbers(nodes As IEnumerable(Of Node)) As String()
+        Return nodes.Select(Function(n) If(n.Cells.Count > 1, n.Cells(1).Text, n.Text)).ToArray()
+    End Function
+
+    <Fact>
+    Public Sub KeynotesTreeShowsTopKeynotesAndLoadsChildrenOnExpand()
+        Dim ui = KeynotesWindow()
+        Dim tree = ui.AdvTree_KNTree
+        Assert.Equal({"4211", "4321", "<font color='silver'>4211</font>", "Project Keynotes"}, Numbers(tree.Nodes))
+
+        tree.ClickExpandButton(tree.Nodes(0))
+        Assert.Equal({"4211.1", "4211.2"}, Numbers(tree.Nodes(0).Nodes))
+        Dim clause = tree.Nodes(0).Nodes(0)
+        tree.ClickExpandButton(clause)
+        Assert.Equal({"<font color='blue'>4211.1.1</font>", "<font color='silver'><i><strike>4211.1.2</strike></i></font>", "<font color='blue'><u><i>Add Keynote</i></u></font>"}, Numbers(clause.Nodes))
+        Assert.Equal("<font color='blue'> - Corrugated steel roofing 0.55 BMT</font>", clause.Nodes(0).Cells(2).Text)
+        Assert.Equal({"<font color='silver'><i><strike> - Ridge flashing</strike></i></font>", "<font color='blue'><u>  Reinstate</u></font>"}, clause.Nodes(1).Cells.Skip(2).Select(Function(c) c.Text))
+        Assert.Equal("new", clause.Nodes(2).Cells(1).Name)
+
+        Dim tip = ui.SuperTooltip1.GetSuperTooltip(CType(clause.Nodes(1).Tag, cl_kn_NextGenDoc).superToolTipProv)
+        Assert.Equal({"4211.1.2", "Tom Walker - 2024-04-20T10:00:00.0000000", "Ridge flashing"}, {tip.HeaderText, tip.FooterText, tip.BodyText})
+
+        tree.ClickExpandButton(tree.Nodes(3))
+        Assert.Equal({"<font color='blue'>P01</font>", "<font color='blue'><u><i>Add Keynote</i></u></font>"}, Numbers(tree.Nodes(3).Nodes))
+        tree.ClickExpandButton(tree.Nodes(2))
+        Assert.Equal({"<font color='blue'>Duplicate – Either remove or renumber section in NG2</font>"}, Numbers(tree.Nodes(2).Nodes))
+    End Sub
+
+    <Fact>
+    Public Sub HoveringAKeynoteShowsItsTooltip()
+        Dim ui = KeynotesWindow()
+        Dim tree = ui.AdvTree_KNTree
+        Dim node = tree.Nodes(1)
+        Dim onMouseMove = GetType(Control).GetMethod("OnMouseMove", BindingFlags.NonPublic Or BindingFlags.Instance)
+        onMouseMove.Invoke(tree, {New MouseEventArgs(MouseButtons.None, 0, node.Bounds.X + 2, node.Bounds.Y + 2, 0)})
+        Dim deadline = Now.AddSeconds(3)
+        Dim popup As Form = Nothing
+        Do While popup Is Nothing And Now < deadline
+            Application.DoEvents()
+            Thread.Sleep(20)
+            popup = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(f) f.GetType().Name = "TooltipPopup" And f.Visible)
+        Loop
+        Assert.NotNull(popup)
+        GetType(Control).GetMethod("OnMouseLeave", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(tree, {EventArgs.Empty})
+        Assert.False(popup.Visible)
+    End Sub
+
+    <Fact>
+    Public Sub SearchingKeynotesShowsMarkedMatchesAndClearingRestoresTheTree()
+        Dim ui = KeynotesWindow()
+        Dim tree = ui.AdvTree_KNTree
+        ui.MaskedTextBoxAdv1.Text = "window"
+        ui.MaskedTextBoxAdv1.PerformButtonCustomClick()
+        Assert.True(SharedVars.Searching)
+        Assert.Equal({"4321"}, Numbers(tree.Nodes))
+        Dim clause = tree.Nodes(0).Nodes(0)
+        Assert.True(clause.Expanded)
+        Assert.Equal(" - <font color='red'><b><i>Window</i></b></font> suites", clause.Cells(2).Text)
+        Assert.Equal(1, clause.Nodes.Count)
+
+        ui.MaskedTextBoxAdv1.PerformButtonClearClick()
+        Assert.False(SharedVars.Searching)
+        Assert.Equal({"4211", "4321", "<font color='silver'>4211</font>", "Project Keynotes"}, Numbers(tree.Nodes))
+    End Sub
+
+    <Fact>
+    Public Sub KeynoteMenuOffersWhatTheKeynoteAllowsAndDeletesAndReinstates()
+        Dim ui = KeynotesWindow()
+        Dim tree = ui.AdvTree_KNTree
+        tree.ClickExpandButton(tree.Nodes(0))
+        Dim clause = tree.Nodes(0).Nodes(0)
+        tree.ClickExpandButton(clause)
+        Dim live = clause.Nodes(0)
+        Dim deleted = clause.Nodes(1)
+
+        tree.RightClickNode(live)
+        Assert.Equal({True, True, False}, {ui.ToolStripMenuItem3.Enabled, ui.DeleteToolStripMenuItem.Enabled, ui.ReinstateToolStripMenuItem.Enabled})
+        WithoutWorkerEnd(Sub() ui.DeleteToolStripMenuItem.PerformClick())
+        tree.RightClickNode(deleted)
+        Assert.Equal({False, False, True}, {ui.ToolStripMenuItem3.Enabled, ui.DeleteToolStripMenuItem.Enabled, ui.ReinstateToolStripMenuItem.Enabled})
+        ui.ReinstateToolStripMenuItem.PerformClick()
+        ' Delete started the upload (BackgroundWorker1), so Reinstate found it busy; both show.
+        Assert.True(ui.BackgroundWorker1.IsBusy)
+        Assert.True(CType(live.Tag, cl_kn_NextGenDoc).KeynoteDeleted)
+        Assert.Equal("<font color='blue'><u>  Reinstate</u></font>", live.Cells(3).Text)
+        Assert.False(CType(deleted.Tag, cl_kn_NextGenDoc).KeynoteDeleted)
+        Assert.False(SharedVars.kn_NextGenDoc.First(Function(k) k.KeynoteNo = "4211.1.2").KeynoteDeleted)
+        Assert.Equal(3, deleted.Cells.Count)
+        Assert.DoesNotContain("strike", deleted.Cells(2).Text)
+    End Sub
+
+    <Fact>
+    Public Sub LinkingOverAnotherSpecificationWarnsAndCancelKeepsTheLink()
+        Dim session As New RevitSession()
+        SharedVars.kn_NextGenDoc = New List(Of cl_kn_NextGenDoc)
+        Dim service = ExternalServiceRegistry.GetService(ExternalServices.BuiltInExternalServices.ExternalResourceService)
+        SharedVars.mkServer = New ExtKNServer
+        service.RemoveServer(SharedVars.mkServer.GetServerId())
+        service.AddServer(SharedVars.mkServer)
+        Dim browser As New ExternalResourceBrowserData(session.Doc, SharedVars.mkServer.GetServerId(), "/", New ExternalResourceMatchOptions(ExternalResourceTypes.BuiltInExternalResourceTypes.KeynoteTable))
+        browser.AddResource("Old Mill - Architectural.txt", KeynotesDatabase.CurrentVersion, New Dictionary(Of String, String) From {{"DBKey", "1"}})
+        Using t As New Transaction(session.Doc, "Load")
+            t.Start()
+            KeynoteTable.GetKeynoteTable(session.Doc).LoadFrom(browser.GetResources()(0), New KeyBasedTreeEntriesLoadResults)
+            t.Commit()
+        End Using
+        Dim ui = NewMainUI()
+        CallPrivate(ui, "buildProjectTree", New List(Of List(Of String)) From {New List(Of String) From {"g1", "Harbour Tower", "p1", "Architectural", "Editing"}}, False)
+
+        Dim spec = ui.AdvTree_SpecList.Nodes(0).Nodes(0).Nodes(0).Nodes(0)
+        Assert.StartsWith("This will Orphan all previous MasterKey Keynotes.", MessageOf(Sub() ui.AdvTree_SpecList.DoubleClickNode(spec)))
+        Assert.False(ui.BackgroundWorker1.IsBusy)
     End Sub
 
 End Class
