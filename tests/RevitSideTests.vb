@@ -62,22 +62,23 @@ Public Class RevitSideTests
         Return New FilteredElementCollector(doc).OfCategory(BuiltInCategory.OST_KeynoteTags).ToElements()
     End Function
 
-    ''' <summary>
-    ''' The user's answer to the next modal message box: a WinForms timer ticking in its modal loop.
-    ''' </summary>
-    Private Shared Function AnswerDialog(answer As DialogResult) As Timer
-        Dim t As New Timer With {.Interval = 200}
-        AddHandler t.Tick, Sub()
-                               For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
-                                   If f.Modal Then
-                                       t.Stop()
-                                       f.DialogResult = answer
-                                   End If
-                               Next
-                           End Sub
-        t.Start()
-        Return t
-    End Function
+    <Theory>
+    <InlineData("Element", PostableCommand.ElementKeynote)>
+    <InlineData("Material", PostableCommand.MaterialKeynote)>
+    <InlineData("User", PostableCommand.UserKeynote)>
+    Public Sub Dropping_a_keynote_posts_the_mode_command_and_the_placed_tag_gets_its_number(mode As String, command As PostableCommand)
+        Dim s = Start()
+        Dim wall = Create(s.Doc, BuiltInCategory.OST_Walls)
+        MasterKeyver2_2022.My.Settings.sIsElementMode = mode
+        Dim node = KNNode("04.10")
+        SharedVars.SharedDroppedNode = node
+        UIApplication.DoDragDrop(node, New IDropEvent With {.selNode = node})
+        s.UIApp.ActiveUIDocument.Selection.PendingPicks.Add(wall.Id)
+        s.UIApp.Idle()
+
+        Assert.Equal(command, s.UIApp.PostedCommands.Last())
+        Assert.Equal("04.10", Tags(s.Doc).Single().Parameter(BuiltInParameter.KEYNOTE_NUMBER).AsString())
+    End Sub
 
     <Fact>
     Public Sub Dropping_in_edit_mode_writes_the_keynote_onto_the_picked_tag()
@@ -96,9 +97,8 @@ Public Class RevitSideTests
     Public Sub Dropping_the_tag_family_node_loads_the_family()
         Dim s = Start()
         IO.File.WriteAllText(IO.Path.Combine(IO.Path.GetDirectoryName(GetType(IDropEvent).Assembly.Location), "Dortedex_KN_Tag.RFA"), "")
-        Using AnswerDialog(DialogResult.OK)
-            UIApplication.DoDragDrop(Nothing, New IDropEvent With {.selNode = New Node With {.Text = "Dortedex_KN_Tag.RFA"}})
-        End Using
+        AnswerModal(Sub() UIApplication.DoDragDrop(Nothing, New IDropEvent With {.selNode = New Node With {.Text = "Dortedex_KN_Tag.RFA"}}),
+                    "MessageBoxForm", Sub(f) f.DialogResult = DialogResult.OK)
 
         Assert.Contains(New FilteredElementCollector(s.Doc).ToElements(), Function(e) e.Name = "Dortedex_KN_Tag")
     End Sub
@@ -181,36 +181,47 @@ Public Class RevitSideTests
         Assert.Equal({"04.10", "g-0410", s.App.Username, "Basic Wall", "Walls"}, {mk.KeynoteNo, mk.KeynoteClauseGUID, mk.OwnerName, mk.ElementName, mk.Cat})
     End Sub
 
+    <Theory>
+    <InlineData(DialogResult.Yes, "04.10", "04.10")>
+    <InlineData(DialogResult.No, "05.20", "")>
+    Public Sub A_new_tag_holding_another_keynote_takes_the_dropped_one_only_after_Yes(answer As DialogResult, text As String, param As String)
+        Dim s = Start()
+        SharedVars.SharedDroppedNode = KNNode("04.10")
+        Dim tag As Element = Nothing
+        ' A pasted tag arrives with the keynote it showed.
+        AnswerModal(Sub() InTransaction(s.Doc, Sub()
+                                                   tag = s.Doc.CreateElement(BuiltInCategory.OST_KeynoteTags)
+                                                   tag.Parameter(BuiltInParameter.KEYNOTE_TEXT).Set("05.20")
+                                               End Sub),
+                    "MessageBoxForm", Sub(f) f.DialogResult = answer)
+
+        Assert.Equal(text, tag.Parameter(BuiltInParameter.KEYNOTE_TEXT).AsString())
+        Assert.Equal(param, tag.Parameter(BuiltInParameter.KEYNOTE_PARAM).AsString())
+    End Sub
+
     <Fact>
     Public Sub Project_information_and_elements_held_by_another_user_are_refused()
         Dim s = Start()
         s.Doc.IsWorkshared = True
-        Dim told As New List(Of String)
-        TaskDialog.Answer = Function(title, text)
-                                told.Add(text)
-                                Return TaskDialogResult.Close
-                            End Function
-        Try
-            Assert.True(doYouHavePermissiontoEditPInfo())
-            s.Doc.SetElementOwner(s.Doc.ProjectInformation.Id, "alice")
-            Assert.False(doYouHavePermissiontoEditPInfo())
+        Dim walls = {Create(s.Doc, BuiltInCategory.OST_Walls, "W0"), Create(s.Doc, BuiltInCategory.OST_Walls, "W1")}
+        InTransaction(s.Doc, Sub()
+                                 For Each w In walls
+                                     w.Parameter(BuiltInParameter.ALL_MODEL_KEYNOTE_PARAM).Set("04.10")
+                                 Next
+                             End Sub)
+        Dim told = TaskDialogsShown(Sub()
+                                        Assert.True(doYouHavePermissiontoEditPInfo())
+                                        s.Doc.SetElementOwner(s.Doc.ProjectInformation.Id, "alice")
+                                        Assert.False(doYouHavePermissiontoEditPInfo())
 
-            Dim walls = {Create(s.Doc, BuiltInCategory.OST_Walls, "W0"), Create(s.Doc, BuiltInCategory.OST_Walls, "W1")}
-            InTransaction(s.Doc, Sub()
-                                     For Each w In walls
-                                         w.Parameter(BuiltInParameter.ALL_MODEL_KEYNOTE_PARAM).Set("04.10")
-                                     Next
-                                 End Sub)
-            SharedVars.RevitMKElements = getExistingMKRevitElements()
-            Assert.True(doYouHavePermissiontoEditRevitElements())
-            s.Doc.SetElementOwner(walls(1).Id, "alice")
-            SharedVars.RevitMKElements = getExistingMKRevitElements()
-            Assert.Equal({s.App.Username, "alice"}, SharedVars.RevitMKElements.OrderBy(Function(m) m.ElementName).Select(Function(m) m.OwnerName))
-            Assert.False(doYouHavePermissiontoEditRevitElements())
-            Assert.Equal(2, told.Count)
-        Finally
-            TaskDialog.Answer = Nothing
-        End Try
+                                        SharedVars.RevitMKElements = getExistingMKRevitElements()
+                                        Assert.True(doYouHavePermissiontoEditRevitElements())
+                                        s.Doc.SetElementOwner(walls(1).Id, "alice")
+                                        SharedVars.RevitMKElements = getExistingMKRevitElements()
+                                        Assert.Equal({s.App.Username, "alice"}, SharedVars.RevitMKElements.OrderBy(Function(m) m.ElementName).Select(Function(m) m.OwnerName))
+                                        Assert.False(doYouHavePermissiontoEditRevitElements())
+                                    End Sub)
+        Assert.Equal(2, told.Count)
     End Sub
 
     <Fact>
