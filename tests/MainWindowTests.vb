@@ -50,8 +50,13 @@ Public Class MainWindowTests
     ''' end is never delivered, so only what the action itself did is seen.
     ''' </summary>
     Private Shared Sub WithoutWorkerEnd(action As Action)
+        Dim previous = SynchronizationContext.Current
         SynchronizationContext.SetSynchronizationContext(New HeldContext)
-        action()
+        Try
+            action()
+        Finally
+            SynchronizationContext.SetSynchronizationContext(previous)
+        End Try
     End Sub
 
     Private Class HeldContext

@@ -14,7 +14,16 @@ Public Class RevitSession
     Public ReadOnly UICApp As UIControlledApplication
     Public ReadOnly Doc As Document
 
+    ''' <summary>
+    ''' Mono's WCF client can wait out its timeout when a synchronous call is made on a thread that
+    ''' holds WinForms' synchronization context, so the tests' threads keep none.
+    ''' </summary>
+    Shared Sub New()
+        WindowsFormsSynchronizationContext.AutoInstall = False
+    End Sub
+
     Public Sub New(Optional pathName As String = "C:\Projects\Tower.rvt")
+        Threading.SynchronizationContext.SetSynchronizationContext(Nothing)
         App = New Application()
         UICApp = New UIControlledApplication(App)
         SharedVars.RevitInstanceGUID = Guid.NewGuid.ToString
