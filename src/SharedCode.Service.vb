@@ -168,6 +168,8 @@ Partial Public Module SharedCode
 
             Dim rootKN As New cl_kn_NextGenDoc
             rootKN.KeynoteNo = txtFormater("Project Keynotes")
+            ' The main window edits keynotes only under a parent with text.
+            rootKN.KeynoteText = "Keynotes added for this project"
             rootKN.ID = rootKN.KeynoteNo
             rootKN.KeynoteParant = "Root"
             rootKN.KeynoteGUID = specGUID
