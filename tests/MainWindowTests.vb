@@ -257,6 +257,13 @@ Public Class MainWindowTests
     Public Sub MainWindowShowsItsTabsTreesAndToolbar()
         Dim session As New RevitSession()
         Dim ui = NewMainUI()
+        ' The window grows to fit its children (AutoSize, GrowOnly), which always reach a few
+        ' pixels past its size, and its SizeChanged pins it back to the pane's size. On Windows the
+        ' pin wins at once. Under Mono's X11 driver the resize made inside SizeChanged is undone by
+        ' the outer one still in progress, and every X configure event starts the tug again, so
+        ' Application.DoEvents never returned. The window is shown as it ends up on Windows: at the
+        ' pane's size.
+        ui.AutoSize = False
         Dim loadFailure As Exception = Nothing
         Dim onLoadFailure As ThreadExceptionEventHandler = Sub(o, e) loadFailure = e.Exception
         AddHandler Application.ThreadException, onLoadFailure
