@@ -66,35 +66,14 @@ Public Class MainWindowTests
     End Class
 
     ''' <summary>
-    ''' Runs show, which opens a modal window; once a window of the type named typeName is open,
-    ''' answer acts in it as the user does.
-    ''' </summary>
-    Private Shared Sub Answer(show As Action, typeName As String, answer As Action(Of Form))
-        Dim t As New Windows.Forms.Timer With {.Interval = 100}
-        AddHandler t.Tick, Sub()
-                               Dim f = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(o) o.GetType().Name = typeName)
-                               If f IsNot Nothing Then
-                                   t.Stop()
-                                   answer(f)
-                               End If
-                           End Sub
-        t.Start()
-        Try
-            show()
-        Finally
-            t.Dispose()
-        End Try
-    End Sub
-
-    ''' <summary>
     ''' Runs show, which opens a message box, closes the box and returns its text.
     ''' </summary>
     Private Shared Function MessageOf(show As Action) As String
         Dim text As String = Nothing
-        Answer(show, "MessageBoxForm", Sub(f)
-                                           text = CStr(f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f))
-                                           f.Close()
-                                       End Sub)
+        AnswerModal(show, "MessageBoxForm", Sub(f)
+                                                text = CStr(f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f))
+                                                f.Close()
+                                            End Sub)
         Return text
     End Function
 
@@ -168,9 +147,9 @@ Public Class MainWindowTests
         SharedVars.notificationDiaShowing = False
 
         Dim connect As Boolean = False
-        Answer(Sub() connect = New frm_UpgradeFromVer1Warning().run(), "frm_UpgradeFromVer1Warning", Sub(f) CType(f, frm_UpgradeFromVer1Warning).Btn_Connect2MK2.PerformClick())
+        AnswerModal(Sub() connect = New frm_UpgradeFromVer1Warning().run(), "frm_UpgradeFromVer1Warning", Sub(f) CType(f, frm_UpgradeFromVer1Warning).Btn_Connect2MK2.PerformClick())
         Assert.True(connect)
-        Answer(Sub() connect = New frm_UpgradeFromVer1Warning().run(), "frm_UpgradeFromVer1Warning", Sub(f) CType(f, frm_UpgradeFromVer1Warning).Button1.PerformClick())
+        AnswerModal(Sub() connect = New frm_UpgradeFromVer1Warning().run(), "frm_UpgradeFromVer1Warning", Sub(f) CType(f, frm_UpgradeFromVer1Warning).Button1.PerformClick())
         Assert.False(connect)
     End Sub
 

@@ -20,23 +20,6 @@ Public Class ServiceTests
     End Sub
 
     ''' <summary>
-    ''' Runs code with Revit's task dialogs answered; returns the texts shown.
-    ''' </summary>
-    Private Shared Function Dialogs(work As Action) As List(Of String)
-        Dim shown As New List(Of String)
-        TaskDialog.Answer = Function(title, text)
-                                shown.Add(text)
-                                Return TaskDialogResult.Close
-                            End Function
-        Try
-            work()
-        Finally
-            TaskDialog.Answer = Nothing
-        End Try
-        Return shown
-    End Function
-
-    ''' <summary>
     ''' Runs work on a worker thread, as the main window's BackgroundWorkers run it.
     ''' </summary>
     Private Shared Sub OnWorker(work As Action)
@@ -50,18 +33,18 @@ Public Class ServiceTests
         Dim svc = SpecServiceHost.Start()
         SharedVars.Registered = True
         SharedVars.mk_UserGUID = ""
-        Assert.Empty(Dialogs(Sub() SharedCode.checkLic(1)))
+        Assert.Empty(TaskDialogsShown(Sub() SharedCode.checkLic(1)))
         Assert.False(SharedVars.Registered)
         Assert.NotEqual("", SharedVars.mk_UserGUID)
-        Dim refused = Dialogs(Sub() Assert.False(SharedCode.showErrorDialog(1)))
+        Dim refused = TaskDialogsShown(Sub() Assert.False(SharedCode.showErrorDialog(1)))
         Assert.Contains("no MasterKey licence", Assert.Single(refused))
 
         svc.Dispose()
         SharedVars.Registered = True
-        Assert.Single(Dialogs(Sub() SharedCode.checkLic(1)))
+        Assert.Single(TaskDialogsShown(Sub() SharedCode.checkLic(1)))
         Assert.False(SharedVars.Registered)
         SharedVars.Registered = True
-        Assert.Empty(Dialogs(Sub() SharedCode.checkLic(2)))
+        Assert.Empty(TaskDialogsShown(Sub() SharedCode.checkLic(2)))
         Assert.False(SharedVars.Registered)
     End Sub
 
@@ -243,7 +226,7 @@ Public Class ServiceTests
             Dim keep As Boolean
             Assert.False(SharedCode.downloadNextGenProjectKNSmall(SpecA, keep))
             Assert.False(keep)
-            Assert.Contains("Sign-in refused", Assert.Single(Dialogs(Sub() SharedCode.checkLic(1))))
+            Assert.Contains("Sign-in refused", Assert.Single(TaskDialogsShown(Sub() SharedCode.checkLic(1))))
         End Using
     End Sub
 
