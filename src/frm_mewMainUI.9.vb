@@ -212,43 +212,31 @@ Partial Public Class frm_mewMainUI
     ''' where IDropEvent places its keynote.
     ''' </summary>
     Private Sub clauseNodeMouseDown(ByVal sender As Object, ByVal e As EventArgs)
-        Try
-            Dim cNode As Node = CType(sender, Node)
-            Dim de As New IDropEvent
-            de.selNode = cNode
-            de.pNode = cNode.Parent
-            Autodesk.Revit.UI.UIApplication.DoDragDrop(cNode, de)
-            If cNode.HasChildNodes Then
-                cNode.Expand()
-            End If
-        Catch ex As Exception
-            errorReport(ex)
-        End Try
+        Dim cNode As Node = CType(sender, Node)
+        dragToView(cNode, False)
+        If cNode.HasChildNodes Then
+            cNode.Expand()
+        End If
     End Sub
 
     ''' <summary>
     ''' A user keynote of the keynote-file tree: dragged onto the Revit view as a user keynote.
     ''' </summary>
     Private Sub clauseUserNodeMouseDown(ByVal sender As Object, ByVal e As EventArgs)
-        Try
-            Dim cNode As Node = CType(sender, Node)
-            Dim de As New IDropEvent
-            de.user = True
-            de.selNode = cNode
-            de.pNode = cNode.Parent
-            Autodesk.Revit.UI.UIApplication.DoDragDrop(cNode, de)
-        Catch ex As Exception
-            errorReport(ex)
-        End Try
+        dragToView(CType(sender, Node), True)
     End Sub
 
     ''' <summary>
     ''' The keynote tag family node: dragged onto the Revit view, IDropEvent loads the family.
     ''' </summary>
     Private Sub KNTagNodeClick(ByVal sender As Object, ByVal e As EventArgs)
+        dragToView(CType(sender, Node), False)
+    End Sub
+
+    Private Sub dragToView(ByVal cNode As Node, ByVal user As Boolean)
         Try
-            Dim cNode As Node = CType(sender, Node)
             Dim de As New IDropEvent
+            de.user = user
             de.selNode = cNode
             de.pNode = cNode.Parent
             Autodesk.Revit.UI.UIApplication.DoDragDrop(cNode, de)
