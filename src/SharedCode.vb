@@ -117,23 +117,24 @@ Partial Public Module SharedCode
     ''' The GUID of the specification linked to the document; Nothing when it holds no link data.
     ''' </summary>
     Public Function readPGUIDDataFromNamedDoc(ByVal doc As Document) As String
-        Try
-            Dim schema As ExtensibleStorage.Schema = createPDataSchema()
-            Dim entity As ExtensibleStorage.Entity = doc.ProjectInformation.GetEntity(schema)
-            Return entity.Get(Of String)(schema.GetField("WS_GUID"))
-        Catch ex As Exception
-            Return Nothing
-        End Try
+        Return readPDataField(doc, "WS_GUID")
     End Function
 
     ''' <summary>
     ''' The "Project - Spec" name of the specification linked to the active document; Nothing when none.
     ''' </summary>
     Public Function readPIDOcNameStr() As String
+        Return readPDataField(get_cDoc(), "WS_DocName")
+    End Function
+
+    ''' <summary>
+    ''' One field of the link data on the document's ProjectInformation; Nothing when it holds none.
+    ''' </summary>
+    Private Function readPDataField(ByVal doc As Document, ByVal fieldName As String) As String
         Try
             Dim schema As ExtensibleStorage.Schema = createPDataSchema()
-            Dim entity As ExtensibleStorage.Entity = get_cDoc().ProjectInformation.GetEntity(schema)
-            Return entity.Get(Of String)(schema.GetField("WS_DocName"))
+            Dim entity As ExtensibleStorage.Entity = doc.ProjectInformation.GetEntity(schema)
+            Return entity.Get(Of String)(schema.GetField(fieldName))
         Catch ex As Exception
             Return Nothing
         End Try
