@@ -30,6 +30,17 @@ Partial Public Module SharedCode
     End Function
 
     ''' <summary>
+    ''' The service's list of the account's specifications (only specGUID's when it is given),
+    ''' with the account's PeopleGUID and licence.
+    ''' </summary>
+    Private Function getNextGenSpecList(ByVal specGUID As String) As XElement
+        Dim client As MKSvr.SpecDocExportClient = NextGenClient()
+        Dim specList As XElement = client.GetSpecDocList(My.Settings.sUserName, My.Settings.sPassword, specGUID, SharedVars.UserStat_MasterKeyBrand, SharedVars.UserStat_MasterKeyVersion, SharedVars.UserStat_CADDesc, SharedVars.UserStat_OS)
+        client.Close()
+        Return specList
+    End Function
+
+    ''' <summary>
     ''' True when the specification service answers on its address.
     ''' </summary>
     Public Function IsConnectionAvailable() As Boolean
@@ -53,9 +64,7 @@ Partial Public Module SharedCode
     ''' </summary>
     Public Function getProjectListFromNextGen(ByVal forceRefresh As Boolean) As List(Of List(Of String))
         Try
-            Dim client As MKSvr.SpecDocExportClient = NextGenClient()
-            Dim specList As XElement = client.GetSpecDocList(My.Settings.sUserName, My.Settings.sPassword, "", SharedVars.UserStat_MasterKeyBrand, SharedVars.UserStat_MasterKeyVersion, SharedVars.UserStat_CADDesc, SharedVars.UserStat_OS)
-            client.Close()
+            Dim specList As XElement = getNextGenSpecList("")
             SharedVars.mk_UserGUID = specList.Element("PeopleGUID").Value
             Dim projects As New List(Of List(Of String))
             For Each spec As XElement In specList.Element("SpecData").Elements("Spec")
@@ -92,9 +101,7 @@ Partial Public Module SharedCode
     Public Function downloadNextGenProjectKNSmall(ByVal specGUID As String, ByRef keepChecking As Boolean) As Boolean
         keepChecking = True
         Try
-            Dim client As MKSvr.SpecDocExportClient = NextGenClient()
-            Dim specList As XElement = client.GetSpecDocList(My.Settings.sUserName, My.Settings.sPassword, specGUID, SharedVars.UserStat_MasterKeyBrand, SharedVars.UserStat_MasterKeyVersion, SharedVars.UserStat_CADDesc, SharedVars.UserStat_OS)
-            client.Close()
+            Dim specList As XElement = getNextGenSpecList(specGUID)
             Dim spec As XElement = specList.Element("SpecData").Elements("Spec").FirstOrDefault(Function(s) s.Element("SpecGUID").Value = specGUID)
             If spec Is Nothing Then
                 Logger("Specification " & specGUID & " is no longer on NextGen")
@@ -249,9 +256,7 @@ Partial Public Module SharedCode
     Public Sub checkLic(ByVal mode As Integer)
         SharedVars.Registered = False
         Try
-            Dim client As MKSvr.SpecDocExportClient = NextGenClient()
-            Dim specList As XElement = client.GetSpecDocList(My.Settings.sUserName, My.Settings.sPassword, "", SharedVars.UserStat_MasterKeyBrand, SharedVars.UserStat_MasterKeyVersion, SharedVars.UserStat_CADDesc, SharedVars.UserStat_OS)
-            client.Close()
+            Dim specList As XElement = getNextGenSpecList("")
             SharedVars.mk_UserGUID = specList.Element("PeopleGUID").Value
             SharedVars.Registered = CBool(specList.Element("Licensed").Value)
             Logger("Licence check => " & SharedVars.Registered.ToString)

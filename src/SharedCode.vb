@@ -41,15 +41,7 @@ Partial Public Module SharedCode
     ''' (WS_GUID) and its "Project - Spec" name (WS_DocName). Found in the session, or created.
     ''' </summary>
     Public Function createPDataSchema() As ExtensibleStorage.Schema
-        Dim schema As ExtensibleStorage.Schema = ExtensibleStorage.Schema.Lookup(New Guid("3c9e6f0a-81d2-4b57-a4e8-5d2f7b91c6a3"))
-        If schema Is Nothing Then
-            Dim sb As New ExtensibleStorage.SchemaBuilder(New Guid("3c9e6f0a-81d2-4b57-a4e8-5d2f7b91c6a3"))
-            sb.SetSchemaName("MasterKeyProjectData")
-            sb.AddSimpleField("WS_GUID", GetType(String))
-            sb.AddSimpleField("WS_DocName", GetType(String))
-            schema = sb.Finish()
-        End If
-        Return schema
+        Return findOrCreateSchema(New Guid("3c9e6f0a-81d2-4b57-a4e8-5d2f7b91c6a3"), "MasterKeyProjectData", "WS_GUID", "WS_DocName")
     End Function
 
     ''' <summary>
@@ -57,14 +49,20 @@ Partial Public Module SharedCode
     ''' the keynote's parent, GUID, number and text. Found in the session, or created.
     ''' </summary>
     Public Function createDataSchema() As ExtensibleStorage.Schema
-        Dim schema As ExtensibleStorage.Schema = ExtensibleStorage.Schema.Lookup(New Guid("b7415d2e-6a0c-4f93-8e1b-29c4d8a0f5e7"))
+        Return findOrCreateSchema(New Guid("b7415d2e-6a0c-4f93-8e1b-29c4d8a0f5e7"), "MasterKeyElementData", "KeynoteParant", "KeynoteGUID", "KeynoteNo", "KeynoteText")
+    End Function
+
+    ''' <summary>
+    ''' The schema with this GUID in the session, or a new one of that name with these String fields.
+    ''' </summary>
+    Private Function findOrCreateSchema(ByVal schemaGUID As Guid, ByVal schemaName As String, ByVal ParamArray fieldNames() As String) As ExtensibleStorage.Schema
+        Dim schema As ExtensibleStorage.Schema = ExtensibleStorage.Schema.Lookup(schemaGUID)
         If schema Is Nothing Then
-            Dim sb As New ExtensibleStorage.SchemaBuilder(New Guid("b7415d2e-6a0c-4f93-8e1b-29c4d8a0f5e7"))
-            sb.SetSchemaName("MasterKeyElementData")
-            sb.AddSimpleField("KeynoteParant", GetType(String))
-            sb.AddSimpleField("KeynoteGUID", GetType(String))
-            sb.AddSimpleField("KeynoteNo", GetType(String))
-            sb.AddSimpleField("KeynoteText", GetType(String))
+            Dim sb As New ExtensibleStorage.SchemaBuilder(schemaGUID)
+            sb.SetSchemaName(schemaName)
+            For Each fieldName As String In fieldNames
+                sb.AddSimpleField(fieldName, GetType(String))
+            Next
             schema = sb.Finish()
         End If
         Return schema

@@ -364,11 +364,10 @@ Namespace DevComponents.AdvTree
 
     ''' Arguments of BeforeNodeDrop: the node dropped.
     Public Class TreeDragDropEventArgs
-        Inherits CancelEventArgs
+        Inherits AdvTreeNodeCancelEventArgs
         Public Sub New(node As Node)
-            Me.Node = node
+            MyBase.New(node)
         End Sub
-        Public ReadOnly Property Node As Node
     End Class
 
 End Namespace
