@@ -19,6 +19,68 @@ Public Class ExtKNServer
         Return "MasterKey ver 2"
     End Function
 
+    Public Function GetServiceId() As ExternalServiceId Implements IExternalServer.GetServiceId
+        Return ExternalServices.BuiltInExternalServices.ExternalResourceService
+    End Function
+
+    Public Function GetVendorId() As String Implements IExternalServer.GetVendorId
+        Return "MKEY"
+    End Function
+
+    Public Function GetDescription() As String Implements IExternalServer.GetDescription
+        Return "MasterKey specification keynotes"
+    End Function
+
+    Public Function GetShortName() As String Implements IExternalResourceServer.GetShortName
+        Return GetName()
+    End Function
+
+    Public Function GetIconPath() As String Implements IExternalResourceServer.GetIconPath
+        Return ""
+    End Function
+
+    Public Function GetInformationLink() As String Implements IExternalResourceServer.GetInformationLink
+        Return ""
+    End Function
+
+    Public Function SupportsExternalResourceType(ByVal type As ExternalResourceType) As Boolean Implements IExternalResourceServer.SupportsExternalResourceType
+        Return type Is ExternalResourceTypes.BuiltInExternalResourceTypes.KeynoteTable
+    End Function
+
+    ''' <summary>
+    ''' Lists the linked specification's keynote table, as ExtEvent.changeResource2 adds it.
+    ''' </summary>
+    Public Sub SetupBrowserData(ByVal browserData As ExternalResourceBrowserData) Implements IExternalResourceServer.SetupBrowserData
+        Dim docName As String = ""
+        SharedCode.readPGUIDData(docName)
+        Dim info As New Dictionary(Of String, String)
+        info("DBKey") = "1"
+        browserData.AddResource(docName + ".txt", KeynotesDatabase.CurrentVersion, info)
+    End Sub
+
+    Public Function IsResourceWellFormed(ByVal extRef As ExternalResourceReference) As Boolean Implements IExternalResourceServer.IsResourceWellFormed
+        Return KeynotesDatabase.IsValidDBKey(extRef.GetReferenceInformation()("DBKey"))
+    End Function
+
+    Public Function AreSameResources(ByVal reference1 As IDictionary(Of String, String), ByVal reference2 As IDictionary(Of String, String)) As Boolean Implements IExternalResourceServer.AreSameResources
+        Return reference1("DBKey") = reference2("DBKey")
+    End Function
+
+    Public Function GetInSessionPath(ByVal err As ExternalResourceReference, ByVal savedPath As String) As String Implements IExternalResourceServer.GetInSessionPath
+        Return savedPath
+    End Function
+
+    ''' <summary>
+    ''' Current when the reference's version is KeynotesDatabase.CurrentVersion.
+    ''' </summary>
+    Public Function GetResourceVersionStatus(ByVal extRef As ExternalResourceReference) As ResourceVersionStatus Implements IExternalResourceServer.GetResourceVersionStatus
+        If extRef.Version = KeynotesDatabase.CurrentVersion Then Return ResourceVersionStatus.Current
+        Return ResourceVersionStatus.OutOfDate
+    End Function
+
+    Public Sub GetTypeSpecificServerOperations(ByVal extensions As ExternalResourceServerExtensions) Implements IExternalResourceServer.GetTypeSpecificServerOperations
+    End Sub
+
     ''' <summary>
     ''' Loads the keynotes of the resource's "DBKey" into the keynote table's load content.
     ''' </summary>
@@ -27,6 +89,8 @@ Public Class ExtKNServer
         Dim key As String = resourceReference.GetReferenceInformation()("DBKey")
         SharedCode.Logger("Loading keynotes, version " + KeynotesDatabase.CurrentVersion)
         KeynotesDatabase.LoadKeynoteEntries(key, kdrlc)
+        kdrlc.BuildEntries()
+        kdrlc.LoadStatus = ExternalResourceLoadStatus.Success
     End Sub
 
 End Class

@@ -163,6 +163,22 @@ Public Class RevitSideTests
     End Sub
 
     <Fact>
+    Public Sub The_listed_keynote_table_is_current_until_the_specification_changes_on_the_server()
+        Dim s = Start()
+        setSpecGUIDtoProject("spec-1", "Tower - Spec")
+        SharedVars.mk_ServerSideDataUpdated = "2026-12-01T10:00:00"
+        Dim server As New ExtKNServer
+        Dim browser As New ExternalResourceBrowserData(s.Doc, server.GetServerId(), "/", New ExternalResourceMatchOptions(ExternalResourceTypes.BuiltInExternalResourceTypes.KeynoteTable))
+        server.SetupBrowserData(browser)
+        Dim listed = browser.GetResources().Single()
+        Assert.Equal("Tower - Spec.txt", listed.GetResourceShortDisplayName())
+        Assert.Equal(ResourceVersionStatus.Current, server.GetResourceVersionStatus(listed))
+        SharedVars.mk_ServerSideDataUpdated = "2026-12-02T09:00:00"
+        Assert.Equal(ResourceVersionStatus.OutOfDate, server.GetResourceVersionStatus(listed))
+        SharedVars.mk_ServerSideDataUpdated = ""
+    End Sub
+
+    <Fact>
     Public Sub Linking_a_specification_is_read_back_and_marked_elements_are_found()
         Dim s = Start()
         setSpecGUIDtoProject("spec-1", "Tower - Spec")

@@ -5,8 +5,12 @@ Namespace Autodesk.Revit.DB.ExternalService
     ''' <summary>A server registered with an external service (the add-in implements it).</summary>
     Public Interface IExternalServer
         Function GetServerId() As Guid
+        ''' <summary>The id of the service the server belongs to.</summary>
+        Function GetServiceId() As ExternalServiceId
         ''' <summary>The name shown to the user and used in in-session paths.</summary>
         Function GetName() As String
+        Function GetVendorId() As String
+        Function GetDescription() As String
     End Interface
 
     ''' <summary>Identifies an external service.</summary>

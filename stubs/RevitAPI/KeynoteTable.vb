@@ -53,11 +53,15 @@ Namespace Autodesk.Revit.DB
                 results.Add(ex.Message)
                 Return
             End Try
+            If content.LoadStatus <> ExternalResourceLoadStatus.Success OrElse content.Built Is Nothing Then
+                results.Add("The server did not build the entries and report success.")
+                Return
+            End If
             Dim keys As New HashSet(Of String)
-            For Each e In content.Entries
+            For Each e In content.Built
                 If Not keys.Add(e.Key) Then results.Add("Duplicate key: " & e.Key)
             Next
-            For Each e In content.Entries
+            For Each e In content.Built
                 If e.ParentKey <> "" AndAlso Not keys.Contains(e.ParentKey) Then results.Add("Parent key not found: " & e.ParentKey & " (key " & e.Key & ")")
             Next
             If results.GetFailureMessages().Count > 0 Then Return
@@ -67,7 +71,7 @@ Namespace Autodesk.Revit.DB
                                      entries = oldEntries
                                      resource = oldResource
                                  End Sub)
-            entries = content.Entries.ToList()
+            entries = content.Built
             resource = reference
         End Sub
     End Class
@@ -111,18 +115,34 @@ Namespace Autodesk.Revit.DB
     Public Class ExternalResourceLoadContent
         Friend Sub New()
         End Sub
+
+        ''' <summary>Set by the server: Success when the resource loaded.</summary>
+        Public Property LoadStatus As ExternalResourceLoadStatus = ExternalResourceLoadStatus.Uninitialized
     End Class
+
+    Public Enum ExternalResourceLoadStatus
+        Uninitialized
+        Failure
+        Success
+        ResourceAlreadyCurrent
+    End Enum
 
     ''' <summary>What a server fills while loading a keynote table.</summary>
     Public Class KeyBasedTreeEntriesLoadContent
         Inherits ExternalResourceLoadContent
         Friend ReadOnly Entries As New List(Of KeynoteEntry)
+        Friend Built As List(Of KeynoteEntry)
 
         ''' <summary>Adds an entry to the table being loaded.</summary>
         Public Function AddEntry(entry As KeynoteEntry) As Boolean
             Entries.Add(entry)
             Return True
         End Function
+
+        ''' <summary>Makes the added entries the table's entries (after the last AddEntry).</summary>
+        Public Sub BuildEntries()
+            Built = Entries.ToList()
+        End Sub
     End Class
 
     ''' <summary>Context of a load (nothing to read here).</summary>
@@ -169,6 +189,18 @@ Namespace Autodesk.Revit.DB
             ''' <summary>Keynote tables.</summary>
             Public Shared ReadOnly KeynoteTable As New ExternalResourceType()
         End Class
+    End Class
+
+    ''' <summary>Whether a resource is the current version of itself.</summary>
+    Public Enum ResourceVersionStatus
+        Current
+        OutOfDate
+    End Enum
+
+    ''' <summary>The operations a server offers for one resource type (none are called here).</summary>
+    Public Class ExternalResourceServerExtensions
+        Friend Sub New()
+        End Sub
     End Class
 
     ''' <summary>Which resources a browser lists.</summary>
@@ -235,11 +267,22 @@ Namespace Autodesk.Revit.DB
         End Function
     End Class
 
-    ''' <summary>A server of external resources (the add-in implements it); only the members Revit calls here.</summary>
+    ''' <summary>A server of external resources (the add-in implements it).</summary>
     Public Interface IExternalResourceServer
         Inherits IExternalServer
-        ''' <summary>Fills loadContent (a KeyBasedTreeEntriesLoadContent for keynote tables) with the resource's data.</summary>
+        Function SupportsExternalResourceType(type As ExternalResourceType) As Boolean
+        ''' <summary>Lists the server's resources in browserData's folder.</summary>
+        Sub SetupBrowserData(browserData As ExternalResourceBrowserData)
+        Function IsResourceWellFormed(extRef As ExternalResourceReference) As Boolean
+        Function AreSameResources(reference1 As IDictionary(Of String, String), reference2 As IDictionary(Of String, String)) As Boolean
+        Function GetInSessionPath(err As ExternalResourceReference, savedPath As String) As String
+        ''' <summary>Fills loadContent (a KeyBasedTreeEntriesLoadContent for keynote tables), calls its BuildEntries and sets its LoadStatus.</summary>
         Sub LoadResource(loadRequestId As Guid, resourceType As ExternalResourceType, resourceReference As ExternalResourceReference, loadContext As ExternalResourceLoadContext, loadContent As ExternalResourceLoadContent)
+        Function GetResourceVersionStatus(extRef As ExternalResourceReference) As ResourceVersionStatus
+        Function GetIconPath() As String
+        Function GetShortName() As String
+        Sub GetTypeSpecificServerOperations(extensions As ExternalResourceServerExtensions)
+        Function GetInformationLink() As String
     End Interface
 
 End Namespace
