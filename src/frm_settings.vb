@@ -30,12 +30,16 @@ Public Class frm_settings
     End Sub
 
     ''' <summary>
-    ''' Saves the settings and closes; an empty user name is refused and the dialog stays open.
+    ''' Saves the settings and closes; an empty user name or password is refused and the dialog stays open.
     ''' </summary>
     Private Sub btn_Save_Click(sender As Object, e As EventArgs) Handles btn_Save.Click
         Try
             If txt_UserName.Text.Trim = "" Then
                 lbl_Message.Text = "Enter the user name of your MasterKey account."
+                Exit Sub
+            End If
+            If txt_Password.Text = "" Then
+                lbl_Message.Text = "Enter the password of your MasterKey account."
                 Exit Sub
             End If
             My.Settings.sUserName = txt_UserName.Text.Trim

@@ -15,7 +15,9 @@ Public Class settings
 
             Dim myForm As New frm_settings
 
-            myForm.ShowDialog()
+            If myForm.run() Then
+                SharedCode.checkLic(1)
+            End If
             Return Autodesk.Revit.UI.Result.Succeeded
 
         Catch ex As Exception

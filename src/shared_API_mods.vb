@@ -40,11 +40,11 @@ Public Module shared_API_mods
     End Function
 
     ''' <summary>
-    ''' An element marked "Orphaned" or "Removed" (ExtEvent) gets back its own link data with that
-    ''' KeynoteType, so the updaters leave it as it is; any other number is looked up.
+    ''' An element marked "Orphaned", "Removed" or "Duplicate WS" (ExtEvent) gets back its own link
+    ''' data with that KeynoteType, so the updaters leave it as it is; any other number is looked up.
     ''' </summary>
     Private Function findKN(ByVal el As Element, ByVal keynoteNo As String) As cl_kn_NextGenDoc
-        If keynoteNo = "Orphaned" Or keynoteNo = "Removed" Then
+        If keynoteNo = "Orphaned" Or keynoteNo = "Removed" Or keynoteNo = "Duplicate WS" Then
             Dim kn As New cl_kn_NextGenDoc
             kn.KeynoteNo = keynoteNo
             kn.KeynoteType = keynoteNo

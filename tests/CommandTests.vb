@@ -25,6 +25,12 @@ Public Class CommandTests
         Return session
     End Function
 
+    Private Shared Sub SaveAccount(f As Form)
+        CType(f, frm_settings).txt_UserName.Text = "anna@example.com"
+        CType(f, frm_settings).txt_Password.Text = "secret"
+        CType(f, frm_settings).btn_Save.PerformClick()
+    End Sub
+
     Private Shared Function Run(command As IExternalCommand, session As RevitSession) As Result
         Return command.Execute(New ExternalCommandData(session.UIApp), "", New ElementSet())
     End Function
@@ -47,12 +53,7 @@ Public Class CommandTests
         ' What setupRibbon leaves when no account is saved.
         SharedVars.Registered = True
         Using svc = SpecServiceHost.Start()
-            AnswerModal(Sub() Run(New ExtCmd_Show(), session), "frm_settings",
-                        Sub(f)
-                            CType(f, frm_settings).txt_UserName.Text = "anna@example.com"
-                            CType(f, frm_settings).txt_Password.Text = "secret"
-                            CType(f, frm_settings).btn_Save.PerformClick()
-                        End Sub)
+            AnswerModal(Sub() Run(New ExtCmd_Show(), session), "frm_settings", AddressOf SaveAccount)
         End Using
         Assert.Equal("anna@example.com", MySettings.Default.sUserName)
         Assert.False(SharedVars.Registered)
@@ -74,15 +75,22 @@ Public Class CommandTests
     End Sub
 
     <Fact>
-    Public Sub Settings_command_opens_the_settings_dialog()
+    Public Sub Settings_command_saving_an_account_checks_the_licence_before_the_pane_shows()
         Dim session = StartWithPane()
-        Dim opened As Boolean = False
-        AnswerModal(Sub() Assert.Equal(Result.Succeeded, Run(New settings(), session)), "frm_settings",
-                    Sub(f)
-                        opened = True
-                        CType(f, frm_settings).btn_Cancel.PerformClick()
-                    End Sub)
-        Assert.True(opened)
+        Dim pane = session.UIApp.GetDockablePane(SharedVars.docPaneID)
+        pane.Show()
+        MySettings.Default.sUserName = ""
+        MySettings.Default.sPassword = ""
+        ' What setupRibbon leaves when no account is saved.
+        SharedVars.Registered = True
+        Dim shown As List(Of String)
+        Using svc = SpecServiceHost.Start()
+            AnswerModal(Sub() Assert.Equal(Result.Succeeded, Run(New settings(), session)), "frm_settings", AddressOf SaveAccount)
+            Assert.False(SharedVars.Registered)
+            shown = TaskDialogsShown(Sub() Run(New ExtCmd_Show(), session))
+        End Using
+        Assert.Contains("holds no MasterKey licence", Assert.Single(shown))
+        Assert.False(pane.IsShown())
     End Sub
 
 End Class

@@ -121,9 +121,9 @@ Public Class RevitSideTests
     End Sub
 
     <Fact>
-    Public Sub A_modified_element_gets_the_link_data_of_its_keynote_while_orphaned_and_removed_ones_keep_theirs()
+    Public Sub A_modified_element_gets_the_link_data_of_its_keynote_while_orphaned_removed_and_duplicate_ones_keep_theirs()
         Dim s = Start()
-        Dim walls = {Create(s.Doc, BuiltInCategory.OST_Walls, "W0"), Create(s.Doc, BuiltInCategory.OST_Walls, "W1"), Create(s.Doc, BuiltInCategory.OST_Walls, "W2")}
+        Dim walls = {Create(s.Doc, BuiltInCategory.OST_Walls, "W0"), Create(s.Doc, BuiltInCategory.OST_Walls, "W1"), Create(s.Doc, BuiltInCategory.OST_Walls, "W2"), Create(s.Doc, BuiltInCategory.OST_Walls, "W3")}
         InTransaction(s.Doc, Sub()
                                  walls(0).Parameter(BuiltInParameter.ALL_MODEL_KEYNOTE_PARAM).Set("04.10")
                                  ' As ExtEvent marks elements whose keynote left the specification.
@@ -131,12 +131,16 @@ Public Class RevitSideTests
                                  walls(1).Parameter(BuiltInParameter.ALL_MODEL_KEYNOTE_PARAM).Set("Orphaned")
                                  writeElementGUIDData("04", "g-0420", walls(2), "Removed", "Text 04.20")
                                  walls(2).Parameter(BuiltInParameter.ALL_MODEL_KEYNOTE_PARAM).Set("Removed")
+                                 ' As reconcileElements marks an element of a duplicate work section.
+                                 walls(3).Parameter(BuiltInParameter.ALL_MODEL_KEYNOTE_PARAM).Set("Duplicate WS")
+                                 writeElementGUIDData("Root", "g-04b", walls(3), "Duplicate WS", "Text 04")
                              End Sub)
 
         Dim found = getExistingMKRevitElements().ToDictionary(Function(m) m.ElementName, Function(m) m.KeynoteNo & " " & m.KeynoteClauseGUID)
         Assert.Equal("04.10 g-0410", found("W0"))
         Assert.Equal("Orphaned g-old", found("W1"))
         Assert.Equal("Removed g-0420", found("W2"))
+        Assert.Equal("Duplicate WS g-04b", found("W3"))
     End Sub
 
     <Fact>

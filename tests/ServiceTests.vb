@@ -206,13 +206,17 @@ Public Class ServiceTests
             Assert.Equal({"tom@example.com", "pa55", "45"}, {Settings.Default.sUserName, Settings.Default.sPassword, Settings.Default.iRefreshFocus4.ToString})
         End Using
 
-        Using f As New frm_settings()
-            f.Show()
-            f.Controls.Find("txt_UserName", True)(0).Text = "  "
-            DirectCast(f.Controls.Find("btn_Save", True)(0), Button).PerformClick()
-            Assert.True(f.Visible)
-            Assert.Equal("tom@example.com", Settings.Default.sUserName)
-        End Using
+        ' An empty user name or password is refused.
+        For Each account In {({"  ", "pa55"}), ({"sam@example.com", ""})}
+            Using f As New frm_settings()
+                f.Show()
+                f.Controls.Find("txt_UserName", True)(0).Text = account(0)
+                f.Controls.Find("txt_Password", True)(0).Text = account(1)
+                DirectCast(f.Controls.Find("btn_Save", True)(0), Button).PerformClick()
+                Assert.True(f.Visible)
+                Assert.Equal("tom@example.com", Settings.Default.sUserName)
+            End Using
+        Next
     End Sub
 
     <Fact>
