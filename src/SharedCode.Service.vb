@@ -79,7 +79,8 @@ Partial Public Module SharedCode
     End Function
 
     ''' <summary>
-    ''' Downloads the whole specification to full_&lt;specGUID&gt;.xml in the session's temp folder.
+    ''' Downloads the whole specification to full_&lt;specGUID&gt;.xml in the session's temp folder,
+    ''' and its DateUpdated to updatedCheck-&lt;specGUID&gt;.xml.
     ''' </summary>
     Public Function downloadNextGenProjectKN(ByVal specGUID As String) As Boolean
         Try
@@ -87,6 +88,8 @@ Partial Public Module SharedCode
             Dim spec As XElement = client.GetSpecDoc2(My.Settings.sUserName, My.Settings.sPassword, specGUID, SharedVars.UserStat_MasterKeyBrand, SharedVars.UserStat_MasterKeyVersion)
             client.Close()
             spec.Save(NextGenTempFolder() & "\full_" & specGUID & ".xml")
+            Dim updatedCheck As New XElement("updatedCheck", New XElement("DateUpdated", spec.Element("DateUpdated").Value))
+            updatedCheck.Save(NextGenTempFolder() & "\updatedCheck-" & specGUID & ".xml")
             Return True
         Catch ex As Exception
             Logger("Download of specification " & specGUID & " failed => " & ex.Message)

@@ -57,7 +57,7 @@ Public Module SharedVars
     ''' True while a raised external event has work pending; cleared on Revit's next idle.
     ''' </summary>
     Public SharedBol As Boolean = False
-    Public isRevitIdol As Boolean = False
+    Public isRevitIdol As Boolean = True
     Public ManRefresh As Boolean = False
     Public timer_attempts As Integer = 0
     Public suppressKill As Boolean = False

@@ -384,8 +384,8 @@ Partial Public Class frm_mewMainUI
                             LabelX1.Text = pGName
                             Dim xmlPathstr As String = My.Computer.FileSystem.SpecialDirectories.Temp & "\masterKey\" & SharedVars.RevitInstanceGUID.Replace(" ", "*")
 
-                            ' The cache counts as present when full_<GUID>.xml exists, but the
-                            ' date is read from updatedCheck-<GUID>.xml, so both files must exist.
+                            ' The cache counts as present when full_<GUID>.xml exists; the date is
+                            ' read from updatedCheck-<GUID>.xml, which is downloaded with it.
                             ' Server and local dates both start from the same cached value.
                             If File.Exists(xmlPathstr & "\full_" & PgUIDVal & ".xml") Then
 
@@ -424,7 +424,7 @@ Partial Public Class frm_mewMainUI
 
                             reloadrevitKNTable()
                             SuperTabControl1.SelectedTab = SuperTabItem2
-                            tab2Click(False, False)
+                            tab2Click(False, True)
                         Else
                             ' The document has no project GUID, so the linked-project state is
                             ' cleared and the first tab is shown.

@@ -296,6 +296,7 @@ Partial Public Class frm_mewMainUI
         End If
         If e.Result IsNot Nothing Then
             Dim s() As String = Split(CStr(e.Result), "|")
+            MsgBox(s(0), MsgBoxStyle.OkOnly, s(1))
         End If
         ProgressBarX1.ProgressType = DevComponents.DotNetBar.eProgressItemType.Standard
         ProgressBarX1.Value = 100
@@ -431,13 +432,13 @@ Partial Public Class frm_mewMainUI
                     cel.Editable = True
                     celT.Editable = True
                     Dim kn2 As cl_kn_NextGenDoc = editNode.Tag
-                    Dim kn3 As New cl_kn_NextGenDoc
+                    Dim kn3 As cl_kn_NextGenDoc = kn2
                     kn3.KeynoteNo = keyNote
                     kn3.KeynoteText = keyNoteText
                     kn3.KeynoteParant = parentKN.Name
                     kn3.KeynoteType = "UserCustom"
-                    ' A new object replaces the tag, but the GUID carries over so it still names
-                    ' the same keynote.
+                    ' The tag's own keynote is edited, as the menu's Edit does, so the cached
+                    ' entry takes the new number and text.
                     kn3.KeynoteGUID = kn2.KeynoteGUID
                     editNode.Tag = kn3
                     editedSpecKN = editNode

@@ -49,7 +49,7 @@ Public Class MainWindowTests
     ''' Runs an action that starts BackgroundWorker1 (its DoWork crosses the WPF line): the worker's
     ''' end is never delivered, so only what the action itself did is seen.
     ''' </summary>
-    Private Shared Sub WithoutWorkerEnd(action As Action)
+    Friend Shared Sub WithoutWorkerEnd(action As Action)
         Dim previous = SynchronizationContext.Current
         SynchronizationContext.SetSynchronizationContext(New HeldContext)
         Try
@@ -225,6 +225,18 @@ Public Class MainWindowTests
         Assert.True(ui.BackgroundWorker1.IsBusy)
     End Sub
 
+    <Fact>
+    Public Sub WorkerEndShowsItsMessageUnderItsTitle()
+        Dim ui = NewMainUI()
+        Dim shown As String = Nothing
+        AnswerModal(Sub() CallPrivate(ui, "BackgroundWorker1_RunWorkerCompleted", ui.BackgroundWorker1, New RunWorkerCompletedEventArgs("The server is down.|MasterKey Error", Nothing, False)),
+                    "MessageBoxForm", Sub(f)
+                                          shown = f.Text & ": " & CStr(f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f))
+                                          f.Close()
+                                      End Sub)
+        Assert.Equal("MasterKey Error: The server is down.", shown)
+    End Sub
+
     ''' <summary>
     ''' The nodes' texts, each followed by its children in brackets.
     ''' </summary>
@@ -315,6 +327,22 @@ Public Class MainWindowTests
         Assert.Equal({"<font color='blue'>P01</font>", "<font color='blue'><u><i>Add Keynote</i></u></font>"}, Numbers(tree.Nodes(3).Nodes))
         tree.ClickExpandButton(tree.Nodes(2))
         Assert.Equal({"<font color='blue'>Duplicate – Either remove or renumber section in NG2</font>"}, Numbers(tree.Nodes(2).Nodes))
+    End Sub
+
+    <Fact>
+    Public Sub SwitchingToAProjectOfAnotherSpecificationShowsItsKeynotes()
+        Dim ui = KeynotesWindow()
+        Dim tower = SharedVars.formdoc
+        Dim school = tower.Application.OpenDocument("C:\Projects\School.rvt")
+        SharedVars.formapp.ActivateView(school)
+        shared_API_mods.setSpecGUIDtoProject("9d4b7e20-5c3a-4f18-b6e2-2a3b4c5d6e02", "Riverside School - Landscape")
+        SharedVars.formapp.ActivateView(tower)
+        AddHandler SharedVars.sharedUIApp.ViewActivated, AddressOf ui.Application_ViewActivated
+        Using service = SpecServiceHost.Start()
+            WithoutWorkerEnd(Sub() SharedVars.formapp.ActivateView(school))
+        End Using
+        ui.Timer_RefreshCheck.Stop()
+        Assert.Equal({"3521", "Project Keynotes"}, Numbers(ui.AdvTree_KNTree.Nodes))
     End Sub
 
     <Fact>

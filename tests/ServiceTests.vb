@@ -121,6 +121,28 @@ Public Class ServiceTests
     End Sub
 
     ''' <summary>
+    ''' The main window's ViewActivated back to a document just linked: linking downloads the
+    ''' specification (downloadNextGenProjectKN) and no poll has run yet.
+    ''' </summary>
+    <Fact>
+    Public Sub SwitchingBackToAJustLinkedDocumentShowsItsKeynotes()
+        Dim session As New RevitSession()
+        SignIn("anna@example.com", "secret")
+        Using svc = SpecServiceHost.Start()
+            shared_API_mods.setSpecGUIDtoProject(SpecA, "Harbour Tower - Architectural")
+            Assert.True(SharedCode.downloadNextGenProjectKN(SpecA))
+        End Using
+        session.UIApp.ActivateView(session.App.OpenDocument("C:\Projects\School.rvt"))
+        Using form As New frm_mewMainUI()
+            AddHandler session.UICApp.ViewActivated, AddressOf form.Application_ViewActivated
+            MainWindowTests.WithoutWorkerEnd(Sub() session.UIApp.ActivateView(session.Doc))
+            form.Timer_RefreshCheck.Stop()
+            Assert.Same(form.SuperTabItem2, form.SuperTabControl1.SelectedTab)
+            Assert.Equal({"4211", "4321", "<font color='silver'>4211</font>", "Project Keynotes"}, form.AdvTree_KNTree.Nodes.Select(Function(n) n.Cells(1).Text))
+        End Using
+    End Sub
+
+    ''' <summary>
     ''' The main window's upload (BackgroundWorker1, BGWType 3): createCBICustomXMLData writes the
     ''' edited keynote, uploadloadCBIKNInfo sends it; the answer is read at the paths the window
     ''' reads it.
