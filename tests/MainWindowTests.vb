@@ -338,9 +338,11 @@ Public Class MainWindowTests
         shared_API_mods.setSpecGUIDtoProject("9d4b7e20-5c3a-4f18-b6e2-2a3b4c5d6e02", "Riverside School - Landscape")
         SharedVars.formapp.ActivateView(tower)
         AddHandler SharedVars.sharedUIApp.ViewActivated, AddressOf ui.Application_ViewActivated
+        ' Linked earlier in this session (a service call under the held context would wait out its timeout).
         Using service = SpecServiceHost.Start()
-            WithoutWorkerEnd(Sub() SharedVars.formapp.ActivateView(school))
+            Assert.True(SharedCode.downloadNextGenProjectKN("9d4b7e20-5c3a-4f18-b6e2-2a3b4c5d6e02"))
         End Using
+        WithoutWorkerEnd(Sub() SharedVars.formapp.ActivateView(school))
         ui.Timer_RefreshCheck.Stop()
         Assert.Equal({"3521", "Project Keynotes"}, Numbers(ui.AdvTree_KNTree.Nodes))
     End Sub
