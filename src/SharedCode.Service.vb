@@ -88,8 +88,7 @@ Partial Public Module SharedCode
             Dim spec As XElement = client.GetSpecDoc2(My.Settings.sUserName, My.Settings.sPassword, specGUID, SharedVars.UserStat_MasterKeyBrand, SharedVars.UserStat_MasterKeyVersion)
             client.Close()
             spec.Save(NextGenTempFolder() & "\full_" & specGUID & ".xml")
-            Dim updatedCheck As New XElement("updatedCheck", New XElement("DateUpdated", spec.Element("DateUpdated").Value))
-            updatedCheck.Save(NextGenTempFolder() & "\updatedCheck-" & specGUID & ".xml")
+            saveUpdatedCheck(specGUID, spec)
             Return True
         Catch ex As Exception
             Logger("Download of specification " & specGUID & " failed => " & ex.Message)
@@ -111,8 +110,7 @@ Partial Public Module SharedCode
                 keepChecking = False
                 Return False
             End If
-            Dim updatedCheck As New XElement("updatedCheck", New XElement("DateUpdated", spec.Element("DateUpdated").Value))
-            updatedCheck.Save(NextGenTempFolder() & "\updatedCheck-" & specGUID & ".xml")
+            saveUpdatedCheck(specGUID, spec)
             Return True
         Catch ex As FaultException
             Logger("NextGen refused the update check => " & ex.Message)
@@ -123,6 +121,14 @@ Partial Public Module SharedCode
             Return False
         End Try
     End Function
+
+    ''' <summary>
+    ''' Writes the specification's DateUpdated to updatedCheck-&lt;specGUID&gt;.xml.
+    ''' </summary>
+    Private Sub saveUpdatedCheck(ByVal specGUID As String, ByVal spec As XElement)
+        Dim updatedCheck As New XElement("updatedCheck", New XElement("DateUpdated", spec.Element("DateUpdated").Value))
+        updatedCheck.Save(NextGenTempFolder() & "\updatedCheck-" & specGUID & ".xml")
+    End Sub
 
     ''' <summary>
     ''' Reads full_&lt;specGUID&gt;.xml into the keynote list the main window's tree is built from:

@@ -432,15 +432,13 @@ Partial Public Class frm_mewMainUI
                     cel.Editable = True
                     celT.Editable = True
                     Dim kn2 As cl_kn_NextGenDoc = editNode.Tag
+                    ' The tag's own keynote is edited, as the menu's Edit does, so the cached
+                    ' entry takes the new number and text.
                     Dim kn3 As cl_kn_NextGenDoc = kn2
                     kn3.KeynoteNo = keyNote
                     kn3.KeynoteText = keyNoteText
                     kn3.KeynoteParant = parentKN.Name
                     kn3.KeynoteType = "UserCustom"
-                    ' The tag's own keynote is edited, as the menu's Edit does, so the cached
-                    ' entry takes the new number and text.
-                    kn3.KeynoteGUID = kn2.KeynoteGUID
-                    editNode.Tag = kn3
                     editedSpecKN = editNode
                     editedCell = celT
                     editedCellGUID = kn3.KeynoteGUID

@@ -53,15 +53,15 @@ Namespace Autodesk.Revit.DB
                 results.Add(ex.Message)
                 Return
             End Try
-            If content.LoadStatus <> ExternalResourceLoadStatus.Success OrElse content.Built Is Nothing Then
+            If content.LoadStatus <> ExternalResourceLoadStatus.Success OrElse Not content.Built Then
                 results.Add("The server did not build the entries and report success.")
                 Return
             End If
             Dim keys As New HashSet(Of String)
-            For Each e In content.Built
+            For Each e In content.Entries
                 If Not keys.Add(e.Key) Then results.Add("Duplicate key: " & e.Key)
             Next
-            For Each e In content.Built
+            For Each e In content.Entries
                 If e.ParentKey <> "" AndAlso Not keys.Contains(e.ParentKey) Then results.Add("Parent key not found: " & e.ParentKey & " (key " & e.Key & ")")
             Next
             If results.GetFailureMessages().Count > 0 Then Return
@@ -71,7 +71,7 @@ Namespace Autodesk.Revit.DB
                                      entries = oldEntries
                                      resource = oldResource
                                  End Sub)
-            entries = content.Built
+            entries = content.Entries.ToList()
             resource = reference
         End Sub
     End Class
@@ -131,7 +131,7 @@ Namespace Autodesk.Revit.DB
     Public Class KeyBasedTreeEntriesLoadContent
         Inherits ExternalResourceLoadContent
         Friend ReadOnly Entries As New List(Of KeynoteEntry)
-        Friend Built As List(Of KeynoteEntry)
+        Friend Built As Boolean
 
         ''' <summary>Adds an entry to the table being loaded.</summary>
         Public Function AddEntry(entry As KeynoteEntry) As Boolean
@@ -139,9 +139,9 @@ Namespace Autodesk.Revit.DB
             Return True
         End Function
 
-        ''' <summary>Makes the added entries the table's entries (after the last AddEntry).</summary>
+        ''' <summary>Marks the added entries as complete (after the last AddEntry).</summary>
         Public Sub BuildEntries()
-            Built = Entries.ToList()
+            Built = True
         End Sub
     End Class
 
