@@ -123,7 +123,7 @@ Partial Public Class frm_mewMainUI
 
             ''need to check if a user has worksharing ownership 'KeynoteTable' then inform user who owns it
 
-            Dim ktbl As KeynoteTable = KeynoteTable.GetKeynoteTable(cDoc)
+            Dim ktbl As KeynoteTable = KeynoteTable.GetKeynoteTable(get_cDoc())
             Dim userName As String = ""
             ' Fills userName with the user who holds the keynote table element, for the message
             ' below.

@@ -30,13 +30,6 @@ Partial Public Module SharedCode
     End Function
 
     ''' <summary>
-    ''' The document of the active view.
-    ''' </summary>
-    Public Function cDoc() As Document
-        Return get_cDoc()
-    End Function
-
-    ''' <summary>
     ''' The schema of the link data on ProjectInformation: the linked specification's GUID
     ''' (WS_GUID) and its "Project - Spec" name (WS_DocName). Found in the session, or created.
     ''' </summary>

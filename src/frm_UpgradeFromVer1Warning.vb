@@ -54,7 +54,7 @@ Public Class frm_UpgradeFromVer1Warning
         ' False overwrites any existing file.
         Dim outFile As StreamWriter = New StreamWriter(ExportFile, False)
 
-        Dim knTable As KeynoteTable = KeynoteTable.GetKeynoteTable(SharedCode.cDoc)
+        Dim knTable As KeynoteTable = KeynoteTable.GetKeynoteTable(SharedCode.get_cDoc())
         Dim knEntries As KeynoteEntries = knTable.GetKeyBasedTreeEntries()
 
 
