@@ -149,7 +149,7 @@ Class frm_Main
                             Dim cText As String = Nothing
                             If strlnParts.Count > 1 Then
                                 cNumber = strlnParts(1)
-                                cText = strlnParts(2)
+                                If strlnParts.Count > 2 Then cText = strlnParts(2)
 
                             End If
 
@@ -313,7 +313,7 @@ Class frm_Main
                             Dim cText As String = Nothing
                             If strlnParts.Count > 1 Then
                                 cNumber = strlnParts(1)
-                                cText = strlnParts(2)
+                                If strlnParts.Count > 2 Then cText = strlnParts(2)
                             End If
 
                             If cNumber = "" Then
@@ -591,7 +591,7 @@ skip:
                         Dim cText As String = Nothing
                         If lnParts.Count > 1 Then
                             cNumber = lnParts(1)
-                            cText = lnParts(2)
+                            If lnParts.Count > 2 Then cText = lnParts(2)
                         End If
 
 
@@ -662,7 +662,7 @@ skip:
                 Dim cText As String = Nothing
                 If lineParts.Count > 1 Then
                     clauseNumber = lineParts(1)
-                    cText = lineParts(2)
+                    If lineParts.Count > 2 Then cText = lineParts(2)
                 End If
                 If cText = pNode.Tag(0) Then
 
@@ -967,7 +967,7 @@ skipClause:
                         Dim cText As String = Nothing
                         If lnParts.Count > 1 Then
                             cNumber = SharedCode.txtFormater(lnParts(1))
-                            cText = lnParts(2)
+                            If lnParts.Count > 2 Then cText = lnParts(2)
                         End If
 
 
