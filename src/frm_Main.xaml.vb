@@ -1288,7 +1288,7 @@ skipClause:
                     Dim cText As String = Nothing
                     If strlnParts.Count > 1 Then
                         cNumber = SharedCode.txtFormater(strlnParts(1))
-                        cText = strlnParts(2)
+                        If strlnParts.Count > 2 Then cText = strlnParts(2)
 
                     End If
                     If cNumber = "" Then
@@ -1312,7 +1312,7 @@ skipClause:
                     End If
 
 
-                    listStream.WriteLine(strlnParts(0) & vbTab & SharedCode.txtFormater(strlnParts(1)) & vbTab & strlnParts(2))
+                    listStream.WriteLine(If(strlnParts.Count > 2, cName & vbTab & cNumber & vbTab & cText, strln))
                     listStream.Close()
                 Next
             End If
