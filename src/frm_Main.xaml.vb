@@ -1358,11 +1358,12 @@ skipClause:
 
     End Sub
     ''' <summary>
-    ''' Collects the lines after the last user header. Each header clears what was gathered, and the
-    ''' header itself is skipped because the add test runs first. Without any header nothing is
-    ''' cleared.
+    ''' Collects the lines after the last user header. The list is emptied first and again at each
+    ''' header, and the header itself is skipped because the add test runs first. Without any
+    ''' header the list stays empty.
     ''' </summary>
     Private Sub getExistingCustKN()
+        customClausesToBeKept.Clear()
         If SharedVars.docKNPathLoc <> "" Then
             Dim usrKn As Boolean = False
             Dim sr As New IO.StreamReader(SharedVars.docKNPathLoc)
