@@ -444,6 +444,7 @@ skip:
                 ' Removed from the tree only after the file has been rewritten.
                 tmpParent.Items.Remove(selNode)
                 SharedCode.showKNOutOfDateDialog()
+                allKNLines = getallKNLines()
             End If
         Catch ex As Exception
                     shared_Error.errorReport(ex)
@@ -521,6 +522,7 @@ skip:
                     sw.WriteLine(clausetName + vbTab + clauseNumber + vbTab + parentpNode.Tag(0))
                     sw.Close()
                     SharedCode.showKNOutOfDateDialog()
+                    allKNLines = getallKNLines()
 
 
             End If
