@@ -1169,7 +1169,7 @@ skipClause:
                                         'update CL_No
 
                                         clausestoBeUpdated.Add(CL_GUID)
-                                        clausestoBeUpdated.Add(paramList1(1) & "_4." & clauseList(1))
+                                        clausestoBeUpdated.Add(paramList1(1) & paramList1(2) & "_4." & clauseList(1))
                                         clausestoBeUpdated.Add("")
                                         clausestoBeUpdated.Add("Clause")
                                         clausestoBeUpdated.Add("Update")
