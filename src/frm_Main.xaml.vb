@@ -84,9 +84,10 @@ Class frm_Main
     Private Shared Sub OnTimedEvent(source As Object, e As ElapsedEventArgs)
 
         If SharedVars.DocStateIni = True Then
-            ' The handler is detached before aTimer is reassigned, because afterwards the name
-            ' points at the new timer.
+            ' The handler is detached and the 2 s timer disposed before aTimer is reassigned,
+            ' because afterwards the name points at the new timer.
             RemoveHandler aTimer.Elapsed, AddressOf OnTimedEvent
+            aTimer.Dispose()
             aTimer = New Timer(10000)
 
             aTimer.Enabled = True
