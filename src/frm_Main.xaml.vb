@@ -20,6 +20,7 @@ Imports Autodesk.Internal.InfoCenter
 Class frm_Main
     Implements IDockablePaneProvider
     Dim reloadKNFile As Boolean = False
+    Dim pageHandlersAdded As Boolean = False
     ''' <summary>
     ''' Flat list read in groups of five: GUID, number or key, text, kind ("WorkSection" or
     ''' "Clause"), action ("Remove" or "Update"). A dropped section adds guid, "", "",
@@ -1229,8 +1230,12 @@ skipClause:
     Private Sub Page_Loaded_1(sender As Object, e As RoutedEventArgs)
 
 
-        AddHandler SharedVars.formapp.ViewActivated, AddressOf Application_ViewActivated
-        AddHandler AppDomain.CurrentDomain.UnhandledException, AddressOf CurrentDomainOnUnhandledException
+        ' Loaded fires each time the pane is shown again, so the handlers are added only once.
+        If pageHandlersAdded = False Then
+            AddHandler SharedVars.formapp.ViewActivated, AddressOf Application_ViewActivated
+            AddHandler AppDomain.CurrentDomain.UnhandledException, AddressOf CurrentDomainOnUnhandledException
+            pageHandlersAdded = True
+        End If
 
         ' getallKNLines throws when no keynote path is set yet. The empty catch lets the pane
         ' load, and TView_MouseEnter retries later.
