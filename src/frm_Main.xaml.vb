@@ -1580,6 +1580,7 @@ skipClause:
 
             Dim tvi As TreeViewItem = TryCast(GetDependencyObjectFromVisualTree(source,
                                                               GetType(TreeViewItem)), TreeViewItem)
+            If tvi Is Nothing Then Exit Sub
 
             tvi.IsSelected = True
             Dim rootNode As TreeViewItem = FindRootNode(tvi)
