@@ -236,7 +236,7 @@ Class frm_Main
                 If System.IO.File.Exists(SharedVars.docKNPathLoc) Then
 
                     Dim usrKn As Boolean = False
-                    Dim sr As New IO.StreamReader(SharedVars.docKNPathLoc)
+                    Using sr As New IO.StreamReader(SharedVars.docKNPathLoc)
                     Dim strln As String
 
                     strln = sr.ReadLine
@@ -348,7 +348,7 @@ Class frm_Main
                         strln = sr.ReadLine
 
                     Loop
-                    sr.Close()
+                    End Using
                 End If
             End If
 
