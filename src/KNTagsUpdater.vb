@@ -47,8 +47,10 @@ Public Class KNTagsUpdater
                                     If curText <> kinfo.KeynoteNo Then
                                         ' Answering No ends the whole Execute. The remaining
                                         ' parameters and added ids are left unchanged, and the
-                                        ' flag is set here because the final line is not reached.
+                                        ' dropped node is cleared and the flag is set here
+                                        ' because the lines below are not reached.
                                         If Not displayWarning(curText, kinfo.KeynoteNo) Then
+                                            SharedVars.SharedDroppedNode = Nothing
                                             SharedVars.ProcessedUpdaterOnce = True
                                             Exit Sub
                                         End If
@@ -69,6 +71,7 @@ Public Class KNTagsUpdater
                                 If curText <> "" Then
                                     If curText <> kinfo.KeynoteNo Then
                                         If Not displayWarning(curText, kinfo.KeynoteNo) Then
+                                            SharedVars.SharedDroppedNode = Nothing
                                             SharedVars.ProcessedUpdaterOnce = True
                                             Exit Sub
                                         End If
@@ -88,6 +91,7 @@ Public Class KNTagsUpdater
                                 If curText <> "" Then
                                     If curText <> kinfo.KeynoteNo Then
                                         If Not displayWarning(curText, kinfo.KeynoteNo) Then
+                                            SharedVars.SharedDroppedNode = Nothing
                                             SharedVars.ProcessedUpdaterOnce = True
                                             Exit Sub
                                         End If

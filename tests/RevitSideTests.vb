@@ -217,6 +217,8 @@ Public Class RevitSideTests
 
         Assert.Equal(text, tag.Parameter(BuiltInParameter.KEYNOTE_TEXT).AsString())
         Assert.Equal(param, tag.Parameter(BuiltInParameter.KEYNOTE_PARAM).AsString())
+        ' Either answer ends the drop: a tag added later keeps its own (empty) keynote.
+        Assert.Equal("", Create(s.Doc, BuiltInCategory.OST_KeynoteTags).Parameter(BuiltInParameter.KEYNOTE_TEXT).AsString())
     End Sub
 
     <Fact>
