@@ -307,7 +307,7 @@ Public Class ExtApp
         Try
             SharedVars.formdoc = args.CurrentActiveView.Document
 
-            If args.CurrentActiveView.Document.PathName <> args.PreviousActiveView.Document.PathName Then
+            If args.PreviousActiveView Is Nothing OrElse args.CurrentActiveView.Document.PathName <> args.PreviousActiveView.Document.PathName Then
                 SharedVars.SharedTimer.Start()
                 SharedVars.sharedRefresh = True
             End If
