@@ -218,6 +218,7 @@ Public Class ExtEvent
                                     el.Parameter(Autodesk.Revit.DB.BuiltInParameter.ALL_MODEL_KEYNOTE).Set("Removed")
                                     t.Commit()
                                 Else
+                                    t.RollBack()
                                     revitelexists = True
                                 End If
 
@@ -233,6 +234,7 @@ Public Class ExtEvent
                                     el.Parameter(Autodesk.Revit.DB.BuiltInParameter.ALL_MODEL_KEYNOTE_PARAM).Set("Removed")
                                     t.Commit()
                                 Else
+                                    t.RollBack()
                                     revitelexists = True
                                 End If
                             Catch ex As Exception
@@ -246,6 +248,7 @@ Public Class ExtEvent
                                     el.Parameter(Autodesk.Revit.DB.BuiltInParameter.ALL_MODEL_KEYNOTE_TEXT).Set("Removed")
                                     t.Commit()
                                 Else
+                                    t.RollBack()
                                     revitelexists = True
                                 End If
                             Catch ex As Exception
