@@ -548,10 +548,11 @@ Public Class ExtEvent
             ManRefresh = True
             Dim doc As Autodesk.Revit.DB.Document = SharedCode.get_cDoc()
             Dim keyynoteTable As Autodesk.Revit.DB.KeynoteTable = Autodesk.Revit.DB.KeynoteTable.GetKeynoteTable(doc)
-            Dim resourceLoadTransaction As Autodesk.Revit.DB.Transaction = New Autodesk.Revit.DB.Transaction(doc, "Reload")
-            resourceLoadTransaction.Start()
-            keyynoteTable.Reload(loadResults)
-            resourceLoadTransaction.Commit()
+            Using resourceLoadTransaction As Autodesk.Revit.DB.Transaction = New Autodesk.Revit.DB.Transaction(doc, "Reload")
+                resourceLoadTransaction.Start()
+                keyynoteTable.Reload(loadResults)
+                resourceLoadTransaction.Commit()
+            End Using
             msgfailures = loadResults.GetFailureMessages
             ManRefresh = False
             Logger("Sucessfully Reloaded Resource.")
