@@ -557,6 +557,7 @@ Public Class ExtEvent
             ManRefresh = False
             Logger("Sucessfully Reloaded Resource.")
         Catch ex As Exception
+            ManRefresh = False
             Logger(ex.Message.ToString() + vbCrLf + ex.StackTrace.ToString)
         End Try
 
