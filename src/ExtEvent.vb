@@ -673,7 +673,7 @@ Public Class ExtEvent
     End Sub
 
     Public Function GetName() As String Implements Autodesk.Revit.UI.IExternalEventHandler.GetName
-        Return GetName
+        Return "ExtEvent"
     End Function
 
     Private Sub ProcessCollectors(ByVal collector As Autodesk.Revit.DB.FilteredElementCollector, ByVal guidLst As List(Of String), ByVal test As Boolean)

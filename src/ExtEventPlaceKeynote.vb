@@ -189,7 +189,7 @@ Public Class ExtEventPlaceKeynote
     End Sub
 
     Public Function GetName() As String Implements IExternalEventHandler.GetName
-        GetName = GetName
+        GetName = "ExtEventPlaceKeynote"
     End Function
 
 #End Region
