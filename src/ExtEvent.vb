@@ -101,6 +101,7 @@ Public Class ExtEvent
             ' switched.
             If timer2 Is Nothing Then timer2 = New Windows.Forms.Timer()
             timer2.Interval = timer_interval
+            RemoveHandler timer2.Tick, AddressOf Timer2_Tick
             AddHandler timer2.Tick, AddressOf Timer2_Tick
             timer2.Start()
             changeResource2(app.ActiveUIDocument.Document)
@@ -122,6 +123,7 @@ Public Class ExtEvent
             ' once reload and reconcile return.
             If timer2 Is Nothing Then timer2 = New Windows.Forms.Timer()
             timer2.Interval = timer_interval
+            RemoveHandler timer2.Tick, AddressOf Timer2_Tick
             AddHandler timer2.Tick, AddressOf Timer2_Tick
 
             timer2.Start()

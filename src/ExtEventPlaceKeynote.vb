@@ -172,6 +172,7 @@ Public Class ExtEventPlaceKeynote
 
         timer2.Interval = timer_interval
 
+        RemoveHandler timer2.Tick, AddressOf Timer2_Tick
         AddHandler timer2.Tick, AddressOf Timer2_Tick
         timer2.Start()
 
