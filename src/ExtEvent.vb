@@ -111,7 +111,7 @@ Public Class ExtEvent
             Try
                 setSpecGUIDtoProject(PIArg1, PIArg2)
             Catch ex As Exception
-
+                errorReport(ex)
             End Try
 
         ElseIf bttonClick = "reloadResource" Then
