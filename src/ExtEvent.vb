@@ -134,6 +134,7 @@ Public Class ExtEvent
                 reconcileElements(app.ActiveUIDocument.Document)
                 SharedBol = False
             Catch ex As Exception
+                errorReport(ex)
             End Try
             If Not timer2 Is Nothing Then
                 timer2.Stop()
@@ -147,6 +148,8 @@ Public Class ExtEvent
                 reconcileElements(app.ActiveUIDocument.Document)
                 SharedBol = False
             Catch ex As Exception
+                errorReport(ex)
+                SharedBol = False
             End Try
 
         Else
