@@ -67,12 +67,13 @@ Public Class IDropEvent
 
                 ' The family goes into SharedVars.formdoc, not into the document passed to
                 ' Execute.
-                Dim m_transaction = New Transaction(SharedVars.formdoc, "Load Tag")
+                Using m_transaction = New Transaction(SharedVars.formdoc, "Load Tag")
 
-                m_transaction.Start()
+                    m_transaction.Start()
 
-                SharedVars.formdoc.LoadFamily(directory + "\Dortedex_KN_Tag.RFA")
-                m_transaction.Commit()
+                    SharedVars.formdoc.LoadFamily(directory + "\Dortedex_KN_Tag.RFA")
+                    m_transaction.Commit()
+                End Using
 
                 MsgBox("Family Loaded into Project")
 
