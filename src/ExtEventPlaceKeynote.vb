@@ -109,7 +109,9 @@ Public Class ExtEventPlaceKeynote
             transaction.Commit()
 
 
+        Catch ex As Autodesk.Revit.Exceptions.OperationCanceledException
         Catch ex As Exception
+            shared_Error.errorReport(ex)
         End Try
 
     End Sub
