@@ -245,8 +245,9 @@ Public Class IDropEvent
 
             t.Commit()
 
+        Catch ex As Autodesk.Revit.Exceptions.OperationCanceledException
         Catch ex As Exception
-
+            shared_Error.errorReport(ex)
         End Try
 
 
