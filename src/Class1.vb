@@ -31,7 +31,7 @@ Public Class ExtApp
             System.IO.Directory.CreateDirectory(System.Environment.GetFolderPath(System.Environment.SpecialFolder.ApplicationData) + "\MasterKey\Journals")
         End If
 
-        Dim deleteBefore As Integer = Date.Today.DayOfYear - 7
+        Dim deleteBefore As Date = Date.Today.AddDays(-7)
 
         Dim oldJournalDirectory = New System.IO.DirectoryInfo(System.Environment.GetFolderPath(System.Environment.SpecialFolder.ApplicationData) + "\MasterKey\Journals")
 
@@ -43,7 +43,7 @@ Public Class ExtApp
             fname = fname.Replace("Journal_", "")
             Dim dayNumber As Integer
             dayNumber = Convert.ToInt32(fname)
-            If dayNumber < deleteBefore Then
+            If f.LastWriteTime < deleteBefore Then
                 itemsToDelete.Add(f.FullName)
             End If
         Next
