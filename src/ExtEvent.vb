@@ -101,6 +101,7 @@ Public Class ExtEvent
             ' switched.
             If timer2 Is Nothing Then timer2 = New Windows.Forms.Timer()
             timer2.Interval = timer_interval
+            RemoveHandler timer2.Tick, AddressOf Timer2_Tick
             AddHandler timer2.Tick, AddressOf Timer2_Tick
             timer2.Start()
             changeResource2(app.ActiveUIDocument.Document)
@@ -110,7 +111,7 @@ Public Class ExtEvent
             Try
                 setSpecGUIDtoProject(PIArg1, PIArg2)
             Catch ex As Exception
-
+                errorReport(ex)
             End Try
 
         ElseIf bttonClick = "reloadResource" Then
@@ -122,6 +123,7 @@ Public Class ExtEvent
             ' once reload and reconcile return.
             If timer2 Is Nothing Then timer2 = New Windows.Forms.Timer()
             timer2.Interval = timer_interval
+            RemoveHandler timer2.Tick, AddressOf Timer2_Tick
             AddHandler timer2.Tick, AddressOf Timer2_Tick
 
             timer2.Start()
@@ -132,6 +134,7 @@ Public Class ExtEvent
                 reconcileElements(app.ActiveUIDocument.Document)
                 SharedBol = False
             Catch ex As Exception
+                errorReport(ex)
             End Try
             If Not timer2 Is Nothing Then
                 timer2.Stop()
@@ -145,6 +148,8 @@ Public Class ExtEvent
                 reconcileElements(app.ActiveUIDocument.Document)
                 SharedBol = False
             Catch ex As Exception
+                errorReport(ex)
+                SharedBol = False
             End Try
 
         Else
@@ -218,6 +223,7 @@ Public Class ExtEvent
                                     el.Parameter(Autodesk.Revit.DB.BuiltInParameter.ALL_MODEL_KEYNOTE).Set("Removed")
                                     t.Commit()
                                 Else
+                                    t.RollBack()
                                     revitelexists = True
                                 End If
 
@@ -233,6 +239,7 @@ Public Class ExtEvent
                                     el.Parameter(Autodesk.Revit.DB.BuiltInParameter.ALL_MODEL_KEYNOTE_PARAM).Set("Removed")
                                     t.Commit()
                                 Else
+                                    t.RollBack()
                                     revitelexists = True
                                 End If
                             Catch ex As Exception
@@ -246,6 +253,7 @@ Public Class ExtEvent
                                     el.Parameter(Autodesk.Revit.DB.BuiltInParameter.ALL_MODEL_KEYNOTE_TEXT).Set("Removed")
                                     t.Commit()
                                 Else
+                                    t.RollBack()
                                     revitelexists = True
                                 End If
                             Catch ex As Exception
@@ -545,14 +553,16 @@ Public Class ExtEvent
             ManRefresh = True
             Dim doc As Autodesk.Revit.DB.Document = SharedCode.get_cDoc()
             Dim keyynoteTable As Autodesk.Revit.DB.KeynoteTable = Autodesk.Revit.DB.KeynoteTable.GetKeynoteTable(doc)
-            Dim resourceLoadTransaction As Autodesk.Revit.DB.Transaction = New Autodesk.Revit.DB.Transaction(doc, "Reload")
-            resourceLoadTransaction.Start()
-            keyynoteTable.Reload(loadResults)
-            resourceLoadTransaction.Commit()
+            Using resourceLoadTransaction As Autodesk.Revit.DB.Transaction = New Autodesk.Revit.DB.Transaction(doc, "Reload")
+                resourceLoadTransaction.Start()
+                keyynoteTable.Reload(loadResults)
+                resourceLoadTransaction.Commit()
+            End Using
             msgfailures = loadResults.GetFailureMessages
             ManRefresh = False
             Logger("Sucessfully Reloaded Resource.")
         Catch ex As Exception
+            ManRefresh = False
             Logger(ex.Message.ToString() + vbCrLf + ex.StackTrace.ToString)
         End Try
 
@@ -668,7 +678,7 @@ Public Class ExtEvent
     End Sub
 
     Public Function GetName() As String Implements Autodesk.Revit.UI.IExternalEventHandler.GetName
-        Return GetName
+        Return "ExtEvent"
     End Function
 
     Private Sub ProcessCollectors(ByVal collector As Autodesk.Revit.DB.FilteredElementCollector, ByVal guidLst As List(Of String), ByVal test As Boolean)

@@ -109,7 +109,9 @@ Public Class ExtEventPlaceKeynote
             transaction.Commit()
 
 
+        Catch ex As Autodesk.Revit.Exceptions.OperationCanceledException
         Catch ex As Exception
+            shared_Error.errorReport(ex)
         End Try
 
     End Sub
@@ -172,6 +174,7 @@ Public Class ExtEventPlaceKeynote
 
         timer2.Interval = timer_interval
 
+        RemoveHandler timer2.Tick, AddressOf Timer2_Tick
         AddHandler timer2.Tick, AddressOf Timer2_Tick
         timer2.Start()
 
@@ -189,7 +192,7 @@ Public Class ExtEventPlaceKeynote
     End Sub
 
     Public Function GetName() As String Implements IExternalEventHandler.GetName
-        GetName = GetName
+        GetName = "ExtEventPlaceKeynote"
     End Function
 
 #End Region
