@@ -221,8 +221,8 @@ Partial Public Module SharedCode
 
     ''' <summary>
     ''' Sends the keynote of CBIkeyNoteUpload.xml (written by the main window) to the service and
-    ''' writes its answer to CBIKeyNoteReturn.xml. The upload's IsActive element carries the
-    ''' keynote's deleted flag. A keynote without a work section is a project keynote.
+    ''' writes its answer to CBIKeyNoteReturn.xml. The upload's IsActive element is False for a
+    ''' deleted keynote. A keynote without a work section is a project keynote.
     ''' </summary>
     Public Function uploadloadCBIKNInfo() As Boolean
         Try
@@ -230,7 +230,7 @@ Partial Public Module SharedCode
             Dim ws As XElement = upload.Element("WorkSections").Element("WorkSection")
             Dim cl As XElement = ws.Element("Clauses").Element("Clause")
             Dim kn As XElement = cl.Element("Keynotes").Element("Keynote")
-            Dim isDeleted As Boolean = CBool(kn.Element("IsActive").Value)
+            Dim isDeleted As Boolean = Not CBool(kn.Element("IsActive").Value)
             Dim client As MKSvr.SpecDocExportClient = NextGenClient()
             Dim answer As XElement = client.SynchKeynoteUp(My.Settings.sUserName, My.Settings.sPassword, 1, ws.Element("WorkSectionGUID").Value <> "", SharedVars.UserStat_MasterKeyBrand, SharedVars.UserStat_MasterKeyVersion,
                                                            upload.Element("SpecGUID").Value, ws.Element("WorkSectionGUID").Value, cl.Element("ClauseGUID").Value,

@@ -85,9 +85,9 @@ Partial Public Class frm_mewMainUI
                     writer.WriteElementString("DateLastUpdated_Client", System.DateTime.UtcNow.ToString)
                     writer.WriteElementString("PeopleGUID_UpdatedBy_Client", SharedVars.mk_UserGUID)
                     If editedNodeData.KeynoteDeleted = True Then
-                        writer.WriteElementString("IsActive", "true")
-                    Else
                         writer.WriteElementString("IsActive", "false")
+                    Else
+                        writer.WriteElementString("IsActive", "true")
                     End If
 
                     ' Seven closes match the seven open elements, innermost first: Keynote,

@@ -179,6 +179,12 @@ Public Class ServiceTests
                                     Dim kn = reply.SelectSingleNode("/SynchKeynotesUpResponse/SynchKeynotesUp/Specification/WorkSections/WorkSection/Clauses/Clause[ClauseGUID='c0a1b2c3-4211-4001-8000-000000000001']/Keynotes/Keynote[KeynoteGUID='" & knGUID & "']")
                                     Return String.Join("|", kn.SelectSingleNode("KeynoteID_Masterspec").InnerText, kn.SelectSingleNode("KeynoteText").InnerText, kn.SelectSingleNode("IsDeleted").InnerText, kn.SelectSingleNode("PeopleGUID_UpdatedBy").InnerText)
                                 End Function
+            ' The IsActive element of the upload file the window wrote.
+            Dim SentIsActive = Function()
+                                   Dim sent As New XmlDocument
+                                   sent.Load(RevitSession.TempFolder & "\CBIkeyNoteUpload.xml")
+                                   Return sent.SelectSingleNode("//Keynote/IsActive").InnerText
+                               End Function
             Dim user = SharedVars.mk_UserGUID
             Dim wsNode = NewNode(Nothing, kns(0))
             Dim clauseNode = NewNode(wsNode, kns(1))
@@ -195,8 +201,10 @@ Public Class ServiceTests
             Assert.Equal("4211.1.1|Corrugated steel roofing 0.48 BMT|false|" & user, ClauseKeynote(Upload(knNode, guid2), guid2))
             kns(2).KeynoteDeleted = True
             Assert.Equal("4211.1.1|Corrugated steel roofing 0.48 BMT|true|" & user, ClauseKeynote(Upload(knNode, guid2), guid2))
+            Assert.Equal("false", SentIsActive())
             kns(2).KeynoteDeleted = False
             Assert.Equal("4211.1.1|Corrugated steel roofing 0.48 BMT|false|" & user, ClauseKeynote(Upload(knNode, guid2), guid2))
+            Assert.Equal("true", SentIsActive())
 
             ' A project keynote, under the "Project Keynotes" root.
             Dim rootNode = NewNode(Nothing, kns(10))
