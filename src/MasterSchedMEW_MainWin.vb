@@ -37,6 +37,7 @@ Partial Public Class frm_mewMainUI
         End If
 
         Dim selNode As DevComponents.AdvTree.Node = AdvTree_KNTree.SelectedNode
+        If selNode Is Nothing Then Exit Sub
 
         ' Strips the strike-through markup that shows a deleted keynote, so the text displays as
         ' active again.
@@ -81,6 +82,7 @@ Partial Public Class frm_mewMainUI
     Private Sub CMS_KeynoteOP_Opening(sender As Object, e As System.ComponentModel.CancelEventArgs) Handles CMS_KeynoteOP.Opening
 
         Dim selNode As DevComponents.AdvTree.Node = AdvTree_KNTree.SelectedNode
+        If selNode Is Nothing Then Exit Sub
 
         Try
 
