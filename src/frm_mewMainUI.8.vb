@@ -698,6 +698,7 @@ Partial Public Class frm_mewMainUI
 
         Dim selNode As DevComponents.AdvTree.Node
         selNode = AdvTree_KNTree.SelectedNode
+        If selNode Is Nothing Then Exit Sub
 
         Dim editedKeyNoteValue As DevComponents.AdvTree.Cell = selNode.Cells(2)
         Dim editedKeynoteName As DevComponents.AdvTree.Cell = selNode.Cells(1)
