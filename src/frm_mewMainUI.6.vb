@@ -321,14 +321,14 @@ Partial Public Class frm_mewMainUI
 
             Dim tree As DevComponents.AdvTree.AdvTree = CType(sender, DevComponents.AdvTree.AdvTree)
             Dim selNode As Node = tree.SelectedNode
-            ' The parent's Tag is read below, so a double-clicked root node has no parent to read.
+            ' A double-clicked top-level node has no parent, so it sends no parent Tag.
             Dim pNode As Node = selNode.Parent
 
             ' Raise only queues the event, and Revit runs the handler later in its API context.
             ' Everything the handler needs is copied to SharedVars first.
             SharedVars.SharedDroppedKeyValue = selNode.Name
             SharedVars.SharedDroppedGUIDValue = CStr(selNode.Tag)
-            SharedVars.SharedDroppedWS_GUIDValue = CStr(pNode.Tag)
+            SharedVars.SharedDroppedWS_GUIDValue = If(pNode Is Nothing, Nothing, CStr(pNode.Tag))
 
             SharedVars.handlerPlaceKeynote.selNode = selNode
             SharedVars.handlerPlaceKeynote.pNode = pNode
@@ -348,7 +348,7 @@ Partial Public Class frm_mewMainUI
 
             SharedVars.SharedDroppedKeyValue = selNode.Name
             SharedVars.SharedDroppedGUIDValue = CStr(selNode.Tag)
-            SharedVars.SharedDroppedWS_GUIDValue = CStr(pNode.Tag)
+            SharedVars.SharedDroppedWS_GUIDValue = If(pNode Is Nothing, Nothing, CStr(pNode.Tag))
 
             SharedVars.handlerPlaceKeynote.selNode = selNode
             SharedVars.handlerPlaceKeynote.pNode = pNode
