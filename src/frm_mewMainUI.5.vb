@@ -263,7 +263,7 @@ nextLine:
     ''' </summary>
     Private Sub searchMSKN(n As System.Windows.Controls.TreeViewItem, ByVal searchStr As String)
 
-        Dim t As System.Windows.Controls.TreeViewItem
+        Dim t As DevComponents.AdvTree.Node
 
         For Each item As System.Windows.Controls.TreeViewItem In n.Items
 
@@ -282,10 +282,10 @@ nextLine:
 
         ' This runs at every recursion level, so the user node always ends with only this one
         ' placeholder item.
-        UserKNNode.items.clear()
-        t = New System.Windows.Controls.TreeViewItem
-        t.Header = "Search not available for user keynotes yet!"
-        UserKNNode.items.add(t)
+        UserKNNode.Nodes.Clear()
+        t = New DevComponents.AdvTree.Node
+        t.Text = "Search not available for user keynotes yet!"
+        UserKNNode.Nodes.Add(t)
 
     End Sub
     ''' <summary>
