@@ -290,9 +290,9 @@ nextLine:
     End Sub
     ''' <summary>
     ''' Highlighting uses DotNetBar text markup. Replace is case-sensitive, so only the lower, upper
-    ''' and proper-case spellings of the search text are wrapped. For "wall" that is "wall", "WALL"
-    ''' and "Wall", while "wALL" stays plain. The search text must not be empty, because
-    ''' String.Replace throws on an empty old value.
+    ''' (in a keynote's text: as typed) and proper-case spellings of the search text are wrapped.
+    ''' For "wall" that is "wall", "WALL" and "Wall", while "wALL" stays plain. The search text must
+    ''' not be empty, because String.Replace throws on an empty old value.
     ''' </summary>
     Private Sub colourSearchNode(cNode As DevComponents.AdvTree.Node, isProject As Boolean)
 
@@ -314,20 +314,21 @@ nextLine:
             searchStr = tmpMSearch.Text
 
 
-            ' Cells 1 and 2 are checked separately. Cell 2 is matched against the txtFormater form
-            ' of the search text rather than its lower case.
+            ' Cells 1 and 2 are checked separately. Cell 2 wraps the lower, typed and proper-case
+            ' spellings of the txtFormater form of the search text. A spelling equal to one already
+            ' wrapped is skipped, so no match is wrapped twice.
             If cNode.Cells(1).Text.ToLower.Contains(searchStr.ToLower) Then
 
                 cNode.Cells(1).Text = cNode.Cells(1).Text.Replace(searchStr.ToLower, "<font color='red'><b><i>" + searchStr.ToLower + "</i></b></font>")
-                cNode.Cells(1).Text = cNode.Cells(1).Text.Replace(searchStr.ToLower, "<font color='red'><b><i>" + searchStr.ToLower + "</i></b></font>")
-                cNode.Cells(1).Text = cNode.Cells(1).Text.Replace(StrConv(searchStr.ToLower, vbProperCase), "<font color='red'><b><i>" + StrConv(searchStr.ToLower, vbProperCase) + "</i></b></font>")
+                If searchStr.ToUpper <> searchStr.ToLower Then cNode.Cells(1).Text = cNode.Cells(1).Text.Replace(searchStr.ToUpper, "<font color='red'><b><i>" + searchStr.ToUpper + "</i></b></font>")
+                If StrConv(searchStr.ToLower, vbProperCase) <> searchStr.ToLower And StrConv(searchStr.ToLower, vbProperCase) <> searchStr.ToUpper Then cNode.Cells(1).Text = cNode.Cells(1).Text.Replace(StrConv(searchStr.ToLower, vbProperCase), "<font color='red'><b><i>" + StrConv(searchStr.ToLower, vbProperCase) + "</i></b></font>")
 
             End If
 
             If cNode.Cells(2).Text.ToLower.Contains(searchStr.ToLower) Then
-                cNode.Cells(2).Text = cNode.Cells(2).Text.Replace(SharedCode.txtFormater(searchStr), "<font color='red'><b><i>" + SharedCode.txtFormater(searchStr) + "</i></b></font>")
-                cNode.Cells(2).Text = cNode.Cells(2).Text.Replace(SharedCode.txtFormater(searchStr), "<font color='red'><b><i>" + SharedCode.txtFormater(searchStr) + "</i></b></font>")
-                cNode.Cells(2).Text = cNode.Cells(2).Text.Replace(StrConv(SharedCode.txtFormater(searchStr), vbProperCase), "<font color='red'><b><i>" + StrConv(SharedCode.txtFormater(searchStr), vbProperCase) + "</i></b></font>")
+                cNode.Cells(2).Text = cNode.Cells(2).Text.Replace(SharedCode.txtFormater(searchStr).ToLower, "<font color='red'><b><i>" + SharedCode.txtFormater(searchStr).ToLower + "</i></b></font>")
+                If SharedCode.txtFormater(searchStr) <> SharedCode.txtFormater(searchStr).ToLower Then cNode.Cells(2).Text = cNode.Cells(2).Text.Replace(SharedCode.txtFormater(searchStr), "<font color='red'><b><i>" + SharedCode.txtFormater(searchStr) + "</i></b></font>")
+                If StrConv(SharedCode.txtFormater(searchStr), vbProperCase) <> SharedCode.txtFormater(searchStr).ToLower And StrConv(SharedCode.txtFormater(searchStr), vbProperCase) <> SharedCode.txtFormater(searchStr) Then cNode.Cells(2).Text = cNode.Cells(2).Text.Replace(StrConv(SharedCode.txtFormater(searchStr), vbProperCase), "<font color='red'><b><i>" + StrConv(SharedCode.txtFormater(searchStr), vbProperCase) + "</i></b></font>")
 
             End If
 

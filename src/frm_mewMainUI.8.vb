@@ -722,8 +722,8 @@ Partial Public Class frm_mewMainUI
         KeynoteText = KeynoteText.Replace("</FONT>", "")
         KeynoteText = KeynoteText.Replace("&&", "&")
 
-        KeynoteText = KeynoteText.Replace("<font color='red'><b><i><font color='red'><b><i>", "")
-        KeynoteText = KeynoteText.Replace("</i></b></i></b>", "")
+        KeynoteText = KeynoteText.Replace("<font color='red'><b><i>", "")
+        KeynoteText = KeynoteText.Replace("</i></b>", "")
         'Editing custom CBI and User Keynotes..
         Dim editKN As New frm_editKN
         Dim results As String = Nothing
