@@ -168,6 +168,7 @@ Partial Public Class frm_mewMainUI
 
         AdvTree_KNTree.CollapseAll()
 
+        RemoveHandler AdvTree_KNTree.BeforeExpand, AddressOf KN_Tree_BeforeExpand
         AddHandler AdvTree_KNTree.BeforeExpand, AddressOf KN_Tree_BeforeExpand
 
     End Sub
