@@ -540,7 +540,7 @@ nextLine:
             End If
 
         Catch ex As Exception
-
+            shared_Error.errorReport(ex)
         End Try
 
     End Sub
