@@ -127,14 +127,14 @@ Partial Public Class frm_mewMainUI
 
             Dim ktbl As KeynoteTable = KeynoteTable.GetKeynoteTable(get_cDoc())
             Dim userName As String = ""
-            ' Fills userName with the user who holds the keynote table element, for the message
-            ' below.
+            ' Fills userName with the user who holds the keynote table element; the message below
+            ' names that user only when the status says another user holds it.
             Dim status As CheckoutStatus = WorksharingUtils.GetCheckoutStatus(formapp.ActiveUIDocument.Document, ktbl.Id, userName)
 
             Dim thereDateMsg As String = "The MasterKey Addin and NextGen2 server are currently out of synchronisation and you may note that parts of the Revit and MasterKey keynotes do not current match." +
                 vbCrLf + vbCrLf +
-                "This is because user – " + userName + " currently owns the central model keynote table and other team members cannot write to it until it is released." +
-                vbCrLf + vbCrLf +
+                If(status = CheckoutStatus.OwnedByOtherUser, "This is because user – " + userName + " currently owns the central model keynote table and other team members cannot write to it until it is released." +
+                vbCrLf + vbCrLf, "") +
                 "However, MasterKey continues to allow you to add, edit and place keynotes as it will save your changes and then update them to the project models and drawing views when you complete a save to central." +
                 vbCrLf + vbCrLf +
                 "Please save to central at regular intervals to safeguard your work."

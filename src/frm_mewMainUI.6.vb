@@ -816,11 +816,11 @@ Partial Public Class frm_mewMainUI
             Dim KT As KeynoteTable = KeynoteTable.GetKeynoteTable(SharedCode.get_cDoc())
             Dim usrName = ""
             ' GetCheckoutStatus fills usrName with the user who holds the keynote table, and that
-            ' name is shown below.
+            ' name is shown below when the status says another user holds it.
             Dim s As CheckoutStatus = WorksharingUtils.GetCheckoutStatus(formapp.ActiveUIDocument.Document, KT.Id, usrName)
 
             Dim msg1 = "The MasterKey Addin and NextGen2 server are currently out of synchronisation and you may note that parts of the Revit and MasterKey keynotes do not current match." & vbCrLf & vbCrLf &
-            "This is because user – " & usrName & " currently owns the central model keynote table and other team members cannot write to it until it is released." & vbCrLf & vbCrLf &
+            If(s = CheckoutStatus.OwnedByOtherUser, "This is because user – " & usrName & " currently owns the central model keynote table and other team members cannot write to it until it is released." & vbCrLf & vbCrLf, "") &
             "However, MasterKey continues to allow you to add, edit and place keynotes as it will save your changes and then update them to the project models and drawing views when you complete a save to central." & vbCrLf & vbCrLf &
             "Please save to central at regular intervals to safeguard your work."
 
