@@ -116,7 +116,7 @@ Partial Public Class frm_mewMainUI
     Private Sub Btn_Linked_Click(sender As Object, e As EventArgs) Handles Btn_Linked.Click
         Dim myMessage As DialogResult
 
-        ' This flag is set True by the manual reload in ButtonItem2_Click_1.
+        ' This flag is set True by the manual reload in ButtonItem2_Click_1 when its download succeeds.
         If wasReloadSucessfull Then
 
             myMessage = MessageBox.Show("MasterKey and NextGen2 are in sync and linked sucessfully with each other.",
@@ -253,7 +253,6 @@ Partial Public Class frm_mewMainUI
 
         getProjectListFromNextGen(False)
         manRefreshBtnClick = True
-        wasReloadSucessfull = True
         Dim projGUID As String
         Dim pgName As String = ""
         projGUID = readPGUIDData(pgName)
@@ -263,6 +262,7 @@ Partial Public Class frm_mewMainUI
             If downloadNextGenProjectKN(projGUID) Then
                 'if it doenst crash
                 Logger("Downloaded Project")
+                wasReloadSucessfull = True
                 ' The current list is cleared and reloaded only when the download succeeds.
                 ' Otherwise the existing keynotes stay as they were.
                 kn_NextGenDoc.Clear()

@@ -563,7 +563,6 @@ Partial Public Class frm_mewMainUI
 
         SharedCode.getProjectListFromNextGen(False)
         manRefreshBtnClick = True
-        wasReloadSucessfull = True
         Dim PGUID As String
         Dim noData As String = ""
         PGUID = SharedCode.readPGUIDData(noData)
@@ -573,6 +572,7 @@ Partial Public Class frm_mewMainUI
         If PGUID IsNot Nothing Then
             If SharedCode.downloadNextGenProjectKN(PGUID) = True Then
                 SharedCode.Logger("Downloaded Project")
+                wasReloadSucessfull = True
                 kn_NextGenDoc.Clear()
                 kn_NextGenDoc = SharedCode.get_KN_NextGenDoc(PGUID)
             End If
