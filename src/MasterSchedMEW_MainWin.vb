@@ -37,6 +37,7 @@ Partial Public Class frm_mewMainUI
         End If
 
         Dim selNode As DevComponents.AdvTree.Node = AdvTree_KNTree.SelectedNode
+        If selNode Is Nothing Then Exit Sub
 
         ' Strips the strike-through markup that shows a deleted keynote, so the text displays as
         ' active again.
@@ -81,6 +82,7 @@ Partial Public Class frm_mewMainUI
     Private Sub CMS_KeynoteOP_Opening(sender As Object, e As System.ComponentModel.CancelEventArgs) Handles CMS_KeynoteOP.Opening
 
         Dim selNode As DevComponents.AdvTree.Node = AdvTree_KNTree.SelectedNode
+        If selNode Is Nothing Then Exit Sub
 
         Try
 
@@ -114,7 +116,7 @@ Partial Public Class frm_mewMainUI
     Private Sub Btn_Linked_Click(sender As Object, e As EventArgs) Handles Btn_Linked.Click
         Dim myMessage As DialogResult
 
-        ' This flag is set True by the manual reload in ButtonItem2_Click_1.
+        ' This flag is set True by the manual reload in ButtonItem2_Click_1 when its download succeeds.
         If wasReloadSucessfull Then
 
             myMessage = MessageBox.Show("MasterKey and NextGen2 are in sync and linked sucessfully with each other.",
@@ -125,14 +127,14 @@ Partial Public Class frm_mewMainUI
 
             Dim ktbl As KeynoteTable = KeynoteTable.GetKeynoteTable(get_cDoc())
             Dim userName As String = ""
-            ' Fills userName with the user who holds the keynote table element, for the message
-            ' below.
+            ' Fills userName with the user who holds the keynote table element; the message below
+            ' names that user only when the status says another user holds it.
             Dim status As CheckoutStatus = WorksharingUtils.GetCheckoutStatus(formapp.ActiveUIDocument.Document, ktbl.Id, userName)
 
             Dim thereDateMsg As String = "The MasterKey Addin and NextGen2 server are currently out of synchronisation and you may note that parts of the Revit and MasterKey keynotes do not current match." +
                 vbCrLf + vbCrLf +
-                "This is because user – " + userName + " currently owns the central model keynote table and other team members cannot write to it until it is released." +
-                vbCrLf + vbCrLf +
+                If(status = CheckoutStatus.OwnedByOtherUser, "This is because user – " + userName + " currently owns the central model keynote table and other team members cannot write to it until it is released." +
+                vbCrLf + vbCrLf, "") +
                 "However, MasterKey continues to allow you to add, edit and place keynotes as it will save your changes and then update them to the project models and drawing views when you complete a save to central." +
                 vbCrLf + vbCrLf +
                 "Please save to central at regular intervals to safeguard your work."
@@ -251,7 +253,6 @@ Partial Public Class frm_mewMainUI
 
         getProjectListFromNextGen(False)
         manRefreshBtnClick = True
-        wasReloadSucessfull = True
         Dim projGUID As String
         Dim pgName As String = ""
         projGUID = readPGUIDData(pgName)
@@ -261,6 +262,7 @@ Partial Public Class frm_mewMainUI
             If downloadNextGenProjectKN(projGUID) Then
                 'if it doenst crash
                 Logger("Downloaded Project")
+                wasReloadSucessfull = True
                 ' The current list is cleared and reloaded only when the download succeeds.
                 ' Otherwise the existing keynotes stay as they were.
                 kn_NextGenDoc.Clear()

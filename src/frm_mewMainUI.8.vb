@@ -85,9 +85,9 @@ Partial Public Class frm_mewMainUI
                     writer.WriteElementString("DateLastUpdated_Client", System.DateTime.UtcNow.ToString)
                     writer.WriteElementString("PeopleGUID_UpdatedBy_Client", SharedVars.mk_UserGUID)
                     If editedNodeData.KeynoteDeleted = True Then
-                        writer.WriteElementString("IsActive", "true")
-                    Else
                         writer.WriteElementString("IsActive", "false")
+                    Else
+                        writer.WriteElementString("IsActive", "true")
                     End If
 
                     ' Seven closes match the seven open elements, innermost first: Keynote,
@@ -563,7 +563,6 @@ Partial Public Class frm_mewMainUI
 
         SharedCode.getProjectListFromNextGen(False)
         manRefreshBtnClick = True
-        wasReloadSucessfull = True
         Dim PGUID As String
         Dim noData As String = ""
         PGUID = SharedCode.readPGUIDData(noData)
@@ -573,6 +572,7 @@ Partial Public Class frm_mewMainUI
         If PGUID IsNot Nothing Then
             If SharedCode.downloadNextGenProjectKN(PGUID) = True Then
                 SharedCode.Logger("Downloaded Project")
+                wasReloadSucessfull = True
                 kn_NextGenDoc.Clear()
                 kn_NextGenDoc = SharedCode.get_KN_NextGenDoc(PGUID)
             End If
@@ -698,6 +698,7 @@ Partial Public Class frm_mewMainUI
 
         Dim selNode As DevComponents.AdvTree.Node
         selNode = AdvTree_KNTree.SelectedNode
+        If selNode Is Nothing Then Exit Sub
 
         Dim editedKeyNoteValue As DevComponents.AdvTree.Cell = selNode.Cells(2)
         Dim editedKeynoteName As DevComponents.AdvTree.Cell = selNode.Cells(1)
@@ -721,8 +722,8 @@ Partial Public Class frm_mewMainUI
         KeynoteText = KeynoteText.Replace("</FONT>", "")
         KeynoteText = KeynoteText.Replace("&&", "&")
 
-        KeynoteText = KeynoteText.Replace("<font color='red'><b><i><font color='red'><b><i>", "")
-        KeynoteText = KeynoteText.Replace("</i></b></i></b>", "")
+        KeynoteText = KeynoteText.Replace("<font color='red'><b><i>", "")
+        KeynoteText = KeynoteText.Replace("</i></b>", "")
         'Editing custom CBI and User Keynotes..
         Dim editKN As New frm_editKN
         Dim results As String = Nothing
