@@ -107,7 +107,7 @@ Partial Public Class frm_mewMainUI
                 Dim rvtPGUIDName As String = ""
                 readPGUIDData(rvtPGUIDName)
 
-                LabelX1.Text = rvtPGUIDName
+                Me.Invoke(Sub() LabelX1.Text = rvtPGUIDName)
                 ' The resource is changed only after a reload that succeeded.
                 If wasReloadSucessfull = True Then
                     progressMessageTxt = "Changing Resource."
@@ -124,7 +124,7 @@ Partial Public Class frm_mewMainUI
                         i = i + 1
                     Loop
                 End If
-                setBackColour()
+                Me.Invoke(Sub() setBackColour())
                 progressMessageTxt = "Reconciling Revit Elements."
                 BackgroundWorker1.ReportProgress(0)
                 SharedBol = True  'Reconcile Elements
@@ -155,7 +155,7 @@ Partial Public Class frm_mewMainUI
                         manRefreshBtnClick = False
                     Else
                         wasReloadSucessfull = False
-                        setBackColour()
+                        Me.Invoke(Sub() setBackColour())
                     End If
                 End If
             Catch ex As Exception
@@ -267,8 +267,10 @@ Partial Public Class frm_mewMainUI
                             kn_NextGenDoc.Add(kn2)
                         Next
                     End If
-                    parentKN.Collapse()
-                    parentKN.Expand()
+                    Me.Invoke(Sub()
+                                  parentKN.Collapse()
+                                  parentKN.Expand()
+                              End Sub)
                 End If
             End If
         End If
