@@ -204,9 +204,8 @@ Partial Public Class frm_mewMainUI
             End If
         End If
 
-        BGWType = 1
-
         If Not BackgroundWorker1.IsBusy Then
+            BGWType = 1
             BackgroundWorker1.RunWorkerAsync()
         End If
 

@@ -458,10 +458,8 @@ Partial Public Class frm_mewMainUI
 
     Private Sub reloadrevitKNTable()
 
-        ' BGWType is overwritten even when the worker is busy and the run is skipped.
-        BGWType = 2
-
         If BackgroundWorker1.IsBusy <> True Then
+            BGWType = 2
             ' Start the asynchronous operation.
             BackgroundWorker1.RunWorkerAsync()
         End If

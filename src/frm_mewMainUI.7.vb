@@ -169,9 +169,9 @@ Partial Public Class frm_mewMainUI
             If createCBICustomXMLData(orginalCell, readPGUIDData(""), Nothing) = True Then
                 If uploadloadCBIKNInfo() = True Then
                     Dim el As cl_kn_NextGenDoc
-                    Dim parentKN = editedCell.Parent.Parent
+                    Dim parentKN = orginalCell.Parent.Parent
                     Dim parentKNMK As cl_kn_NextGenDoc = parentKN.Tag
-                    Dim knNode = editedCell.Parent
+                    Dim knNode = orginalCell.Parent
                     el = knNode.Tag
 
                     Dim parentKNGUID = CType(parentKN.Tag, cl_kn_NextGenDoc).KeynoteGUID
@@ -442,13 +442,13 @@ Partial Public Class frm_mewMainUI
                     kn3.KeynoteParant = parentKN.Name
                     kn3.KeynoteType = "UserCustom"
                     editedSpecKN = editNode
-                    editedCell = celT
-                    editedCellGUID = kn3.KeynoteGUID
-                    BGWType = 4
 
                     ' When the worker is already busy, nothing is queued and this request is not
-                    ' run.
+                    ' run; the running job's cell and type are left as they are.
                     If BackgroundWorker1.IsBusy <> True Then
+                        editedCell = celT
+                        editedCellGUID = kn3.KeynoteGUID
+                        BGWType = 4
                         BackgroundWorker1.RunWorkerAsync()
                     End If
 
@@ -476,16 +476,15 @@ Partial Public Class frm_mewMainUI
                 kn.KeynoteType = kn2.KeynoteType
                 e.Cell.Parent.Tag = kn
                 ' editedCell must be set before RunWorkerAsync, because the upload branch reads it
-                ' and its two parents.
-                editedCell = e.Cell.Parent.Cells(2)
-                editedCellGUID = kn.KeynoteGUID
+                ' and its two parents. It is set only when the worker is free to run this job.
+                Dim textCell = e.Cell.Parent.Cells(2)
                 setNodeInfoDeleted(e.Cell.Parent, False)
                 e.Cell.Parent.Cells.Remove(e.Cell)
 
-                BGWType = 3
-
                 If BackgroundWorker1.IsBusy <> True Then
-
+                    editedCell = textCell
+                    editedCellGUID = kn.KeynoteGUID
+                    BGWType = 3
                     BackgroundWorker1.RunWorkerAsync()
                 End If
             Else
@@ -533,10 +532,9 @@ Partial Public Class frm_mewMainUI
                         parentKN.Nodes.Insert(parentKN.Nodes.Count - 1, newNode)
                         ' Cells(1) holds the number and Cells(2) the text. DoWork reaches the
                         ' keynote node and its clause through editedCell.Parent and Parent.Parent.
-                        editedCell = newNode.Cells(2)
-                        BGWType = 3
-
                         If BackgroundWorker1.IsBusy <> True Then
+                            editedCell = newNode.Cells(2)
+                            BGWType = 3
                             BackgroundWorker1.RunWorkerAsync()
                         End If
                     Else
