@@ -37,178 +37,178 @@ Partial Public Class frm_mewMainUI
             If docKNPathLoc <> "" Then
                 If File.Exists(docKNPathLoc) Then
                     Dim isuserdefined As Boolean = False
-                    Dim inStreamReader As New StreamReader(docKNPathLoc)
-                    Dim sline As String = inStreamReader.ReadLine
-                    Do While sline IsNot Nothing
+                    Using inStreamReader As New StreamReader(docKNPathLoc)
+                        Dim sline As String = inStreamReader.ReadLine
+                        Do While sline IsNot Nothing
 
-                        ' Everything under this marker line is built from mspecSpecexport.xml in
-                        ' the keynote file's folder, not from the keynote file itself.
-                        If sline = "#Masterspec Specific Keynotes" Then
+                            ' Everything under this marker line is built from mspecSpecexport.xml in
+                            ' the keynote file's folder, not from the keynote file itself.
+                            If sline = "#Masterspec Specific Keynotes" Then
 
-                            Dim xmlDoc As New XmlDocument()
-                            xmlDoc.Load(System.IO.Path.GetDirectoryName(docKNPathLoc) & "\mspecSpecexport.xml")
+                                Dim xmlDoc As New XmlDocument()
+                                xmlDoc.Load(System.IO.Path.GetDirectoryName(docKNPathLoc) & "\mspecSpecexport.xml")
 
-                            Dim workclauses As XmlNodeList = xmlDoc.SelectNodes("SpecDataResponse/SpecData/Specification/WorkSections")
-
-
-                            AdvTree_KNTree.Nodes.Clear()
-
-                            Dim masterspecNode As New DevComponents.AdvTree.Node
-                            masterspecNode.Text = "MasterKeyver2 Keynotes"
-                            masterspecNode.ContextMenu = CMS_MSRMCMenu
-                            masterspecNode.Style = nodeStyleBold()
-                            AdvTree_KNTree.Nodes.Add(masterspecNode)
-
-                            masterKNNode = masterspecNode
-
-                            For Each worksectionsXmlNode As XmlNode In workclauses
-
-                                For Each worksectionitemNode As XmlNode In worksectionsXmlNode.ChildNodes
-
-                                    Dim wsi As New List(Of String)
+                                Dim workclauses As XmlNodeList = xmlDoc.SelectNodes("SpecDataResponse/SpecData/Specification/WorkSections")
 
 
-                                    ' Every child must be an element; any other node type fails
-                                    ' the cast and ends the whole refresh through the outer
-                                    ' handler.
-                                    For Each worksectionitemInfs As XmlElement In worksectionitemNode.ChildNodes
-                                        wsi.Add(worksectionitemInfs.InnerText)
-                                    Next
+                                AdvTree_KNTree.Nodes.Clear()
+
+                                Dim masterspecNode As New DevComponents.AdvTree.Node
+                                masterspecNode.Text = "MasterKeyver2 Keynotes"
+                                masterspecNode.ContextMenu = CMS_MSRMCMenu
+                                masterspecNode.Style = nodeStyleBold()
+                                AdvTree_KNTree.Nodes.Add(masterspecNode)
+
+                                masterKNNode = masterspecNode
+
+                                For Each worksectionsXmlNode As XmlNode In workclauses
+
+                                    For Each worksectionitemNode As XmlNode In worksectionsXmlNode.ChildNodes
+
+                                        Dim wsi As New List(Of String)
 
 
-                                    Dim worksectionnode As New DevComponents.AdvTree.Node
-                                    worksectionnode.ContextMenu = CMS_MSRMCMenu
-                                    ' Fields are read by position, so the export must keep its
-                                    ' element order. A work section with fewer than four child
-                                    ' elements throws and abandons the rest of the tree.
-                                    worksectionnode.Text = wsi.Item(1) & wsi.Item(2) & " - " & wsi.Item(3)
-                                    worksectionnode.Tag = wsi.Item(1) & wsi.Item(2)
+                                        ' Every child must be an element; any other node type fails
+                                        ' the cast and ends the whole refresh through the outer
+                                        ' handler.
+                                        For Each worksectionitemInfs As XmlElement In worksectionitemNode.ChildNodes
+                                            wsi.Add(worksectionitemInfs.InnerText)
+                                        Next
 
 
-                                    masterspecNode.Nodes.Add(worksectionnode)
-
-                                    ' The same children are walked again, and only the "Clauses"
-                                    ' element supplies child nodes.
-                                    For Each clauseorsection As XmlNode In worksectionitemNode.ChildNodes
-                                        If clauseorsection.Name = "Clauses" Then
-
-                                            For Each clausenode As XmlNode In clauseorsection.ChildNodes
-                                                Dim cl As New List(Of String)
+                                        Dim worksectionnode As New DevComponents.AdvTree.Node
+                                        worksectionnode.ContextMenu = CMS_MSRMCMenu
+                                        ' Fields are read by position, so the export must keep its
+                                        ' element order. A work section with fewer than four child
+                                        ' elements throws and abandons the rest of the tree.
+                                        worksectionnode.Text = wsi.Item(1) & wsi.Item(2) & " - " & wsi.Item(3)
+                                        worksectionnode.Tag = wsi.Item(1) & wsi.Item(2)
 
 
-                                                For Each clauseInf As XmlElement In clausenode.ChildNodes
-                                                    cl.Add(clauseInf.InnerText)
+                                        masterspecNode.Nodes.Add(worksectionnode)
+
+                                        ' The same children are walked again, and only the "Clauses"
+                                        ' element supplies child nodes.
+                                        For Each clauseorsection As XmlNode In worksectionitemNode.ChildNodes
+                                            If clauseorsection.Name = "Clauses" Then
+
+                                                For Each clausenode As XmlNode In clauseorsection.ChildNodes
+                                                    Dim cl As New List(Of String)
+
+
+                                                    For Each clauseInf As XmlElement In clausenode.ChildNodes
+                                                        cl.Add(clauseInf.InnerText)
+                                                    Next
+
+                                                    Dim clausenode1 As New DevComponents.AdvTree.Node
+                                                    clausenode1.ContextMenu = CMS_MSRMCMenu
+
+                                                    ' Clause numbers get a fixed "4." prefix, so a
+                                                    ' clause number of 12 gives a node text of "4.12 "
+                                                    ' followed by the clause title.
+                                                    clausenode1.Text = "4." & cl.Item(1) & " " & cl.Item(2)
+
+
+                                                    ' The tag holds three entries in a fixed order: work
+                                                    ' section field 0, clause field 0, then the prefixed
+                                                    ' clause number.
+                                                    Dim kntags As New List(Of String)
+                                                    kntags.Add(wsi.Item(0))
+                                                    kntags.Add(cl.Item(0))
+                                                    kntags.Add("4." & cl.Item(1))
+
+
+                                                    clausenode1.Tag = kntags
+                                                    AddHandler clausenode1.NodeMouseDown, AddressOf clauseNodeMouseDown
+
+                                                    worksectionnode.Nodes.Add(clausenode1)
+
                                                 Next
-
-                                                Dim clausenode1 As New DevComponents.AdvTree.Node
-                                                clausenode1.ContextMenu = CMS_MSRMCMenu
-
-                                                ' Clause numbers get a fixed "4." prefix, so a
-                                                ' clause number of 12 gives a node text of "4.12 "
-                                                ' followed by the clause title.
-                                                clausenode1.Text = "4." & cl.Item(1) & " " & cl.Item(2)
+                                            End If
+                                        Next
 
 
-                                                ' The tag holds three entries in a fixed order: work
-                                                ' section field 0, clause field 0, then the prefixed
-                                                ' clause number.
-                                                Dim kntags As New List(Of String)
-                                                kntags.Add(wsi.Item(0))
-                                                kntags.Add(cl.Item(0))
-                                                kntags.Add("4." & cl.Item(1))
-
-
-                                                clausenode1.Tag = kntags
-                                                AddHandler clausenode1.NodeMouseDown, AddressOf clauseNodeMouseDown
-
-                                                worksectionnode.Nodes.Add(clausenode1)
-
-                                            Next
-                                        End If
                                     Next
-
-
                                 Next
-                            Next
 
 
-                            Dim userDefined As New DevComponents.AdvTree.Node
-                            userDefined.Text = "Project Keynotes"
-                            userDefined.Style = nodeStyleBold()
-                            UserKNNode = userDefined
-                            AdvTree_KNTree.Nodes.Add(UserKNNode)
-
-                        End If
-
-
-                        ' This check runs before the flag is set below, so the "#User Specific
-                        ' Keynotes" line is never read as a keynote, and every later "#" line is
-                        ' skipped.
-                        If isuserdefined = True Then
-                            If sline.StartsWith("#") Then
-                            Else
-                                ' Tab-separated columns are the keynote number, then two text
-                                ' columns. A line without a tab leaves both texts empty.
-                                Dim sline_arry() As String = VB.Split(sline, vbTab)
-                                Dim KNNum As String = sline_arry(0)
-                                Dim KNTXT As String = ""
-                                Dim KNTXT2 As String = ""
-                                If sline_arry.Count > 1 Then
-                                    Try
-                                        KNTXT = sline_arry(1)
-                                    Catch ex As Exception
-                                    End Try
-                                    ' A two-column line has no index 2, so the exception is
-                                    ' swallowed and KNTXT2 stays empty.
-                                    Try
-                                        KNTXT2 = sline_arry(2)
-                                    Catch ex As Exception
-                                    End Try
-                                End If
-
-                                ' Only lines whose second column is empty get a node under Project
-                                ' Keynotes.
-                                If KNTXT = "" Then
-
-                                    Dim treenode As New DevComponents.AdvTree.Node
-                                    treenode.Text = KNNum
-                                    treenode.Name = "custom"
-
-                                    Dim kntags As New List(Of String)
-                                    kntags.Add(KNNum)
-                                    kntags.Add(KNTXT)
-                                    kntags.Add(KNTXT2)
-                                    treenode.Tag = kntags
-
-                                    treenode.ContextMenu = CMS_CKNEditors
-
-                                    AddHandler treenode.NodeMouseDown, AddressOf clauseUserNodeMouseDown
-
-
-                                    UserKNNode.nodes.Add(treenode)
-                                    ' The child node makes the keynote show as expandable.
-                                    treenode.Nodes.Add(dummyTag)
-
-                                    ' Once any user keynote exists, the load-keynotes menu is
-                                    ' removed from the Project Keynotes node.
-                                    UserKNNode.ContextMenu = Nothing
-                                End If
+                                Dim userDefined As New DevComponents.AdvTree.Node
+                                userDefined.Text = "Project Keynotes"
+                                userDefined.Style = nodeStyleBold()
+                                UserKNNode = userDefined
+                                AdvTree_KNTree.Nodes.Add(UserKNNode)
 
                             End If
-                        Else
-                            ' This runs for every line read before the user marker.
-                            UserKNNode.ContextMenu = CMS_LoadCustomKeynotes
-                        End If
+
+
+                            ' This check runs before the flag is set below, so the "#User Specific
+                            ' Keynotes" line is never read as a keynote, and every later "#" line is
+                            ' skipped.
+                            If isuserdefined = True Then
+                                If sline.StartsWith("#") Then
+                                Else
+                                    ' Tab-separated columns are the keynote number, then two text
+                                    ' columns. A line without a tab leaves both texts empty.
+                                    Dim sline_arry() As String = VB.Split(sline, vbTab)
+                                    Dim KNNum As String = sline_arry(0)
+                                    Dim KNTXT As String = ""
+                                    Dim KNTXT2 As String = ""
+                                    If sline_arry.Count > 1 Then
+                                        Try
+                                            KNTXT = sline_arry(1)
+                                        Catch ex As Exception
+                                        End Try
+                                        ' A two-column line has no index 2, so the exception is
+                                        ' swallowed and KNTXT2 stays empty.
+                                        Try
+                                            KNTXT2 = sline_arry(2)
+                                        Catch ex As Exception
+                                        End Try
+                                    End If
+
+                                    ' Only lines whose second column is empty get a node under Project
+                                    ' Keynotes.
+                                    If KNTXT = "" Then
+
+                                        Dim treenode As New DevComponents.AdvTree.Node
+                                        treenode.Text = KNNum
+                                        treenode.Name = "custom"
+
+                                        Dim kntags As New List(Of String)
+                                        kntags.Add(KNNum)
+                                        kntags.Add(KNTXT)
+                                        kntags.Add(KNTXT2)
+                                        treenode.Tag = kntags
+
+                                        treenode.ContextMenu = CMS_CKNEditors
+
+                                        AddHandler treenode.NodeMouseDown, AddressOf clauseUserNodeMouseDown
+
+
+                                        UserKNNode.nodes.Add(treenode)
+                                        ' The child node makes the keynote show as expandable.
+                                        treenode.Nodes.Add(dummyTag)
+
+                                        ' Once any user keynote exists, the load-keynotes menu is
+                                        ' removed from the Project Keynotes node.
+                                        UserKNNode.ContextMenu = Nothing
+                                    End If
+
+                                End If
+                            Else
+                                ' This runs for every line read before the user marker.
+                                UserKNNode.ContextMenu = CMS_LoadCustomKeynotes
+                            End If
 
 
 
-                        If sline = "#User Specific Keynotes" Then
-                            isuserdefined = True
-                        End If
+                            If sline = "#User Specific Keynotes" Then
+                                isuserdefined = True
+                            End If
 
-                        sline = inStreamReader.ReadLine
-                    Loop
-                    inStreamReader.Close()
+                            sline = inStreamReader.ReadLine
+                        Loop
+                    End Using
 
 
                     ' The tag node is added whenever the file is read, after all keynote sections.
