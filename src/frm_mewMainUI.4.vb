@@ -121,11 +121,11 @@ Partial Public Class frm_mewMainUI
                                     End If
                                 Catch ex As Exception
                                     ' Any failure, including a clause with fewer than three child
-                                    ' elements, shows two message boxes and returns False, the
-                                    ' same result as "not found".
+                                    ' elements, shows two message boxes and skips just this
+                                    ' clause entry; the search goes on with the next one.
                                     MsgBox(ex.Message.ToString)
                                     MsgBox(ex.StackTrace.ToString)
-                                    Return False
+                                    Continue For
                                 End Try
 
                             Next
