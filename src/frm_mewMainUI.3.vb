@@ -63,13 +63,16 @@ Partial Public Class frm_mewMainUI
                 Dim readUpdatestartInfo As New ProcessStartInfo(revit2022folder & "\MSpecConnectorv2.exe", sendString)
                 readUpdatestartInfo.UseShellExecute = False
                 readUpdatestartInfo.CreateNoWindow = True
-                Dim readmasterUpdatetestprocess As New Process()
-                readmasterUpdatetestprocess.StartInfo = readUpdatestartInfo
-                readmasterUpdatetestprocess.Start()
-                readmasterUpdatetestprocess.WaitForExit()
+                Dim exitCode As Integer
+                Using readmasterUpdatetestprocess As New Process()
+                    readmasterUpdatetestprocess.StartInfo = readUpdatestartInfo
+                    readmasterUpdatetestprocess.Start()
+                    readmasterUpdatetestprocess.WaitForExit()
+                    exitCode = readmasterUpdatetestprocess.ExitCode
+                End Using
 
                 Dim docNode As New Node
-                If readmasterUpdatetestprocess.ExitCode = 0 Then
+                If exitCode = 0 Then
                     AdvTree_SpecList.Nodes.Clear()
 
                     Dim docFile As New Xml.XmlDocument
