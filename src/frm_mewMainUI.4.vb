@@ -121,11 +121,11 @@ Partial Public Class frm_mewMainUI
                                     End If
                                 Catch ex As Exception
                                     ' Any failure, including a clause with fewer than three child
-                                    ' elements, shows two message boxes and returns False, the
-                                    ' same result as "not found".
+                                    ' elements, shows two message boxes and skips just this
+                                    ' clause entry; the search goes on with the next one.
                                     MsgBox(ex.Message.ToString)
                                     MsgBox(ex.StackTrace.ToString)
-                                    Return False
+                                    Continue For
                                 End Try
 
                             Next
@@ -458,10 +458,8 @@ Partial Public Class frm_mewMainUI
 
     Private Sub reloadrevitKNTable()
 
-        ' BGWType is overwritten even when the worker is busy and the run is skipped.
-        BGWType = 2
-
         If BackgroundWorker1.IsBusy <> True Then
+            BGWType = 2
             ' Start the asynchronous operation.
             BackgroundWorker1.RunWorkerAsync()
         End If
