@@ -58,16 +58,16 @@ Partial Public Class frm_mewMainUI
                 }
 
         selNode.Tag = newkeyInfo
-        editedCell = selNode.Cells(2)
-        editedCellGUID = newkeyInfo.KeynoteGUID
 
         setNodeInfoDeleted(selNode, False)
         ' Dropping the fourth cell brings the node back to three cells, which
         ' CMS_KeynoteOP_Opening treats as not deleted.
         selNode.Cells.Remove(selNode.Cells(3))
-        BGWType = 3
-        ' The worker is started only when it is idle.
+        ' The worker is started only when it is idle; a running job keeps its cell, GUID and type.
         If Not BackgroundWorker1.IsBusy Then
+            editedCell = selNode.Cells(2)
+            editedCellGUID = newkeyInfo.KeynoteGUID
+            BGWType = 3
             BackgroundWorker1.RunWorkerAsync()
         End If
 

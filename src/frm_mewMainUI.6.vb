@@ -623,10 +623,9 @@ Partial Public Class frm_mewMainUI
 
         End If
 
-        BGWType = 0
-
         ' When the worker is already busy, this request is dropped, not queued.
         If BackgroundWorker1.IsBusy = False Then
+            BGWType = 0
             BackgroundWorker1.RunWorkerAsync()
         End If
 

@@ -131,20 +131,18 @@ Partial Public Class frm_mewMainUI
                 CBIKNDoc.KeynoteGUID = ""
 
                 editedNode.Tag = CBIKNDoc
-                editedCellGUID = CBIKNDoc.KeynoteGUID
-                editedCell = e.Cell
             Else
                 'KeyNoteText
-                editedCell = editedNode.Cells(2)
                 editedNode.Cells(2).Text = txtFormater(editedNode.Cells(2).Text)
                 Dim UserCustomKNDoc As cl_kn_NextGenDoc = editedNode.Tag
-                editedCellGUID = UserCustomKNDoc.KeynoteGUID
                 UserCustomKNDoc.KeynoteText = editedNode.Cells(2).Text
             End If
             ' BGWType 3 is set before every upload start in this file. If BackgroundWorker1 is
-            ' already busy, no second run is queued.
-            BGWType = 3
+            ' already busy, no second run is queued, and the running job keeps its cell and GUID.
             If BackgroundWorker1.IsBusy <> True Then
+                editedCell = If(e.Cell.Name = "new", e.Cell, editedNode.Cells(2))
+                editedCellGUID = CType(editedNode.Tag, cl_kn_NextGenDoc).KeynoteGUID
+                BGWType = 3
                 BackgroundWorker1.RunWorkerAsync()
             End If
 
@@ -491,12 +489,11 @@ Partial Public Class frm_mewMainUI
 
                     setNodeInfoDeleted(selNode, True)
 
-                    editedCell = selNode.Cells(2)
-                    editedCellGUID = nodeData.KeynoteGUID
-
                     formatNodeTxt(selNode, "")
-                    BGWType = 3
                     If BackgroundWorker1.IsBusy <> True Then
+                        editedCell = selNode.Cells(2)
+                        editedCellGUID = nodeData.KeynoteGUID
+                        BGWType = 3
                         BackgroundWorker1.RunWorkerAsync()
                     End If
 
@@ -620,12 +617,11 @@ Partial Public Class frm_mewMainUI
 
                     setNodeInfoDeleted(selNode, True)
 
-                    editedCell = selNode.Cells(2)
-                    editedCellGUID = nodeData.KeynoteGUID
-
                     formatNodeTxt(selNode, "")
-                    BGWType = 3
                     If BackgroundWorker1.IsBusy <> True Then
+                        editedCell = selNode.Cells(2)
+                        editedCellGUID = nodeData.KeynoteGUID
+                        BGWType = 3
                         BackgroundWorker1.RunWorkerAsync()
                     End If
                 Else
@@ -635,12 +631,11 @@ Partial Public Class frm_mewMainUI
 
                     setNodeInfoDeleted(selNode, True)
 
-                    editedCell = selNode.Cells(2)
-                    editedCellGUID = nodeData.KeynoteGUID
-
                     formatNodeTxt(selNode, "")
-                    BGWType = 3
                     If BackgroundWorker1.IsBusy <> True Then
+                        editedCell = selNode.Cells(2)
+                        editedCellGUID = nodeData.KeynoteGUID
+                        BGWType = 3
                         BackgroundWorker1.RunWorkerAsync()
                     End If
 
@@ -756,19 +751,19 @@ Partial Public Class frm_mewMainUI
 
             editedKeyNoteValue.Text = newKNText
             editedKeynoteName.Text = newKNNumber
-            editedCell = selNode.Cells(2)
 
             ' The tag and the upload get the formatted cell text, not the raw newKNText.
             selNode.Cells(2).Text = txtFormater(selNode.Cells(2).Text)
 
             Dim UserCustomKNDoc2 As cl_kn_NextGenDoc = selNode.Tag
-            editedCellGUID = UserCustomKNDoc2.KeynoteGUID
 
             UserCustomKNDoc2.KeynoteText = selNode.Cells(2).Text
             UserCustomKNDoc2.KeynoteNo = selNode.Cells(1).Text
 
-            BGWType = 3
             If BackgroundWorker1.IsBusy <> True Then
+                editedCell = selNode.Cells(2)
+                editedCellGUID = UserCustomKNDoc2.KeynoteGUID
+                BGWType = 3
                 BackgroundWorker1.RunWorkerAsync()
             End If
 
