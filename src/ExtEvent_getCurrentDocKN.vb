@@ -13,7 +13,7 @@ Public Class ExtEvent_getCurrentDocKN
     End Sub
 
     Public Function GetName() As String Implements IExternalEventHandler.GetName
-        GetName = GetName
+        GetName = "ExtEvent_getCurrentDocKN"
     End Function
 
 End Class
