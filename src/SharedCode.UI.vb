@@ -15,14 +15,15 @@ Partial Public Module SharedCode
 
     ''' <summary>
     ''' The add-in's automatic formatting of keynote numbers and texts. A keynote is one line of the
-    ''' keynote table, so tabs and line breaks become spaces, and runs of spaces become one. Letter
-    ''' case is kept, so "Project Keynotes" stays as it is. Nothing gives "".
+    ''' keynote table, so line breaks become spaces, and runs of spaces become one. Tabs stay: the
+    ''' keynote file's lines pass through whole and keep their columns. Letter case is kept, so
+    ''' "Project Keynotes" stays as it is. Nothing gives "".
     ''' </summary>
     Public Function txtFormater(ByVal txt As String) As String
         If txt Is Nothing Then
             Return ""
         End If
-        txt = txt.Replace(vbCrLf, " ").Replace(vbCr, " ").Replace(vbLf, " ").Replace(vbTab, " ")
+        txt = txt.Replace(vbCrLf, " ").Replace(vbCr, " ").Replace(vbLf, " ")
         Do While txt.Contains("  ")
             txt = txt.Replace("  ", " ")
         Loop

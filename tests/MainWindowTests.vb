@@ -155,7 +155,7 @@ Public Class MainWindowTests
 
     <Theory>
     <InlineData("Project Keynotes", "Project Keynotes")>
-    <InlineData("Roofing" & vbTab & "sheet", "Roofing sheet")>
+    <InlineData("4211.1" & vbTab & "Roofing  sheet" & vbTab & "4211", "4211.1" & vbTab & "Roofing sheet" & vbTab & "4211")>
     <InlineData("Line one" & vbCrLf & "line two" & vbLf & "three", "Line one line two three")>
     <InlineData("Too   many  spaces ", "Too many spaces ")>
     <InlineData(Nothing, "")>
