@@ -237,117 +237,117 @@ Class frm_Main
 
                     Dim usrKn As Boolean = False
                     Using sr As New IO.StreamReader(SharedVars.docKNPathLoc)
-                    Dim strln As String
-
-                    strln = sr.ReadLine
-                    Do Until strln Is Nothing
-                        If strln = "#Masterspec Specific Keynotes" Then
-                            Dim msXMLDoc As New XmlDocument
-                            ' The export is expected beside the keynote file under a fixed name.
-                            ' If it is missing, Load throws and the catch ends the rebuild.
-                            msXMLDoc.Load(IO.Path.GetDirectoryName(SharedVars.docKNPathLoc) & "\mspecSpecexport.xml")
-                            Dim sections As XmlNodeList = msXMLDoc.SelectNodes("SpecDataResponse/SpecData/Specification/WorkSections")
-
-
-                            ' The tree is cleared only when the spec header is found. A file
-                            ' without it leaves whatever the caller put in the tree.
-                            TView.Items.Clear()
-                            Dim msNode = New TreeViewItem
-                            msNode.Header = "MasterKeyver2 Keynotes"
-                            AddHandler msNode.PreviewMouseDown, AddressOf expandOnMouseCLick
-
-
-                            TView.Items.Add(msNode)
-                            masterKNNode = msNode
-                            For Each wsChildNode As XmlNode In sections
-                                For Each chlounode As XmlNode In wsChildNode.ChildNodes
-                                    Dim paramList As New List(Of String)
-                                    For Each paramChild As XmlElement In chlounode.ChildNodes
-                                        paramList.Add(paramChild.InnerText)
-                                    Next
-                                    Dim tmp As New TreeViewItem
-                                    tmp.Header = paramList(1) & paramList(2) & " - " & paramList(3)
-
-
-                                    tmp.Tag = paramList(1) & paramList(2)
-
-                                    msNode.Items.Add(tmp)
-                                    For Each chlounode2 As XmlNode In chlounode.ChildNodes
-
-                                        If chlounode2.Name = "Clauses" Then
-                                            For Each chloounone As XmlNode In chlounode2.ChildNodes
-                                                Dim clauseList As New List(Of String)
-                                                For Each paramChild As XmlElement In chloounone.ChildNodes
-                                                    clauseList.Add(paramChild.InnerText)
-                                                Next
-                                                Dim tmpClause As New TreeViewItem
-
-                                                ' The clause tag holds section GUID, clause GUID and
-                                                ' the "4."-prefixed number, in that order.
-                                                tmpClause.Header = "4." & clauseList(1) & " " & clauseList(2)
-                                                Dim tagL As New List(Of String)
-                                                tagL.Add(paramList(0))
-                                                tagL.Add(clauseList(0))
-                                                tagL.Add("4." & clauseList(1))
-                                                tmpClause.Tag = tagL
-                                                AddHandler tmpClause.PreviewMouseLeftButtonDown, AddressOf clauseNodeMouseDown
-                                                tmp.Items.Add(tmpClause)
-
-
-                                            Next
-                                        End If
-                                    Next
-                                Next
-                            Next
-
-                            Dim tmp2 = New TreeViewItem
-                            tmp2.Header = "User Keynotes"
-                            TView.Items.Add(tmp2)
-                            UserKNNode = tmp2
-
-
-                        End If
-
-                        If usrKn = True Then
-                            Dim strlnParts() As String = Strings.Split(strln, vbTab)
-                            Dim cName As String = strlnParts(0)
-                            Dim cNumber As String = Nothing
-                            Dim cText As String = Nothing
-                            If strlnParts.Count > 1 Then
-                                cNumber = strlnParts(1)
-                                If strlnParts.Count > 2 Then cText = strlnParts(2)
-                            End If
-
-                            If cNumber = "" Then
-
-                                Dim tmpNode As New TreeViewItem
-
-                                tmpNode.Header = cName
-                                Dim tmp As New List(Of String)
-                                tmp.Add(cName)
-                                tmp.Add(cNumber)
-                                tmp.Add(cText)
-                                tmpNode.Tag = tmp
-                                tmpNode.ContextMenu = BuildMenu()
-                                AddHandler tmpNode.Expanded, AddressOf cKNExpanded_click
-                                AddHandler tmpNode.PreviewMouseLeftButtonDown, AddressOf clauseUserNodeMouseDown
-
-
-                                UserKNNode.Items.Add(tmpNode)
-                                tmpNode.Items.Add(dummyTag)
-
-                            End If
-
-                        End If
-                        ' The user header is tested after the keynote branch, so the header line
-                        ' itself never becomes a node; only the lines after it do.
-                        If strln = "#User Specific Keynotes" Then
-                            usrKn = True
-                        End If
+                        Dim strln As String
 
                         strln = sr.ReadLine
+                        Do Until strln Is Nothing
+                            If strln = "#Masterspec Specific Keynotes" Then
+                                Dim msXMLDoc As New XmlDocument
+                                ' The export is expected beside the keynote file under a fixed name.
+                                ' If it is missing, Load throws and the catch ends the rebuild.
+                                msXMLDoc.Load(IO.Path.GetDirectoryName(SharedVars.docKNPathLoc) & "\mspecSpecexport.xml")
+                                Dim sections As XmlNodeList = msXMLDoc.SelectNodes("SpecDataResponse/SpecData/Specification/WorkSections")
 
-                    Loop
+
+                                ' The tree is cleared only when the spec header is found. A file
+                                ' without it leaves whatever the caller put in the tree.
+                                TView.Items.Clear()
+                                Dim msNode = New TreeViewItem
+                                msNode.Header = "MasterKeyver2 Keynotes"
+                                AddHandler msNode.PreviewMouseDown, AddressOf expandOnMouseCLick
+
+
+                                TView.Items.Add(msNode)
+                                masterKNNode = msNode
+                                For Each wsChildNode As XmlNode In sections
+                                    For Each chlounode As XmlNode In wsChildNode.ChildNodes
+                                        Dim paramList As New List(Of String)
+                                        For Each paramChild As XmlElement In chlounode.ChildNodes
+                                            paramList.Add(paramChild.InnerText)
+                                        Next
+                                        Dim tmp As New TreeViewItem
+                                        tmp.Header = paramList(1) & paramList(2) & " - " & paramList(3)
+
+
+                                        tmp.Tag = paramList(1) & paramList(2)
+
+                                        msNode.Items.Add(tmp)
+                                        For Each chlounode2 As XmlNode In chlounode.ChildNodes
+
+                                            If chlounode2.Name = "Clauses" Then
+                                                For Each chloounone As XmlNode In chlounode2.ChildNodes
+                                                    Dim clauseList As New List(Of String)
+                                                    For Each paramChild As XmlElement In chloounone.ChildNodes
+                                                        clauseList.Add(paramChild.InnerText)
+                                                    Next
+                                                    Dim tmpClause As New TreeViewItem
+
+                                                    ' The clause tag holds section GUID, clause GUID and
+                                                    ' the "4."-prefixed number, in that order.
+                                                    tmpClause.Header = "4." & clauseList(1) & " " & clauseList(2)
+                                                    Dim tagL As New List(Of String)
+                                                    tagL.Add(paramList(0))
+                                                    tagL.Add(clauseList(0))
+                                                    tagL.Add("4." & clauseList(1))
+                                                    tmpClause.Tag = tagL
+                                                    AddHandler tmpClause.PreviewMouseLeftButtonDown, AddressOf clauseNodeMouseDown
+                                                    tmp.Items.Add(tmpClause)
+
+
+                                                Next
+                                            End If
+                                        Next
+                                    Next
+                                Next
+
+                                Dim tmp2 = New TreeViewItem
+                                tmp2.Header = "User Keynotes"
+                                TView.Items.Add(tmp2)
+                                UserKNNode = tmp2
+
+
+                            End If
+
+                            If usrKn = True Then
+                                Dim strlnParts() As String = Strings.Split(strln, vbTab)
+                                Dim cName As String = strlnParts(0)
+                                Dim cNumber As String = Nothing
+                                Dim cText As String = Nothing
+                                If strlnParts.Count > 1 Then
+                                    cNumber = strlnParts(1)
+                                    If strlnParts.Count > 2 Then cText = strlnParts(2)
+                                End If
+
+                                If cNumber = "" Then
+
+                                    Dim tmpNode As New TreeViewItem
+
+                                    tmpNode.Header = cName
+                                    Dim tmp As New List(Of String)
+                                    tmp.Add(cName)
+                                    tmp.Add(cNumber)
+                                    tmp.Add(cText)
+                                    tmpNode.Tag = tmp
+                                    tmpNode.ContextMenu = BuildMenu()
+                                    AddHandler tmpNode.Expanded, AddressOf cKNExpanded_click
+                                    AddHandler tmpNode.PreviewMouseLeftButtonDown, AddressOf clauseUserNodeMouseDown
+
+
+                                    UserKNNode.Items.Add(tmpNode)
+                                    tmpNode.Items.Add(dummyTag)
+
+                                End If
+
+                            End If
+                            ' The user header is tested after the keynote branch, so the header line
+                            ' itself never becomes a node; only the lines after it do.
+                            If strln = "#User Specific Keynotes" Then
+                                usrKn = True
+                            End If
+
+                            strln = sr.ReadLine
+
+                        Loop
                     End Using
                 End If
             End If
