@@ -326,9 +326,10 @@ nextLine:
             End If
 
             If cNode.Cells(2).Text.ToLower.Contains(searchStr.ToLower) Then
-                cNode.Cells(2).Text = cNode.Cells(2).Text.Replace(SharedCode.txtFormater(searchStr).ToLower, "<font color='red'><b><i>" + SharedCode.txtFormater(searchStr).ToLower + "</i></b></font>")
-                If SharedCode.txtFormater(searchStr) <> SharedCode.txtFormater(searchStr).ToLower Then cNode.Cells(2).Text = cNode.Cells(2).Text.Replace(SharedCode.txtFormater(searchStr), "<font color='red'><b><i>" + SharedCode.txtFormater(searchStr) + "</i></b></font>")
-                If StrConv(SharedCode.txtFormater(searchStr), vbProperCase) <> SharedCode.txtFormater(searchStr).ToLower And StrConv(SharedCode.txtFormater(searchStr), vbProperCase) <> SharedCode.txtFormater(searchStr) Then cNode.Cells(2).Text = cNode.Cells(2).Text.Replace(StrConv(SharedCode.txtFormater(searchStr), vbProperCase), "<font color='red'><b><i>" + StrConv(SharedCode.txtFormater(searchStr), vbProperCase) + "</i></b></font>")
+                Dim formattedStr As String = SharedCode.txtFormater(searchStr)
+                cNode.Cells(2).Text = cNode.Cells(2).Text.Replace(formattedStr.ToLower, "<font color='red'><b><i>" + formattedStr.ToLower + "</i></b></font>")
+                If formattedStr <> formattedStr.ToLower Then cNode.Cells(2).Text = cNode.Cells(2).Text.Replace(formattedStr, "<font color='red'><b><i>" + formattedStr + "</i></b></font>")
+                If StrConv(formattedStr, vbProperCase) <> formattedStr.ToLower And StrConv(formattedStr, vbProperCase) <> formattedStr Then cNode.Cells(2).Text = cNode.Cells(2).Text.Replace(StrConv(formattedStr, vbProperCase), "<font color='red'><b><i>" + StrConv(formattedStr, vbProperCase) + "</i></b></font>")
 
             End If
 
