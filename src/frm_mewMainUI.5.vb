@@ -292,7 +292,8 @@ nextLine:
     ''' Highlighting uses DotNetBar text markup. Replace is case-sensitive, so only the lower, upper
     ''' (in a keynote's text: as typed) and proper-case spellings of the search text are wrapped.
     ''' For "wall" that is "wall", "WALL" and "Wall", while "wALL" stays plain. The search text must
-    ''' not be empty, because String.Replace throws on an empty old value.
+    ''' not be empty, because String.Replace throws on an empty old value. A spelling equal to one
+    ''' already wrapped is skipped, so no match is wrapped twice.
     ''' </summary>
     Private Sub colourSearchNode(cNode As DevComponents.AdvTree.Node, isProject As Boolean)
 
@@ -304,8 +305,8 @@ nextLine:
             tmpMSearch = MaskedTextBoxAdv2
             searchStr = tmpMSearch.Text
             cNode.Text = cNode.Text.Replace(tmpMSearch.Text.ToLower, "<font color='blue'><b>" + tmpMSearch.Text.ToLower + "</b></font>")
-            cNode.Text = cNode.Text.Replace(tmpMSearch.Text.ToUpper, "<font color='blue'><b>" + tmpMSearch.Text.ToUpper + "</b></font>")
-            cNode.Text = cNode.Text.Replace(StrConv(tmpMSearch.Text, vbProperCase), "<font color='blue'><b>" + StrConv(tmpMSearch.Text, vbProperCase) + "</b></font>")
+            If tmpMSearch.Text.ToUpper <> tmpMSearch.Text.ToLower Then cNode.Text = cNode.Text.Replace(tmpMSearch.Text.ToUpper, "<font color='blue'><b>" + tmpMSearch.Text.ToUpper + "</b></font>")
+            If StrConv(tmpMSearch.Text, vbProperCase) <> tmpMSearch.Text.ToLower And StrConv(tmpMSearch.Text, vbProperCase) <> tmpMSearch.Text.ToUpper Then cNode.Text = cNode.Text.Replace(StrConv(tmpMSearch.Text, vbProperCase), "<font color='blue'><b>" + StrConv(tmpMSearch.Text, vbProperCase) + "</b></font>")
 
 
         Else

@@ -215,6 +215,9 @@ Public Class MainWindowTests
         ui.MaskedTextBoxAdv2.Text = "river"
         ui.MaskedTextBoxAdv2.PerformButtonCustomClick()
         Assert.Equal("Being Edited,Completed(<font color='blue'><b>River</b></font>side School(Landscape)),Archived", TreeText(ui.AdvTree_SpecList.Nodes(0).Nodes))
+        ui.MaskedTextBoxAdv2.Text = "s"
+        ui.MaskedTextBoxAdv2.PerformButtonCustomClick()
+        Assert.Equal("Being Edited,Completed(River<font color='blue'><b>s</b></font>ide <font color='blue'><b>S</b></font>chool(Land<font color='blue'><b>s</b></font>cape)),Archived", TreeText(ui.AdvTree_SpecList.Nodes(0).Nodes))
         ui.MaskedTextBoxAdv2.PerformButtonClearClick()
         Assert.Equal("", ui.MaskedTextBoxAdv2.Text)
         specs = ui.AdvTree_SpecList.Nodes(0)
