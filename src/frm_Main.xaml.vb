@@ -933,6 +933,9 @@ skipClause:
                 TView.Items.Add(tmp2)
                 UserKNNode = tmp2
             Else
+                ' The file keeps its user section, so the lines a caller captured are not
+                ' appended to it a second time.
+                customClausesToBeKept.Clear()
 
                 If SharedCode.IsConnectionAvailable() Then
 
