@@ -422,9 +422,10 @@ Public Class ExtEvent
                 Logger(ex.Message.ToString())
             End Try
 
-            ' Runs whether or not the dialog was shown, so entries already in AuditlstToProcess
-            ' are applied anyway.
+            ' Runs whether or not the dialog was shown. The list is emptied once applied, so an
+            ' audit that is cancelled or needs no dialog applies nothing.
             processAuditLst(doc)
+            AuditlstToProcess.Clear()
         End If
         NewReconcileClicked = False
 
