@@ -224,6 +224,7 @@ Public Class ExtApp
         End If
 
         SharedVars.mkServer = New ExtKNServer
+        service.AddServer(SharedVars.mkServer)
 
         SharedCode.Logger("Finshed setting up Updaters")
 
