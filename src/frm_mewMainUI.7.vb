@@ -97,10 +97,10 @@ Partial Public Class frm_mewMainUI
                 progressMessageTxt = "Connecting to NextGen server."
                 BackgroundWorker1.ReportProgress(0)
                 ' A failed download shows a message, but the remaining steps still run.
-                If downloadNextGenProjectKN(AdvTree_SpecList.SelectedNode.Tag) = True Then
+                If downloadNextGenProjectKN(SpecNode.Tag) = True Then
                     progressMessageTxt = "Reading Masterspec Keynotes."
                     BackgroundWorker1.ReportProgress(0)
-                    kn_NextGenDoc = get_KN_NextGenDoc(AdvTree_SpecList.SelectedNode.Tag)
+                    kn_NextGenDoc = get_KN_NextGenDoc(SpecNode.Tag)
                 Else
                     MsgBox("Failed")
                 End If
