@@ -1,6 +1,6 @@
 Public Class frm_knFileOutOfDate
     Private Sub frm_knFileOutOfDate_FormClosed(sender As Object, e As FormClosedEventArgs) Handles Me.FormClosed
-
+        SharedVars.notificationDiaShowing = False
     End Sub
 
     Private Sub Button1_Click(sender As Object, e As EventArgs) Handles Button1.Click

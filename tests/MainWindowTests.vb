@@ -143,8 +143,12 @@ Public Class MainWindowTests
         SharedCode.showKNOutOfDateDialog()
         Dim notices = Application.OpenForms.OfType(Of frm_knFileOutOfDate)().ToList()
         Assert.Single(notices)
+        ' Closed with its close button, the notice shows again when the file changes next.
         notices(0).PerformCloseButtonClick()
-        SharedVars.notificationDiaShowing = False
+        SharedCode.showKNOutOfDateDialog()
+        notices = Application.OpenForms.OfType(Of frm_knFileOutOfDate)().ToList()
+        Assert.Single(notices)
+        notices(0).PerformCloseButtonClick()
 
         Dim connect As Boolean = False
         AnswerModal(Sub() connect = New frm_UpgradeFromVer1Warning().run(), "frm_UpgradeFromVer1Warning", Sub(f) CType(f, frm_UpgradeFromVer1Warning).Btn_Connect2MK2.PerformClick())
