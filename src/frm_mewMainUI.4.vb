@@ -399,8 +399,9 @@ Partial Public Class frm_mewMainUI
                                 SharedCode.Logger("Finished setting kn_NextGenDoc")
                             Else
                                 SharedCode.Logger("Did NOT find File => " & xmlPathstr & "\full_" & PgUIDVal & ".xml")
-                                ' Dates and kn_NextGenDoc are set only if both downloads succeed.
-                                ' Otherwise the previous values stay in place.
+                                ' Dates and kn_NextGenDoc are set only if both downloads succeed. A
+                                ' failed download leaves no keynotes and the table out of sync, so
+                                ' the previous project's keynotes are not reloaded into this one.
                                 If SharedCode.downloadNextGenProjectKN(PgUIDVal) Then
                                     SharedCode.Logger("returned from downloadNextGenProjectKN")
                                     If SharedCode.downloadNextGenProjectKNSmall(PgUIDVal, reloadSucceeded) Then
@@ -411,6 +412,9 @@ Partial Public Class frm_mewMainUI
                                         SharedVars.kn_NextGenDoc = SharedCode.get_KN_NextGenDoc(PgUIDVal)
                                         SharedCode.Logger("Finished setting kn_NextGenDoc")
                                     End If
+                                Else
+                                    SharedVars.kn_NextGenDoc = New List(Of cl_kn_NextGenDoc)
+                                    SharedVars.wasReloadSucessfull = False
                                 End If
                             End If
 

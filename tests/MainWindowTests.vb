@@ -343,6 +343,9 @@ Public Class MainWindowTests
         Dim school = tower.Application.OpenDocument("C:\Projects\School.rvt")
         SharedVars.formapp.ActivateView(school)
         shared_API_mods.setSpecGUIDtoProject("9d4b7e20-5c3a-4f18-b6e2-2a3b4c5d6e02", "Riverside School - Landscape")
+        Dim office = tower.Application.OpenDocument("C:\Projects\Office.rvt")
+        SharedVars.formapp.ActivateView(office)
+        shared_API_mods.setSpecGUIDtoProject("9d4b7e20-5c3a-4f18-b6e2-2a3b4c5d6e09", "Quay Offices - Interiors")
         SharedVars.formapp.ActivateView(tower)
         AddHandler SharedVars.sharedUIApp.ViewActivated, AddressOf ui.Application_ViewActivated
         ' Linked earlier in this session (a service call under the held context would wait out its timeout).
@@ -352,6 +355,11 @@ Public Class MainWindowTests
         WithoutWorkerEnd(Sub() SharedVars.formapp.ActivateView(school))
         ui.Timer_RefreshCheck.Stop()
         Assert.Equal({"3521", "Project Keynotes"}, Numbers(ui.AdvTree_KNTree.Nodes))
+        ' A specification that cannot be downloaded leaves no keynotes of the project before.
+        WithoutWorkerEnd(Sub() SharedVars.formapp.ActivateView(office))
+        ui.Timer_RefreshCheck.Stop()
+        Assert.Equal({}, Numbers(ui.AdvTree_KNTree.Nodes))
+        Assert.False(SharedVars.wasReloadSucessfull)
     End Sub
 
     <Fact>
