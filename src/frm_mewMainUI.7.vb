@@ -179,6 +179,9 @@ Partial Public Class frm_mewMainUI
                     Dim xmlDoc As New Xml.XmlDocument
                     ' Spaces in the instance GUID become '*' in this folder name.
                     Dim tempDir As String = My.Computer.FileSystem.SpecialDirectories.Temp & "\masterKey\" & RevitInstanceGUID.Replace(" ", "*")
+                    ' The cached specification lacks this change, so the next switch to the
+                    ' project downloads it again.
+                    File.Delete(tempDir & "\full_" & readPGUIDData("") & ".xml")
 
                     Dim keyNoteCusotm As New List(Of cl_kn_NextGenDoc)
                     xmlDoc.Load(tempDir + "\CBIKeyNoteReturn.xml")
