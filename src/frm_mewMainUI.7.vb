@@ -400,6 +400,8 @@ Partial Public Class frm_mewMainUI
                 keynoteString = keynoteString.Replace("<FONT COLOR=" & Chr(34) & "#FC973D" & Chr(34) & ">", "")
                 keynoteString = keynoteString.Replace("</font>", "")
                 keynoteString = keynoteString.Replace("</FONT>", "")
+                keynoteString = keynoteString.Replace("<font color='red'><b><i>", "")
+                keynoteString = keynoteString.Replace("</i></b>", "")
 
                 Dim keynoteTextString As String = e.Cell.Parent.Cells(2).Text.Replace("<font color='blue'> - ", "")
                 keynoteTextString = keynoteTextString.Replace("<FONT COLOR='BLUE'> - ", "")
@@ -407,6 +409,8 @@ Partial Public Class frm_mewMainUI
                 keynoteTextString = keynoteTextString.Replace("<FONT COLOR=" & Chr(34) & "#FC973D" & Chr(34) & "> - ", "")
                 keynoteTextString = keynoteTextString.Replace("</font>", "")
                 keynoteTextString = keynoteTextString.Replace("</FONT>", "")
+                keynoteTextString = keynoteTextString.Replace("<font color='red'><b><i>", "")
+                keynoteTextString = keynoteTextString.Replace("</i></b>", "")
                 ' The keynote being edited is left out of the list, so its unchanged number is not
                 ' treated as a duplicate.
                 For Each knn In kn_NextGenDoc

@@ -707,6 +707,8 @@ Partial Public Class frm_mewMainUI
 
         Keynote = Keynote.Replace("</font>", "")
         Keynote = Keynote.Replace("</FONT>", "")
+        Keynote = Keynote.Replace("<font color='red'><b><i>", "")
+        Keynote = Keynote.Replace("</i></b>", "")
 
         Dim KeynoteText As String = selNode.Cells(2).Text.Replace("<font color='blue'> - ", "")
         KeynoteText = KeynoteText.Replace("<FONT COLOR='BLUE'> - ", "")
