@@ -350,14 +350,18 @@ Partial Public Class frm_mewMainUI
         SharedBol = False
         Dim parentKN As Node = Nothing
         Dim parentkn1 As cl_kn_NextGenDoc
-        ' Editable cells sit on keynote nodes under a clause. Any error while reaching that clause
-        ' cancels the edit.
+        ' Editable cells sit on keynote nodes under a clause. A top-level node, which has no node
+        ' above it, or any error while reaching that clause cancels the edit.
         Try
             parentKN = e.Cell.Parent.Parent
         Catch ex As Exception
             e.Cancel = True
             Exit Sub
         End Try
+        If parentKN Is Nothing Then
+            e.Cancel = True
+            Exit Sub
+        End If
         parentkn1 = parentKN.Tag
         ' A clause without text allows only its Reinstate and Add Keynote cells to be edited.
         If parentkn1.KeynoteText = "" Then
