@@ -559,7 +559,7 @@ Partial Public Class frm_mewMainUI
 
         Logger("finished reconciling elements.")
 
-        setBackColour()
+        Me.Invoke(Sub() setBackColour())
 
     End Sub
 
