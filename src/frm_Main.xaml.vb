@@ -472,9 +472,9 @@ skip:
 
     End Sub
     ''' <summary>
-    ''' frm_addKN.addKN returns "name*number*level", or Nothing when cancelled. Level "1" adds under
-    ''' the selected node's grandparent, "2" as a child of the selected node, and anything else as a
-    ''' sibling.
+    ''' frm_addKN.addKN returns "name*number*level", or Nothing when cancelled; a '*' inside the
+    ''' number stays in it. Level "1" adds under the selected node's grandparent, "2" as a child of
+    ''' the selected node, and anything else as a sibling.
     ''' </summary>
     Private Sub addKN_Click(sender As Object, e As RoutedEventArgs)
         Try
@@ -489,8 +489,8 @@ skip:
 
                 Dim strParams() As String = Strings.Split(json, "*")
                 Dim clausetName As String = strParams(0)
-                Dim clauseNumber As String = strParams(1)
-                Dim level As String = strParams(2)
+                Dim clauseNumber As String = String.Join("*", strParams, 1, strParams.Length - 2)
+                Dim level As String = strParams(strParams.Length - 1)
 
                 If level = "1" Then
                     Dim tmpparent As TreeViewItem = parentpNode.Parent

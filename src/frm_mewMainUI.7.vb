@@ -425,8 +425,8 @@ Partial Public Class frm_mewMainUI
                 Dim editKN As String = editKNfrm.editKN(keynoteString, keynoteTextString, exsitngKeynotes, "Edit Specification Keynote", False, False)
                 If editKN IsNot Nothing Then
                     ' The dialog returns "number*text". If there is no '*', the text stays empty.
-                    ' Only the part between the first and second '*' is kept as text.
-                    Dim splitKN() As String = Split(editKN, "*")
+                    ' Everything after the first '*' is the text.
+                    Dim splitKN() As String = Split(editKN, "*", 2)
                     Dim keyNote As String = splitKN(0)
                     Dim keyNoteText As String = ""
                     Try
@@ -509,7 +509,7 @@ Partial Public Class frm_mewMainUI
                     Dim editKNfrm As New frm_editKN
                     Dim editKN As String = editKNfrm.editKN(Nothing, Nothing, exsitngKeynotes, "Add Specification Keynote", False, True)
                     If editKN IsNot Nothing Then
-                        Dim splitKN() As String = Split(editKN, "*")
+                        Dim splitKN() As String = Split(editKN, "*", 2)
                         Dim keyNote As String = splitKN(0)
                         Dim keyNoteText As String = ""
                         Try

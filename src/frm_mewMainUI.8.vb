@@ -741,9 +741,9 @@ Partial Public Class frm_mewMainUI
 
         If Not results Is Nothing Then
             ' The editor returns "number*text". For example, "A10*Concrete" gives A10 and
-            ' Concrete. A star inside the text cuts result(1) at that star. Nothing means the edit
-            ' was cancelled.
-            Dim result() As String = Split(results, "*")
+            ' Concrete. A star inside the text stays in result(1). Nothing means the edit was
+            ' cancelled.
+            Dim result() As String = Split(results, "*", 2)
             Dim newKNNumber As String = result(0)
             Dim newKNText As String = result(1)
 
