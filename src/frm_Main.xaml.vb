@@ -518,9 +518,10 @@ skip:
                     tmpNode.Items.Add(dummyTag)
                     orderSubNodes(parentpNode)
 
-                    ' Appended at the end of the file, so it lands in the last section, which is
-                    ' the user section when one exists.
+                    ' Appended at the end of the file, so it lands in the last section. A spec
+                    ' file without a user section gets its header first, or a refresh drops the line.
                     Dim sw As New StreamWriter(SharedVars.docKNPathLoc, True)
+                    If allKNLines.Count > 0 AndAlso allKNLines(0) = "#Masterspec Specific Keynotes" AndAlso Not allKNLines.Contains("#User Specific Keynotes") Then sw.WriteLine("#User Specific Keynotes")
                     sw.WriteLine(clausetName + vbTab + clauseNumber + vbTab + parentpNode.Tag(0))
                     sw.Close()
                     SharedCode.showKNOutOfDateDialog()
@@ -550,8 +551,9 @@ skip:
     End Sub
 
     ''' <summary>
-    ''' Appends the user header and the chosen file's tabbed lines to the current keynote file; the
-    ''' chosen file is only read.
+    ''' Appends the chosen file's tabbed lines to the current keynote file, under a user header when
+    ''' it has none yet, as a refresh keeps only the lines after the last one; the chosen file is
+    ''' only read.
     ''' </summary>
     Private Sub importKNFile_Click(sender As Object, e As RoutedEventArgs)
         Try
@@ -565,7 +567,7 @@ skip:
 
             If rslt = True Then
                 Dim sw As New StreamWriter(SharedVars.docKNPathLoc, True)
-                sw.WriteLine("#User Specific Keynotes")
+                If Not allKNLines.Contains("#User Specific Keynotes") Then sw.WriteLine("#User Specific Keynotes")
 
 
                 Dim tmp As New List(Of String)
@@ -946,11 +948,13 @@ skipClause:
 
             End If
 
-            ' The merge appends the user header and every line of the -bak copy, comments
-            ' included. Lines with an empty second field also become root nodes.
+            ' The merge appends the user header and every line of the -bak copy but its own user
+            ' header, comments included. Lines with an empty second field also become root nodes.
             If newDoc = True Then
 
                 If SharedCode.TD_MergeQuestion Then
+                    ' The -bak copy already holds any user section, so it is not appended twice.
+                    customClausesToBeKept.Clear()
 
                     Dim sw As New StreamWriter(SharedVars.docKNPathLoc, True)
                     sw.WriteLine("#User Specific Keynotes")
@@ -996,7 +1000,7 @@ skipClause:
                             tmpNode.Items.Add(dummyTag)
 
                         End If
-                        sw.WriteLine(SharedCode.txtFormater(ln))
+                        If ln <> "#User Specific Keynotes" Then sw.WriteLine(SharedCode.txtFormater(ln))
                         ln = sr.ReadLine
 
                     Loop
