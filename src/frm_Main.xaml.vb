@@ -414,7 +414,8 @@ Class frm_Main
 
                 listToDelete.Clear()
                 ' The file line is rebuilt from the Tag as three tab-joined fields and must match
-                ' a file line exactly. A line with other spacing or extra fields is not removed.
+                ' a file line, trailing tabs aside. A line with other spacing or extra fields is not
+                ' removed.
                 listToDelete.Add(selNode.Tag(0) + vbTab + selNode.Tag(1) + vbTab + selNode.Tag(2))
                 getTVItoDelete(selNode)
 
@@ -427,7 +428,7 @@ Class frm_Main
                 strLine = copy.ReadLine
                 Do Until strLine Is Nothing
                     For Each li In listToDelete
-                        If li = strLine Then
+                        If li.TrimEnd(ControlChars.Tab) = strLine.TrimEnd(ControlChars.Tab) Then
                             strLine = copy.ReadLine
                             ' Jumps past the write to the loop end; the next line has already been
                             ' read.
@@ -670,7 +671,9 @@ skip:
                     clauseNumber = lineParts(1)
                     If lineParts.Count > 2 Then cText = lineParts(2)
                 End If
-                If cText = pNode.Tag(0) Then
+                ' A node with an empty key, such as a blank line, has no children; "" would match
+                ' every line without a parent, the blank line itself included.
+                If pNode.Tag(0) <> "" AndAlso cText = pNode.Tag(0) Then
 
                     Dim tmpNode As New TreeViewItem
 
