@@ -360,7 +360,9 @@ Public Class ExtApp
 
     Public Function Application_DocumentOpened(sender As Object, args As DocumentOpenedEventArgs)
         Try
-            SharedCode.Logger("Doc Opened => " + args.Document.PathName)
+            ' A failed or cancelled open brings no document; the server removed at opening is
+            ' still added back below.
+            SharedCode.Logger("Doc Opened => " + If(args.Document Is Nothing, "", args.Document.PathName))
 
             Dim m_app As Autodesk.Revit.ApplicationServices.Application = TryCast(sender, Autodesk.Revit.ApplicationServices.Application)
             Try
