@@ -87,7 +87,9 @@ Public Class IDropEvent
                 document.Selection.SetElementIds(New List(Of Autodesk.Revit.DB.ElementId))
 
                 If editMode Then
-
+                    ' Edit mode adds no tag, so the tags updater would otherwise keep the dropped
+                    ' node for the next tag the user places.
+                    SharedVars.SharedDroppedNode = Nothing
                     adduserKeynotes(document)
 
                 Else

@@ -85,12 +85,15 @@ Public Class RevitSideTests
         Dim s = Start()
         Dim tag = Create(s.Doc, BuiltInCategory.OST_KeynoteTags)
         Dim node = KNNode("04.10")
+        SharedVars.SharedDroppedNode = node
         s.UIApp.ActiveUIDocument.Selection.PendingPicks.Add(tag.Id)
         UIApplication.DoDragDrop(node, New IDropEvent With {.selNode = node, .editMode = True})
 
         For Each bip In {BuiltInParameter.KEYNOTE_TEXT, BuiltInParameter.KEYNOTE_NUMBER, BuiltInParameter.KEYNOTE_PARAM}
             Assert.Equal("04.10", tag.Parameter(bip).AsString())
         Next
+        ' A tag the user places afterwards with Revit's own tool keeps its own keynote.
+        Assert.Equal("", Create(s.Doc, BuiltInCategory.OST_KeynoteTags).Parameter(BuiltInParameter.KEYNOTE_NUMBER).AsString())
     End Sub
 
     <Fact>
