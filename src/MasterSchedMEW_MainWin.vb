@@ -253,6 +253,7 @@ Partial Public Class frm_mewMainUI
 
         getProjectListFromNextGen(False)
         manRefreshBtnClick = True
+        wasReloadSucessfull = False
         Dim projGUID As String
         Dim pgName As String = ""
         projGUID = readPGUIDData(pgName)

@@ -560,6 +560,7 @@ Partial Public Class frm_mewMainUI
 
         SharedCode.getProjectListFromNextGen(False)
         manRefreshBtnClick = True
+        wasReloadSucessfull = False
         Dim PGUID As String
         Dim noData As String = ""
         PGUID = SharedCode.readPGUIDData(noData)
