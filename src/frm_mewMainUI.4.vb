@@ -396,12 +396,14 @@ Partial Public Class frm_mewMainUI
                                 SharedVars.mk_LocalSideDataUpdated = xdoc.Element("DateUpdated").Value.ToString
                                 SharedCode.Logger("Going to set kn_NextGenDoc")
                                 SharedVars.kn_NextGenDoc = SharedCode.get_KN_NextGenDoc(PgUIDVal)
+                                SharedVars.wasReloadSucessfull = True
                                 SharedCode.Logger("Finished setting kn_NextGenDoc")
                             Else
                                 SharedCode.Logger("Did NOT find File => " & xmlPathstr & "\full_" & PgUIDVal & ".xml")
                                 ' Dates and kn_NextGenDoc are set only if both downloads succeed. A
                                 ' failed download leaves no keynotes and the table out of sync, so
-                                ' the previous project's keynotes are not reloaded into this one.
+                                ' the previous project's keynotes are not reloaded into this one;
+                                ' a project whose keynotes are read is in sync again.
                                 If SharedCode.downloadNextGenProjectKN(PgUIDVal) Then
                                     SharedCode.Logger("returned from downloadNextGenProjectKN")
                                     If SharedCode.downloadNextGenProjectKNSmall(PgUIDVal, reloadSucceeded) Then
@@ -410,6 +412,7 @@ Partial Public Class frm_mewMainUI
                                         SharedVars.mk_LocalSideDataUpdated = xdoc.Element("DateUpdated").Value.ToString
                                         SharedCode.Logger("Going to set kn_NextGenDoc")
                                         SharedVars.kn_NextGenDoc = SharedCode.get_KN_NextGenDoc(PgUIDVal)
+                                        SharedVars.wasReloadSucessfull = True
                                         SharedCode.Logger("Finished setting kn_NextGenDoc")
                                     End If
                                 Else

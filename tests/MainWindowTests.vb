@@ -360,6 +360,9 @@ Public Class MainWindowTests
         ui.Timer_RefreshCheck.Stop()
         Assert.Equal({}, Numbers(ui.AdvTree_KNTree.Nodes))
         Assert.False(SharedVars.wasReloadSucessfull)
+        WithoutWorkerEnd(Sub() SharedVars.formapp.ActivateView(school))
+        ui.Timer_RefreshCheck.Stop()
+        Assert.True(SharedVars.wasReloadSucessfull)
     End Sub
 
     <Fact>
