@@ -545,6 +545,7 @@ Partial Public Class frm_mewMainUI
                         ' keynote node and its clause through editedCell.Parent and Parent.Parent.
                         If BackgroundWorker1.IsBusy <> True Then
                             editedCell = newNode.Cells(2)
+                            editedCellGUID = kn2.KeynoteGUID
                             BGWType = 3
                             BackgroundWorker1.RunWorkerAsync()
                         End If
