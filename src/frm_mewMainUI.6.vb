@@ -391,34 +391,39 @@ Partial Public Class frm_mewMainUI
 
         End If
 
-        Dim sw As New System.IO.StreamWriter(filePath, False)
+        ' A file held open elsewhere, such as the last export still open in Excel, is reported.
+        Try
+            Dim sw As New System.IO.StreamWriter(filePath, False)
 
-        ' Rows marked DuplicateWS and deleted rows are skipped. Root keynotes get two
-        ' tab-separated columns, and others get a third holding the parent, e.g.
-        ' "A1.1<tab>Text<tab>A1".
-        For Each kn As cl_kn_NextGenDoc In SharedVars.kn_NextGenDoc
+            ' Rows marked DuplicateWS and deleted rows are skipped. Root keynotes get two
+            ' tab-separated columns, and others get a third holding the parent, e.g.
+            ' "A1.1<tab>Text<tab>A1".
+            For Each kn As cl_kn_NextGenDoc In SharedVars.kn_NextGenDoc
 
-            If kn.KeynoteStatus <> "DuplicateWS" Then
+                If kn.KeynoteStatus <> "DuplicateWS" Then
 
-                If Not kn.KeynoteDeleted Then
+                    If Not kn.KeynoteDeleted Then
 
-                    If kn.KeynoteParant = "Root" Then
-                        sw.WriteLine(kn.KeynoteNo & vbTab & kn.KeynoteText)
-                    Else
-                        sw.WriteLine(kn.KeynoteNo & vbTab & kn.KeynoteText & vbTab & kn.KeynoteParant)
+                        If kn.KeynoteParant = "Root" Then
+                            sw.WriteLine(kn.KeynoteNo & vbTab & kn.KeynoteText)
+                        Else
+                            sw.WriteLine(kn.KeynoteNo & vbTab & kn.KeynoteText & vbTab & kn.KeynoteParant)
+                        End If
+
                     End If
 
                 End If
 
-            End If
+            Next
 
-        Next
+            ' The writer is closed before opening the file, so the content is flushed and the file
+            ' released for the associated program.
+            sw.Close()
 
-        ' The writer is closed before opening the file, so the content is flushed and the file
-        ' released for the associated program.
-        sw.Close()
-
-        Process.Start(filePath)
+            Process.Start(filePath)
+        Catch ex As Exception
+            shared_Error.errorReport(ex)
+        End Try
 
     End Sub
 
@@ -448,29 +453,33 @@ Partial Public Class frm_mewMainUI
 
         ' This writes the same tab-separated text as the text export, and only the extension
         ' differs.
-        Dim sw As New System.IO.StreamWriter(filePath, False)
+        Try
+            Dim sw As New System.IO.StreamWriter(filePath, False)
 
-        For Each kn As cl_kn_NextGenDoc In SharedVars.kn_NextGenDoc
+            For Each kn As cl_kn_NextGenDoc In SharedVars.kn_NextGenDoc
 
-            If kn.KeynoteStatus <> "DuplicateWS" Then
+                If kn.KeynoteStatus <> "DuplicateWS" Then
 
-                If Not kn.KeynoteDeleted Then
+                    If Not kn.KeynoteDeleted Then
 
-                    If kn.KeynoteParant = "Root" Then
-                        sw.WriteLine(kn.KeynoteNo & vbTab & kn.KeynoteText)
-                    Else
-                        sw.WriteLine(kn.KeynoteNo & vbTab & kn.KeynoteText & vbTab & kn.KeynoteParant)
+                        If kn.KeynoteParant = "Root" Then
+                            sw.WriteLine(kn.KeynoteNo & vbTab & kn.KeynoteText)
+                        Else
+                            sw.WriteLine(kn.KeynoteNo & vbTab & kn.KeynoteText & vbTab & kn.KeynoteParant)
+                        End If
+
                     End If
 
                 End If
 
-            End If
+            Next
 
-        Next
+            sw.Close()
 
-        sw.Close()
-
-        Process.Start(filePath)
+            Process.Start(filePath)
+        Catch ex As Exception
+            shared_Error.errorReport(ex)
+        End Try
 
     End Sub
 
