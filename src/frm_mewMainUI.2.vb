@@ -233,6 +233,9 @@ Partial Public Class frm_mewMainUI
 
     Sub refreshKBPalletteNew()
 
+        ' The rebuilt tree holds no search, so its nodes load their children again on expand.
+        Searching = False
+
         ' Only keynotes whose parent is "Root" become top-level nodes here.
         Dim modiablecutomZNotes = From knodes In kn_NextGenDoc Where knodes.KeynoteParant = "Root" Select knodes
 

@@ -396,6 +396,10 @@ Public Class MainWindowTests
         Assert.True(clause.Expanded)
         Assert.Equal(" - <font color='red'><b><i>Window</i></b></font> suites", clause.Cells(2).Text)
         Assert.Equal(1, clause.Nodes.Count)
+        ' A rebuild while the search is shown, as a refresh makes, loads children on expand again.
+        ui.refreshKBPalletteNew()
+        tree.ClickExpandButton(tree.Nodes(0))
+        Assert.Equal({"4211.1", "4211.2"}, Numbers(tree.Nodes(0).Nodes))
 
         ui.MaskedTextBoxAdv1.PerformButtonClearClick()
         Assert.False(SharedVars.Searching)
