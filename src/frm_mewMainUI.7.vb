@@ -96,13 +96,16 @@ Partial Public Class frm_mewMainUI
 
                 progressMessageTxt = "Connecting to NextGen server."
                 BackgroundWorker1.ReportProgress(0)
-                ' A failed download shows a message, but the remaining steps still run.
+                ' A failed download shows a message and, as a failed switch does, leaves no keynotes
+                ' and the table out of sync; the remaining steps still run.
                 If downloadNextGenProjectKN(SpecNode.Tag) = True Then
                     progressMessageTxt = "Reading Masterspec Keynotes."
                     BackgroundWorker1.ReportProgress(0)
                     kn_NextGenDoc = get_KN_NextGenDoc(SpecNode.Tag)
                 Else
                     MsgBox("Failed")
+                    kn_NextGenDoc = New List(Of cl_kn_NextGenDoc)
+                    wasReloadSucessfull = False
                 End If
                 Dim rvtPGUIDName As String = ""
                 readPGUIDData(rvtPGUIDName)
@@ -415,6 +418,7 @@ Partial Public Class frm_mewMainUI
                 keynoteTextString = keynoteTextString.Replace("</FONT>", "")
                 keynoteTextString = keynoteTextString.Replace("<font color='red'><b><i>", "")
                 keynoteTextString = keynoteTextString.Replace("</i></b>", "")
+                keynoteTextString = keynoteTextString.Replace("&&", "&")
                 ' The keynote being edited is left out of the list, so its unchanged number is not
                 ' treated as a duplicate.
                 For Each knn In kn_NextGenDoc
