@@ -96,12 +96,14 @@ Partial Public Class frm_mewMainUI
 
                 progressMessageTxt = "Connecting to NextGen server."
                 BackgroundWorker1.ReportProgress(0)
-                ' A failed download shows a message and, as a failed switch does, leaves no keynotes
-                ' and the table out of sync; the remaining steps still run.
+                ' As on a switch, a failed download shows a message and leaves no keynotes and the
+                ' table out of sync, and a good one brings the table in sync; the remaining steps
+                ' still run.
                 If downloadNextGenProjectKN(SpecNode.Tag) = True Then
                     progressMessageTxt = "Reading Masterspec Keynotes."
                     BackgroundWorker1.ReportProgress(0)
                     kn_NextGenDoc = get_KN_NextGenDoc(SpecNode.Tag)
+                    wasReloadSucessfull = True
                 Else
                     MsgBox("Failed")
                     kn_NextGenDoc = New List(Of cl_kn_NextGenDoc)
@@ -111,7 +113,8 @@ Partial Public Class frm_mewMainUI
                 readPGUIDData(rvtPGUIDName)
 
                 Me.Invoke(Sub() LabelX1.Text = rvtPGUIDName)
-                ' The resource is changed only after a reload that succeeded.
+                ' The resource is changed only while the table counts as in sync, as after a good
+                ' download above.
                 If wasReloadSucessfull = True Then
                     progressMessageTxt = "Changing Resource."
                     BackgroundWorker1.ReportProgress(0)
