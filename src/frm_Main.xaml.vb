@@ -849,6 +849,8 @@ skip:
 
                         IO.File.Copy(SharedVars.docKNPathLoc, SharedVars.docKNPathLoc.Replace(".txt", "-bak.txt"), True)
                         newDoc = True
+                        ' Its user lines come back only if the merge below is accepted.
+                        customClausesToBeKept.Clear()
 
                     End If
                 End If
@@ -1514,7 +1516,7 @@ skipClause:
     End Sub
     ''' <summary>
     ''' Replaces the user tree with a flat list of matching lines, without expansion or menus. Lines
-    ''' with fewer than three fields throw inside and are dropped by the empty catch. An empty
+    ''' with fewer than two fields throw inside and are dropped by the empty catch. An empty
     ''' search matches every line.
     ''' </summary>
     Private Sub searchUsernode()
@@ -1532,7 +1534,7 @@ skipClause:
                     Dim tmp As New List(Of String)
                     tmp.Add(array(0))
                     tmp.Add(array(1))
-                    tmp.Add(array(2))
+                    tmp.Add(If(array.Length > 2, array(2), Nothing))
                     tmpNode.Tag = tmp
                     AddHandler tmpNode.PreviewMouseLeftButtonDown, AddressOf clauseUserNodeMouseDown
 
