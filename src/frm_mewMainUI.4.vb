@@ -438,6 +438,8 @@ Partial Public Class frm_mewMainUI
                             SharedVars.mk_ServerSideDataUpdated = ""
                             SharedVars.mk_LocalSideDataUpdated = ""
                             SharedVars.kn_NextGenDoc.Clear()
+                            LabelX1.Text = "Project Unassigned to Specification"
+                            AdvTree_KNTree.Nodes.Clear()
                             SuperTabControl1.SelectedTab = SuperTabItem1
                             tab1Click()
 

@@ -363,6 +363,13 @@ Public Class MainWindowTests
         WithoutWorkerEnd(Sub() SharedVars.formapp.ActivateView(school))
         ui.Timer_RefreshCheck.Stop()
         Assert.True(SharedVars.wasReloadSucessfull)
+        ' A project never linked shows no specification and none of the keynotes before.
+        Dim shed = tower.Application.OpenDocument("C:\Projects\Shed.rvt")
+        WithoutWorkerEnd(Sub() SharedVars.formapp.ActivateView(shed))
+        WithoutWorkerEnd(Sub() ui.SuperTabItem2.PerformClick())
+        ui.Timer_RefreshCheck.Stop()
+        Assert.Equal("Project Unassigned to Specification", ui.LabelX1.Text)
+        Assert.Equal({}, Numbers(ui.AdvTree_KNTree.Nodes))
     End Sub
 
     <Fact>
