@@ -174,6 +174,9 @@ Partial Public Class frm_mewMainUI
                     If mk_ServerSideDataUpdated <> mk_LocalSideDataUpdated Then
                         If SharedCode.downloadNextGenProjectKN(PGUID) = True Then
                             kn_NextGenDoc = SharedCode.get_KN_NextGenDoc(PGUID)
+                        Else
+                            ' Not counted as the new version, so the next poll downloads again.
+                            mk_ServerSideDataUpdated = mk_LocalSideDataUpdated
                         End If
                     End If
 

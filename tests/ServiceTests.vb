@@ -113,6 +113,13 @@ Public Class ServiceTests
             spec.Root.Element("WorkSections").Element("WorkSection").Element("WorkSectionTitle").Value = "Roofing"
             spec.Root.Element("DateUpdated").Value = "2024-06-02T10:00:00.0000000"
             spec.Save(file)
+            ' A full copy that cannot be saved is not taken as the new version.
+            Dim full = IO.Path.Combine(IO.Path.GetTempPath(), "masterKey", SharedVars.RevitInstanceGUID.Replace(" ", "*"), "full_" & SpecA & ".xml")
+            IO.File.Delete(full)
+            IO.Directory.CreateDirectory(full)
+            poll()
+            IO.Directory.Delete(full)
+            Assert.Equal(SharedVars.mk_LocalSideDataUpdated, SharedVars.mk_ServerSideDataUpdated)
             poll()
             Assert.Equal("2024-06-02T10:00:00.0000000", SharedVars.mk_ServerSideDataUpdated)
             Assert.NotSame(before, SharedVars.kn_NextGenDoc)
