@@ -212,6 +212,7 @@ Partial Public Class frm_mewMainUI
                                     Dim keyN As New cl_kn_NextGenDoc
                                     keyN.KeynoteGUID = keyNote.SelectSingleNode("KeynoteGUID_Custom").InnerText
                                     keyN.KeynoteNo = keyNote.SelectSingleNode("KeynoteID_Custom").InnerText.ToUpper
+                                    keyN.ID = keyN.KeynoteNo
                                     keyN.KeynoteParant = txtFormater("Project Keynotes")
                                     keyN.KeynoteText = txtFormater(keyNote.SelectSingleNode("KeynoteText_Custom").InnerText)
                                     keyN.KeynoteType = "UserCustom"
@@ -251,6 +252,7 @@ Partial Public Class frm_mewMainUI
                                     Dim keyN As New cl_kn_NextGenDoc
                                     keyN.KeynoteGUID = keyNoteP.SelectSingleNode("KeynoteGUID").InnerText
                                     keyN.KeynoteNo = txtFormater(keyNoteP.SelectSingleNode("KeynoteID_Masterspec").InnerText)
+                                    keyN.ID = keyN.KeynoteNo
                                     keyN.KeynoteParant = parentKNMK.KeynoteNo
                                     keyN.KeynoteText = txtFormater(keyNoteP.SelectSingleNode("KeynoteText").InnerText)
                                     keyN.KeynoteType = "CBICustom"
