@@ -43,6 +43,8 @@ Partial Public Class frm_mewMainUI
         ' active again.
         selNode.Cells(2).Text = selNode.Cells(2).Text.Replace("<font color='silver'><i><strike> - ", "")
         selNode.Cells(2).Text = selNode.Cells(2).Text.Replace("</strike></i></font>", "")
+        selNode.Cells(1).Text = selNode.Cells(1).Text.Replace("<font color='silver'><i><strike>", "")
+        selNode.Cells(1).Text = selNode.Cells(1).Text.Replace("</strike></i></font>", "")
 
 
         Dim vpKeyInfo_2 As cl_kn_NextGenDoc = selNode.Tag

@@ -485,6 +485,8 @@ Partial Public Class frm_mewMainUI
             If e.Cell.Text = "<font color='blue'><u>  Reinstate</u></font>" Then
                 e.Cell.Parent.Cells(2).Text = e.Cell.Parent.Cells(2).Text.Replace("<font color='silver'><i><strike> - ", "")
                 e.Cell.Parent.Cells(2).Text = e.Cell.Parent.Cells(2).Text.Replace("</strike></i></font>", "")
+                e.Cell.Parent.Cells(1).Text = e.Cell.Parent.Cells(1).Text.Replace("<font color='silver'><i><strike>", "")
+                e.Cell.Parent.Cells(1).Text = e.Cell.Parent.Cells(1).Text.Replace("</strike></i></font>", "")
                 e.Cancel = True
                 Dim kn2 As cl_kn_NextGenDoc = e.Cell.Parent.Tag
                 Dim kn As New cl_kn_NextGenDoc

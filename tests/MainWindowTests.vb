@@ -437,6 +437,7 @@ Public Class MainWindowTests
         Assert.False(SharedVars.kn_NextGenDoc.First(Function(k) k.KeynoteNo = "4211.1.2").KeynoteDeleted)
         Assert.Equal(3, deleted.Cells.Count)
         Assert.DoesNotContain("strike", deleted.Cells(2).Text)
+        Assert.DoesNotContain("strike", deleted.Cells(1).Text)
         ' The menu also opens with no keynote selected.
         tree.SelectedNode = Nothing
         ui.CMS_KeynoteOP.Show(tree, Point.Empty)
