@@ -282,6 +282,8 @@ Partial Public Class frm_mewMainUI
                                   parentKN.Collapse()
                                   parentKN.Expand()
                               End Sub)
+                Else
+                    e.Result = "The keynote could not be uploaded to the NextGen server.|MasterKey Error"
                 End If
             End If
         End If
