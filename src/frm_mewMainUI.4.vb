@@ -298,6 +298,8 @@ Partial Public Class frm_mewMainUI
         Try
 
             Dim PrevDoc As Document = args.PreviousActiveView.Document
+            ' A family's activation loads nothing, so the project after one is always read again.
+            If PrevDoc.IsFamilyDocument Then Return False
             Dim CurrentDoc As Document = args.CurrentActiveView.Document
             Dim strPreviousGuid As String = SharedCode.readPGUIDDataFromNamedDoc(PrevDoc)
             Dim strPCurrentGuid As String = SharedCode.readPGUIDDataFromNamedDoc(CurrentDoc)
@@ -370,7 +372,7 @@ Partial Public Class frm_mewMainUI
                     SharedCode.Logger("Document Views are different.  MK going to get correct NextGen Document")
 
                     ' The keynote data is reloaded only when the stored project GUIDs of the two
-                    ' documents differ.
+                    ' documents differ, or when the previous one is a family.
                     If CheckDocGUIDS(args) = False Then
 
                         SharedCode.Logger("pGuids returned False")

@@ -370,6 +370,12 @@ Public Class MainWindowTests
         ui.Timer_RefreshCheck.Stop()
         Assert.Equal("Project Unassigned to Specification", ui.LabelX1.Text)
         Assert.Equal({}, Numbers(ui.AdvTree_KNTree.Nodes))
+        ' Coming to it through a family, whose activation loads nothing, does the same.
+        WithoutWorkerEnd(Sub() SharedVars.formapp.ActivateView(school))
+        WithoutWorkerEnd(Sub() SharedVars.formapp.ActivateView(tower.Application.OpenDocument("C:\Families\Door.rfa")))
+        WithoutWorkerEnd(Sub() SharedVars.formapp.ActivateView(shed))
+        ui.Timer_RefreshCheck.Stop()
+        Assert.Equal("Project Unassigned to Specification", ui.LabelX1.Text)
     End Sub
 
     <Fact>
