@@ -567,7 +567,9 @@ Partial Public Class frm_mewMainUI
                         Exit Sub
                     End If
                 Else
-                    e.Cell.Text = ""
+                    ' Only the Add Keynote cell opens empty; a keynote's text cell left plain by an
+                    ' earlier edit opens on its own text.
+                    If e.Cell.Name = "new" Then e.Cell.Text = ""
                 End If
             End If
 
