@@ -6,8 +6,8 @@ Public Class ExtEvent
     Implements Autodesk.Revit.UI.IExternalEventHandler
     ''' <summary>
     ''' Selects the branch in Execute: "isRevitIdol", "getMKElements", "getcurrentDocKN",
-    ''' "orphanExRevitElements", "changeResource", "writePGUID", "reloadResource" or
-    ''' "reconcileElements". Any other value only logs.
+    ''' "orphanExRevitElements", "changeResource", "writePGUID", "reloadResource",
+    ''' "reconcileElements" or "PostCommand". Any other value only logs.
     ''' </summary>
     Public bttonClick As String
     Public tView As System.Windows.Controls.TreeView
@@ -152,6 +152,10 @@ Public Class ExtEvent
                 SharedBol = False
             End Try
 
+        ElseIf bttonClick = "PostCommand" Then
+            Logger("ExtEvent => PostCommand")
+            ' Opens Revit's keynoting settings, whose Reload button the out-of-date notice points to.
+            app.PostCommand(Autodesk.Revit.UI.RevitCommandId.LookupPostableCommandId(Autodesk.Revit.UI.PostableCommand.KeynotingSettings))
         Else
             Logger("Finished Ext Event")
         End If

@@ -153,7 +153,8 @@ Namespace Autodesk.Revit.UI
         ''' <summary>A keynote command: the user picks an element (pending picks first, then the selection) and a keynote tag is placed on it in its own transaction; with nothing to pick the command is cancelled.</summary>
         Private Sub RunCommand(command As PostableCommand)
             Dim uidoc = ActiveUIDocument
-            If uidoc Is Nothing Then Return
+            ' Keynoting Settings opens Revit's own dialog, which the user answers; none is shown here.
+            If uidoc Is Nothing OrElse command = PostableCommand.KeynotingSettings Then Return
             Dim target = uidoc.Selection.TakePick(AddressOf CanBeKeynoted)
             If target Is Nothing Then Return
             Dim keySource = If(command = PostableCommand.ElementKeynote, "Element", If(command = PostableCommand.MaterialKeynote, "Material", "User"))
@@ -403,6 +404,7 @@ Namespace Autodesk.Revit.UI
         ElementKeynote = 1
         MaterialKeynote = 2
         UserKeynote = 3
+        KeynotingSettings = 4
     End Enum
 
     ''' <summary>Identifies a Revit command.</summary>
