@@ -139,6 +139,7 @@ Class frm_Main
                     strln = sr.ReadLine
                     Dim tmpTVI = New TreeViewItem
                     tmpTVI.Header = "Keynotes Loaded"
+                    tmpTVI.Tag = New List(Of String) From {"", "", ""}
                     TView.Items.Add(tmpTVI)
                     UserKNNode = tmpTVI
                     Do Until strln Is Nothing
@@ -302,6 +303,7 @@ Class frm_Main
 
                                 Dim tmp2 = New TreeViewItem
                                 tmp2.Header = "User Keynotes"
+                                tmp2.Tag = New List(Of String) From {"", "", ""}
                                 TView.Items.Add(tmp2)
                                 UserKNNode = tmp2
 
@@ -507,8 +509,8 @@ skip:
                 Dim tmp As New List(Of String)
                 tmp.Add(clausetName)
                 tmp.Add(clauseNumber)
-                ' The third field is the parent's key. Under the user root that key is "" from
-                ' importKNFile_Click, which makes the new line a root.
+                ' The third field is the parent's key. Under the user root that key is "", which
+                ' makes the new line a root.
                 tmp.Add(parentpNode.Tag(0))
                 tmpNode.Tag = tmp
                 AddHandler tmpNode.Expanded, AddressOf cKNExpanded_click
@@ -937,6 +939,7 @@ skipClause:
 
                 Dim tmp2 = New TreeViewItem
                 tmp2.Header = SharedCode.txtFormater("User Keynotes")
+                tmp2.Tag = New List(Of String) From {"", "", ""}
                 TView.Items.Add(tmp2)
                 UserKNNode = tmp2
             Else
