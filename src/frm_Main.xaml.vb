@@ -735,7 +735,7 @@ skip:
                 ' spec header.
                 TView.Items.Clear()
                 refreshKBPallette()
-                allKNLines = getallKNLines()
+                allKNLines = If(SharedVars.docKNPathLoc = "", New List(Of String), getallKNLines())
             End If
             _pane.Show()
         Else
@@ -1501,18 +1501,23 @@ skipClause:
     Private Sub txtbx_search_PreviewKeyDown(sender As Object, e As KeyEventArgs) Handles txtbx_search.PreviewKeyDown
 
         If e.Key = Key.Enter Then
-            If SharedVars.Masterspec = True Then
-                searchMSKN(masterKNNode, txtbx_search.Text)
-                masterKNNode.ExpandSubtree()
-                allKNLines = getallCustomKNLines()
-                searchUsernode()
-                allKNLines = getallKNLines()
-                UserKNNode.ExpandSubtree()
-            Else
-                allKNLines = getallKNLines()
-                searchUsernode()
-                UserKNNode.ExpandSubtree()
-            End If
+            Try
+                If SharedVars.Masterspec = True Then
+                    searchMSKN(masterKNNode, txtbx_search.Text)
+                    masterKNNode.ExpandSubtree()
+                    allKNLines = getallCustomKNLines()
+                    searchUsernode()
+                    allKNLines = getallKNLines()
+                    UserKNNode.ExpandSubtree()
+                Else
+                    allKNLines = getallKNLines()
+                    searchUsernode()
+                    UserKNNode.ExpandSubtree()
+                End If
+            Catch ex As Exception
+                shared_Error.errorReport(ex)
+
+            End Try
         End If
 
 
