@@ -849,7 +849,7 @@ skip:
                     If ln = "#Masterspec Specific Keynotes" Then
                     Else
 
-                        IO.File.Copy(SharedVars.docKNPathLoc, SharedVars.docKNPathLoc.Replace(".txt", "-bak.txt"), True)
+                        IO.File.Copy(SharedVars.docKNPathLoc, Strings.Replace(SharedVars.docKNPathLoc, ".txt", "-bak.txt", Compare:=CompareMethod.Text), True)
                         newDoc = True
                         ' Its user lines come back only if the merge below is accepted.
                         customClausesToBeKept.Clear()
@@ -973,7 +973,7 @@ skipClause:
                     tmp.Add("")
                     UserKNNode.tag = tmp
 
-                    Dim fileName As String = SharedVars.docKNPathLoc.Replace(".txt", "-bak.txt")
+                    Dim fileName As String = Strings.Replace(SharedVars.docKNPathLoc, ".txt", "-bak.txt", Compare:=CompareMethod.Text)
                     knPath = fileName
                     Dim sr As New StreamReader(fileName)
                     Dim ln As String
