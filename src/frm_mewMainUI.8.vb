@@ -176,7 +176,10 @@ Partial Public Class frm_mewMainUI
                             kn_NextGenDoc = SharedCode.get_KN_NextGenDoc(PGUID)
                         Else
                             ' Not counted as the new version, so the next poll downloads again.
+                            ' The old copy now sits beside the new date, so it is dropped and a
+                            ' switch back to the project downloads it too.
                             mk_ServerSideDataUpdated = mk_LocalSideDataUpdated
+                            If IO.File.Exists(loc_Temp_masterKey & "\full_" & PGUID & ".xml") Then IO.File.Delete(loc_Temp_masterKey & "\full_" & PGUID & ".xml")
                         End If
                     End If
 
