@@ -495,7 +495,8 @@ skip:
                 Dim clauseNumber As String = String.Join("*", strParams, 1, strParams.Length - 2)
                 Dim level As String = strParams(strParams.Length - 1)
 
-                If level = "1" Then
+                ' A keynote at the top has no level above it, so it gets a sibling there.
+                If level = "1" AndAlso TypeOf parentpNode.Parent Is TreeViewItem Then
                     Dim tmpparent As TreeViewItem = parentpNode.Parent
                     parentpNode = tmpparent
                 ElseIf level = "2" Then
