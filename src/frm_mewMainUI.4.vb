@@ -416,6 +416,9 @@ Partial Public Class frm_mewMainUI
                                         SharedVars.kn_NextGenDoc = SharedCode.get_KN_NextGenDoc(PgUIDVal)
                                         SharedVars.wasReloadSucessfull = True
                                         SharedCode.Logger("Finished setting kn_NextGenDoc")
+                                    Else
+                                        SharedVars.kn_NextGenDoc = New List(Of cl_kn_NextGenDoc)
+                                        SharedVars.wasReloadSucessfull = False
                                     End If
                                 Else
                                     SharedVars.kn_NextGenDoc = New List(Of cl_kn_NextGenDoc)
