@@ -42,8 +42,8 @@ Public Class ExtApp
             fname = fname.Replace(".txt", "")
             fname = fname.Replace("Journal_", "")
             Dim dayNumber As Integer
-            dayNumber = Convert.ToInt32(fname)
-            If f.LastWriteTime < deleteBefore Then
+            ' Only journals are deleted; another file in the folder must not stop the add-in starting.
+            If Integer.TryParse(fname, dayNumber) AndAlso f.LastWriteTime < deleteBefore Then
                 itemsToDelete.Add(f.FullName)
             End If
         Next
