@@ -274,6 +274,8 @@ Partial Public Class frm_mewMainUI
 
             End If
         End If
+        ' With no download the job below doesn't reconcile, so no later reconcile takes this click.
+        If Not wasReloadSucessfull Then NewReconcileClicked = False
         ' Expanded nodes are captured before the palette is rebuilt and reapplied after it, so
         ' keep these three calls in this order.
         getExpandedNodes()
