@@ -29,6 +29,10 @@ Partial Public Class frm_mewMainUI
             e.Result = "You have pushed the MasterKey Refresh or Audit function." + vbCr + vbLf + vbCr + vbLf +
                 "Revit cannot perform this task until you escape edit mode, as the requested task requires MasterKey to write back to your local project keynote table." + vbCr + vbLf + vbCr + vbLf +
                 "To continue close this dialog and escape edit mode.|MasterKey Warning"
+            ' The Refresh or Audit is not done: no later job takes its click, and the table is not in sync.
+            manRefreshBtnClick = False
+            NewReconcileClicked = False
+            wasReloadSucessfull = False
             Exit Sub
         End If
 
