@@ -757,6 +757,7 @@ Partial Public Class frm_mewMainUI
             Dim nData As cl_kn_NextGenDoc = selNode.Tag
             nData.KeynoteText = newKNText
             nData.KeynoteNo = newKNNumber
+            selNode.Name = newKNNumber
 
             editedKeyNoteValue.Text = newKNText
             editedKeynoteName.Text = newKNNumber
