@@ -30,8 +30,8 @@ Public Class IDropEvent
 
     ''' <summary>
     ''' This stays attached across idle events and acts only once T_Tick has set processIdol. It
-    ''' then kills the suppress process and detaches itself, so this happens on the first idle at
-    ''' least 2 seconds after the drop.
+    ''' then kills the suppress process, clears the dropped node and detaches itself, so this
+    ''' happens on the first idle at least 2 seconds after the drop.
     ''' </summary>
     Private Sub revitidol(ByVal sender As Object, _
       ByVal e As Autodesk.Revit.UI.Events.IdlingEventArgs)
@@ -43,6 +43,9 @@ Public Class IDropEvent
                 SharedCode.killSuppressProcess()
 
                 SharedVars.suppressKill = False
+                ' A tag placed by the posted command has already taken the node; a cancelled
+                ' command must not leave it for a later tag.
+                SharedVars.SharedDroppedNode = Nothing
             Catch ex As Exception
 
             End Try

@@ -81,6 +81,22 @@ Public Class RevitSideTests
     End Sub
 
     <Fact>
+    Public Sub A_keynote_drop_whose_command_is_cancelled_leaves_no_keynote_for_a_later_tag()
+        Dim s = Start()
+        MasterKeyver2_2022.My.Settings.sIsElementMode = "Element"
+        Dim node = KNNode("04.10")
+        SharedVars.SharedDroppedNode = node
+        UIApplication.DoDragDrop(node, New IDropEvent With {.selNode = node})
+        s.UIApp.Idle()
+        ' The first idle at least 2 seconds after the drop ends it.
+        Threading.Thread.Sleep(2500)
+        Application.DoEvents()
+        s.UIApp.Idle()
+
+        Assert.Equal("", Create(s.Doc, BuiltInCategory.OST_KeynoteTags).Parameter(BuiltInParameter.KEYNOTE_NUMBER).AsString())
+    End Sub
+
+    <Fact>
     Public Sub Dropping_in_edit_mode_writes_the_keynote_onto_the_picked_tag()
         Dim s = Start()
         Dim tag = Create(s.Doc, BuiltInCategory.OST_KeynoteTags)
