@@ -20,8 +20,9 @@ Public Class KNParmUpdater
 
     Public Sub Execute(ByVal data As UpdaterData) Implements Autodesk.Revit.DB.IUpdater.Execute
         Try
-            ' While ManRefresh is True, no modified element is processed at all.
-            If SharedVars.ManRefresh = False Then
+            ' While ManRefresh is True, or no specification keynotes are loaded (a failed download),
+            ' no modified element is processed at all, so elements keep their link data.
+            If SharedVars.ManRefresh = False AndAlso SharedVars.kn_NextGenDoc.Count > 0 Then
                 Dim doc As Document = data.GetDocument()
                 Dim modifiedElementIds As ICollection(Of ElementId) = data.GetModifiedElementIds()
 

@@ -140,7 +140,7 @@ Public Class RevitSideTests
     End Sub
 
     <Fact>
-    Public Sub A_modified_element_gets_the_link_data_of_its_keynote_while_orphaned_removed_and_duplicate_ones_keep_theirs()
+    Public Sub A_modified_element_gets_the_link_data_of_its_keynote_while_orphaned_removed_and_duplicate_ones_keep_theirs_as_all_do_with_no_specification_loaded()
         Dim s = Start()
         Dim walls = {Create(s.Doc, BuiltInCategory.OST_Walls, "W0"), Create(s.Doc, BuiltInCategory.OST_Walls, "W1"), Create(s.Doc, BuiltInCategory.OST_Walls, "W2"), Create(s.Doc, BuiltInCategory.OST_Walls, "W3")}
         InTransaction(s.Doc, Sub()
@@ -160,6 +160,12 @@ Public Class RevitSideTests
         Assert.Equal("Orphaned g-old", found("W1"))
         Assert.Equal("Removed g-0420", found("W2"))
         Assert.Equal("Duplicate WS g-04b", found("W3"))
+
+        ' A failed download leaves no specification keynotes; a later edit keeps the element's link.
+        SharedVars.kn_NextGenDoc = New List(Of cl_kn_NextGenDoc)
+        InTransaction(s.Doc, Sub() walls(0).Parameter(BuiltInParameter.ALL_MODEL_KEYNOTE_TEXT).Set("x"))
+        Dim w0 = getExistingMKRevitElements().Single(Function(m) m.ElementName = "W0")
+        Assert.Equal("04.10 g-0410", w0.KeynoteNo & " " & w0.KeynoteClauseGUID)
     End Sub
 
     <Fact>
