@@ -84,6 +84,20 @@ Public Class IDropEvent
 
                 SharedVars.SharedBol = False
 
+                'allow dialog to be shown and then killed quickly
+                SharedVars.SharedDroppedNode = selNode
+                SharedVars.SharedDroppedPNode = pNode
+
+                ' Any earlier auto-closer is stopped and a new one is armed before the command is
+                ' posted, so it is already running when Revit's keynote dialog shows.
+                SharedCode.killSuppressProcess()
+
+                Dim tmpList As New List(Of String)
+                tmpList.Add("Keynotes|-|[MasterKey|ver|2://")
+                tmpList.Add("Cancel")
+                SharedVars.suppressKill = True
+                SharedCode.autoCloseDialog(tmpList, True)
+
                 ' The selection is emptied so the posted command or the pick starts with nothing
                 ' selected.
                 document.Selection.GetElementIds.Clear()

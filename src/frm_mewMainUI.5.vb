@@ -712,20 +712,8 @@ nextLine:
                 drpEvent.selNode = cNode
                 drpEvent.pNode = pNode
 
-                'allow dialog to be shown and then killed quickly
-                SharedVars.SharedDroppedNode = cNode
-                SharedVars.SharedDroppedPNode = pNode
-
-                ' Any earlier auto-closer is stopped and a new one is armed before DoDragDrop, so
-                ' it is already running when the drag starts.
-                SharedCode.killSuppressProcess()
-
-                Dim tmpList As New List(Of String)
-                tmpList.Add("Keynotes|-|[MasterKey|ver|2://")
-                tmpList.Add("Cancel")
-                SharedVars.suppressKill = True
-                SharedCode.autoCloseDialog(tmpList, True)
-
+                ' The drop (IDropEvent.Execute) arms the dropped node and the auto-closer; a drag
+                ' released outside every view drops nothing and leaves neither for a later tag.
                 ' Exceptions during the drag are swallowed, so a failed drag ends without a
                 ' message.
                 UIApplication.DoDragDrop(cNode, drpEvent)

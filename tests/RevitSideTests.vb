@@ -71,7 +71,6 @@ Public Class RevitSideTests
         Dim wall = Create(s.Doc, BuiltInCategory.OST_Walls)
         MasterKeyver2_2022.My.Settings.sIsElementMode = mode
         Dim node = KNNode("04.10")
-        SharedVars.SharedDroppedNode = node
         UIApplication.DoDragDrop(node, New IDropEvent With {.selNode = node})
         s.UIApp.ActiveUIDocument.Selection.PendingPicks.Add(wall.Id)
         s.UIApp.Idle()
@@ -81,11 +80,19 @@ Public Class RevitSideTests
     End Sub
 
     <Fact>
-    Public Sub A_keynote_drop_whose_command_is_cancelled_leaves_no_keynote_for_a_later_tag()
+    Public Sub A_keynote_drop_whose_command_is_cancelled_or_a_drag_released_off_the_views_leaves_no_keynote_for_a_later_tag()
         Dim s = Start()
         MasterKeyver2_2022.My.Settings.sIsElementMode = "Element"
         Dim node = KNNode("04.10")
-        SharedVars.SharedDroppedNode = node
+        ' A drag from the main window's tree released over the pane drops nothing.
+        Using ui As New frm_mewMainUI
+            ui.AdvTree_KNTree.Nodes.Add(node)
+            UIApplication.DropsOnView = False
+            ui.AdvTree_KNTree.StartDrag(node)
+            UIApplication.DropsOnView = True
+        End Using
+        Assert.Equal("", Create(s.Doc, BuiltInCategory.OST_KeynoteTags).Parameter(BuiltInParameter.KEYNOTE_NUMBER).AsString())
+
         UIApplication.DoDragDrop(node, New IDropEvent With {.selNode = node})
         s.UIApp.Idle()
         ' The first idle at least 2 seconds after the drop ends it.
@@ -101,7 +108,6 @@ Public Class RevitSideTests
         Dim s = Start()
         Dim tag = Create(s.Doc, BuiltInCategory.OST_KeynoteTags)
         Dim node = KNNode("04.10")
-        SharedVars.SharedDroppedNode = node
         s.UIApp.ActiveUIDocument.Selection.PendingPicks.Add(tag.Id)
         UIApplication.DoDragDrop(node, New IDropEvent With {.selNode = node, .editMode = True})
 

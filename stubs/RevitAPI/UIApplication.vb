@@ -96,10 +96,10 @@ Namespace Autodesk.Revit.UI
             s.PostedCommands.Add(commandId.Command)
         End Sub
 
-        ''' <summary>Starts a drag; here the user drops at once on the active view, so the handler runs with the active document.</summary>
+        ''' <summary>Starts a drag; here the user drops at once on the active view, so the handler runs with the active document, unless DropsOnView is False.</summary>
         Public Shared Sub DoDragDrop(data As Object, handler As IDropHandler)
             Dim app = RevitApp.Current
-            If app Is Nothing Then Return
+            If app Is Nothing OrElse Not DropsOnView Then Return
             Dim uidoc = New UIApplication(app).ActiveUIDocument
             If uidoc Is Nothing Then Return
             Try
@@ -109,6 +109,9 @@ Namespace Autodesk.Revit.UI
             End Try
             app.Session.EndApiContext()
         End Sub
+
+        ''' <summary>False: the user releases each drag outside every view (over a pane), and nothing is dropped (for tests).</summary>
+        Public Shared Property DropsOnView As Boolean = True
 
         ''' <summary>Every command posted so far, in order (for tests).</summary>
         Public ReadOnly Property PostedCommands As IList(Of PostableCommand)
