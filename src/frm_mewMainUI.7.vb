@@ -225,14 +225,15 @@ Partial Public Class frm_mewMainUI
                                     keyN.dateModified = keyNote.SelectSingleNode("DateLastUpdated_Custom").InnerText
                                     knNode.Tag = keyN
                                     ' If the number is already cached, only the deleted flag of
-                                    ' the entry with the same GUID is updated and the scan over
-                                    ' the response stops. Otherwise the new keynote is appended
-                                    ' and the scan goes on.
+                                    ' the entry with the same GUID is updated, the node keeps that
+                                    ' entry, and the scan over the response stops. Otherwise the
+                                    ' new keynote is appended and the scan goes on.
                                     Dim kn2Count = (From kn2 In kn_NextGenDoc Where kn2.KeynoteNo = el.KeynoteNo Select kn2)
                                     If kn2Count.Count > 0 Then
                                         For Each kn2 As cl_kn_NextGenDoc In kn2Count
                                             If kn2.KeynoteGUID = el.KeynoteGUID Then
                                                 kn2.KeynoteDeleted = keyNote.SelectSingleNode("IsDeleted_Custom").InnerText
+                                                knNode.Tag = kn2
                                                 Exit For
                                             End If
                                         Next
