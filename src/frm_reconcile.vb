@@ -60,6 +60,8 @@ Public Class frm_reconcile
     ''' the choice is replaced.
     ''' </summary>
     Private Sub assignKeynotes()
+        ' A duplicate section's message line holds no keynote, so it assigns nothing.
+        If AdvTree_KNTree.SelectedNode.Tag Is Nothing AndAlso AdvTree_KNTree.SelectedNode.Text = "" Then Exit Sub
 
         Dim checkFlag = False
         For Each row As GridRow In SuperGridControl1.PrimaryGrid.Rows
