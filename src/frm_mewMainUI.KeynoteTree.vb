@@ -65,14 +65,14 @@ Partial Public Class frm_mewMainUI
 
                                     For Each worksectionitemNode As XmlNode In worksectionsXmlNode.ChildNodes
 
-                                        Dim wsi As New List(Of String)
+                                        Dim worksectionFields As New List(Of String)
 
 
                                         ' Every child must be an element; any other node type fails
                                         ' the cast and ends the whole refresh through the outer
                                         ' handler.
                                         For Each worksectionitemInfs As XmlElement In worksectionitemNode.ChildNodes
-                                            wsi.Add(worksectionitemInfs.InnerText)
+                                            worksectionFields.Add(worksectionitemInfs.InnerText)
                                         Next
 
 
@@ -81,8 +81,8 @@ Partial Public Class frm_mewMainUI
                                         ' Fields are read by position, so the export must keep its
                                         ' element order. A work section with fewer than four child
                                         ' elements throws and abandons the rest of the tree.
-                                        worksectionnode.Text = wsi.Item(1) & wsi.Item(2) & " - " & wsi.Item(3)
-                                        worksectionnode.Tag = wsi.Item(1) & wsi.Item(2)
+                                        worksectionnode.Text = worksectionFields.Item(1) & worksectionFields.Item(2) & " - " & worksectionFields.Item(3)
+                                        worksectionnode.Tag = worksectionFields.Item(1) & worksectionFields.Item(2)
 
 
                                         masterspecNode.Nodes.Add(worksectionnode)
@@ -93,35 +93,35 @@ Partial Public Class frm_mewMainUI
                                             If clauseorsection.Name = "Clauses" Then
 
                                                 For Each clausenode As XmlNode In clauseorsection.ChildNodes
-                                                    Dim cl As New List(Of String)
+                                                    Dim clauseFields As New List(Of String)
 
 
                                                     For Each clauseInf As XmlElement In clausenode.ChildNodes
-                                                        cl.Add(clauseInf.InnerText)
+                                                        clauseFields.Add(clauseInf.InnerText)
                                                     Next
 
-                                                    Dim clausenode1 As New DevComponents.AdvTree.Node
-                                                    clausenode1.ContextMenu = CMS_MSRMCMenu
+                                                    Dim clauseTreeNode As New DevComponents.AdvTree.Node
+                                                    clauseTreeNode.ContextMenu = CMS_MSRMCMenu
 
                                                     ' Clause numbers get a fixed "4." prefix, so a
                                                     ' clause number of 12 gives a node text of "4.12 "
                                                     ' followed by the clause title.
-                                                    clausenode1.Text = "4." & cl.Item(1) & " " & cl.Item(2)
+                                                    clauseTreeNode.Text = "4." & clauseFields.Item(1) & " " & clauseFields.Item(2)
 
 
                                                     ' The tag holds three entries in a fixed order: work
                                                     ' section field 0, clause field 0, then the prefixed
                                                     ' clause number.
                                                     Dim kntags As New List(Of String)
-                                                    kntags.Add(wsi.Item(0))
-                                                    kntags.Add(cl.Item(0))
-                                                    kntags.Add("4." & cl.Item(1))
+                                                    kntags.Add(worksectionFields.Item(0))
+                                                    kntags.Add(clauseFields.Item(0))
+                                                    kntags.Add("4." & clauseFields.Item(1))
 
 
-                                                    clausenode1.Tag = kntags
-                                                    AddHandler clausenode1.NodeMouseDown, AddressOf clauseNodeMouseDown
+                                                    clauseTreeNode.Tag = kntags
+                                                    AddHandler clauseTreeNode.NodeMouseDown, AddressOf clauseNodeMouseDown
 
-                                                    worksectionnode.Nodes.Add(clausenode1)
+                                                    worksectionnode.Nodes.Add(clauseTreeNode)
 
                                                 Next
                                             End If
@@ -212,16 +212,16 @@ Partial Public Class frm_mewMainUI
 
 
                     ' The tag node is added whenever the file is read, after all keynote sections.
-                    Dim treenode1 As New DevComponents.AdvTree.Node
-                    treenode1.Text = "Masterspec Keynote Tag"
-                    treenode1.Style = nodeStyleBold()
-                    AdvTree_KNTree.Nodes.Add(treenode1)
+                    Dim tagGroupNode As New DevComponents.AdvTree.Node
+                    tagGroupNode.Text = "Masterspec Keynote Tag"
+                    tagGroupNode.Style = nodeStyleBold()
+                    AdvTree_KNTree.Nodes.Add(tagGroupNode)
 
-                    Dim treenodechild As New DevComponents.AdvTree.Node
-                    treenodechild.Text = "Masterspec_KN_Tag.RFA"
-                    treenodechild.Tooltip = "Drag and Drop to load and insert Sample Keynote Tag."
-                    AddHandler treenodechild.NodeMouseDown, AddressOf KNTagNodeClick
-                    treenode1.Nodes.Add(treenodechild)
+                    Dim tagFamilyNode As New DevComponents.AdvTree.Node
+                    tagFamilyNode.Text = "Masterspec_KN_Tag.RFA"
+                    tagFamilyNode.Tooltip = "Drag and Drop to load and insert Sample Keynote Tag."
+                    AddHandler tagFamilyNode.NodeMouseDown, AddressOf KNTagNodeClick
+                    tagGroupNode.Nodes.Add(tagFamilyNode)
 
                 End If
             End If
@@ -237,12 +237,12 @@ Partial Public Class frm_mewMainUI
         Searching = False
 
         ' Only keynotes whose parent is "Root" become top-level nodes here.
-        Dim modiablecutomZNotes = From knodes In kn_NextGenDoc Where knodes.KeynoteParant = "Root" Select knodes
+        Dim rootKeynotes = From knodes In kn_NextGenDoc Where knodes.KeynoteParant = "Root" Select knodes
 
         AdvTree_KNTree.Nodes.Clear()
 
         AdvTree_KNTree.BeginUpdate()
-        For Each knode In modiablecutomZNotes
+        For Each knode In rootKeynotes
 
 
             Dim tnode As New Node
