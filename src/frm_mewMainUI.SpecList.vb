@@ -56,19 +56,19 @@ Partial Public Class frm_mewMainUI
                 End If
                 'get document list from server
                 'Exitcode 0 = good
-                Dim revit2022folder As String = "C:\Program Files\Dortedex\Masterkey\" & revitVer
-                Dim doNameToSendF As String = IO.Path.GetDirectoryName(docKNPathLoc)
-                Dim doNameToSendR As String = doNameToSendF.Replace(" ", "*")
-                Dim sendString As String = "Doc" & " " & My.Settings.sUserName & " " & My.Settings.sPassword & " " & doNameToSendR
-                Dim readUpdatestartInfo As New ProcessStartInfo(revit2022folder & "\MSpecConnectorv2.exe", sendString)
-                readUpdatestartInfo.UseShellExecute = False
-                readUpdatestartInfo.CreateNoWindow = True
+                Dim connectorFolder As String = "C:\Program Files\Dortedex\Masterkey\" & revitVer
+                Dim knFolder As String = IO.Path.GetDirectoryName(docKNPathLoc)
+                Dim knFolderArg As String = knFolder.Replace(" ", "*")
+                Dim sendString As String = "Doc" & " " & My.Settings.sUserName & " " & My.Settings.sPassword & " " & knFolderArg
+                Dim connectorStartInfo As New ProcessStartInfo(connectorFolder & "\MSpecConnectorv2.exe", sendString)
+                connectorStartInfo.UseShellExecute = False
+                connectorStartInfo.CreateNoWindow = True
                 Dim exitCode As Integer
-                Using readmasterUpdatetestprocess As New Process()
-                    readmasterUpdatetestprocess.StartInfo = readUpdatestartInfo
-                    readmasterUpdatetestprocess.Start()
-                    readmasterUpdatetestprocess.WaitForExit()
-                    exitCode = readmasterUpdatetestprocess.ExitCode
+                Using connectorProcess As New Process()
+                    connectorProcess.StartInfo = connectorStartInfo
+                    connectorProcess.Start()
+                    connectorProcess.WaitForExit()
+                    exitCode = connectorProcess.ExitCode
                 End Using
 
                 Dim docNode As New Node
@@ -121,34 +121,34 @@ Partial Public Class frm_mewMainUI
                                         retL.Add(Rrec.InnerText)
                                     Next
 
-                                    Dim docNodeNM As String
-                                    docNodeNM = retL.Item(1)
+                                    Dim projectName As String
+                                    projectName = retL.Item(1)
 
-                                    Dim docNodeName As New Node
-                                    docNodeName.ContextMenu = ContextMenuStrip1
+                                    Dim specNode As New Node
+                                    specNode.ContextMenu = ContextMenuStrip1
                                     foundDocNode = Nothing
                                     docNode.ContextMenu = ContextMenuStrip1
-                                    doesProJNameExist(docNode, docNodeNM, getStatus(retL(4)))
+                                    doesProJNameExist(docNode, projectName, getStatus(retL(4)))
                                     If foundDocNode IsNot Nothing Then
-                                        docNodeName.Text = retL(3)
-                                        docNodeName.Tag = retL(0).ToString
-                                        AddHandler docNodeName.NodeDoubleClick, AddressOf docNodeClick
-                                        foundDocNode.Nodes.Add(docNodeName)
+                                        specNode.Text = retL(3)
+                                        specNode.Tag = retL(0).ToString
+                                        AddHandler specNode.NodeDoubleClick, AddressOf docNodeClick
+                                        foundDocNode.Nodes.Add(specNode)
                                     Else
-                                        Dim projNewNodeName As New Node
-                                        projNewNodeName.ContextMenu = ContextMenuStrip1
-                                        projNewNodeName.Text = retL(1)
+                                        Dim projectNode As New Node
+                                        projectNode.ContextMenu = ContextMenuStrip1
+                                        projectNode.Text = retL(1)
                                         If retL(4) = "Complete" Then
-                                            docNodeComplete.Nodes.Add(projNewNodeName)
+                                            docNodeComplete.Nodes.Add(projectNode)
                                         ElseIf retL(4) = "Editing" Then
-                                            docNodeBeing.Nodes.Add(projNewNodeName)
+                                            docNodeBeing.Nodes.Add(projectNode)
                                         Else
-                                            docNodeArch.Nodes.Add(projNewNodeName)
+                                            docNodeArch.Nodes.Add(projectNode)
                                         End If
-                                        docNodeName.Text = retL(3)
-                                        docNodeName.Tag = retL(0).ToString
-                                        AddHandler docNodeName.NodeDoubleClick, AddressOf docNodeClick
-                                        projNewNodeName.Nodes.Add(docNodeName)
+                                        specNode.Text = retL(3)
+                                        specNode.Tag = retL(0).ToString
+                                        AddHandler specNode.NodeDoubleClick, AddressOf docNodeClick
+                                        projectNode.Nodes.Add(specNode)
                                     End If
                                 Next
                             End If
@@ -234,10 +234,10 @@ Partial Public Class frm_mewMainUI
             Dim doc As Document = get_cDoc()
             Dim keynoteTbl As KeynoteTable = KeynoteTable.GetKeynoteTable(doc)
             Dim keynotes As KeynoteEntries = keynoteTbl.GetKeyBasedTreeEntries()
-            Dim doesTNHCN = From vr As KeynoteEntry In keynotes
+            Dim matchingEntries = From vr As KeynoteEntry In keynotes
                         Where vr.Key = nodeKN.ID
                         Select vr
-            If doesTNHCN.Count = 0 Then
+            If matchingEntries.Count = 0 Then
                 If nodeKN.KeynoteDeleted = True Then
                     Try
                         n.Cells(1).Text = n.Cells(1).Text.Replace(n.Cells(1).Text, "<font color='silver'><i><strike>" + n.Cells(1).Text + "</strike></i></font>")
@@ -269,8 +269,8 @@ Partial Public Class frm_mewMainUI
                     Exit Sub
                 End If
             Else
-                For Each tvkeynameW As Autodesk.Revit.DB.KeynoteEntry In doesTNHCN
-                    If tvkeynameW.KeynoteText <> nodeKN.KeynoteText Then
+                For Each revitEntry As Autodesk.Revit.DB.KeynoteEntry In matchingEntries
+                    If revitEntry.KeynoteText <> nodeKN.KeynoteText Then
                         n.Cells(1).Text = n.Cells(1).Text.Replace(n.Cells(1).Text, "<font color=""#FC973D"">" + n.Cells(1).Text + "</font>")
                         Try
                             n.Cells(2).Text = n.Cells(2).Text.Replace(n.Cells(2).Text, "<font color=""#FC973D"">" + n.Cells(2).Text + "</font>")
