@@ -33,33 +33,33 @@ Partial Public Class frm_mewMainUI
 
                 For Each clID As XmlElement In pChild.ChildNodes
                     For Each clauseNode As XmlNode In pChild.ChildNodes
-                        Dim lClauseInfo As New List(Of String)
-                        For Each clauseInfo As XmlElement In pChild.ChildNodes
-                            lClauseInfo.Add(clauseInfo.InnerText)
+                        Dim worksectionFields As New List(Of String)
+                        For Each worksectionField As XmlElement In pChild.ChildNodes
+                            worksectionFields.Add(worksectionField.InnerText)
                         Next
 
                         If clauseNode.Name = "Clauses" Then
 
-                            For Each clauseNode2 As XmlNode In clauseNode.ChildNodes
+                            For Each clauseElement As XmlNode In clauseNode.ChildNodes
                                 Try
-                                    Dim subclNode As XmlNode = Nothing
+                                    Dim subclausesNode As XmlNode = Nothing
                                     Dim strOrder As String = Nothing
-                                    Dim subclNo As New List(Of String)
-                                    For Each subclinfo As XmlElement In clauseNode2.ChildNodes
-                                        subclNo.Add(subclinfo.InnerText)
-                                        subclNode = subclinfo
+                                    Dim clauseFields As New List(Of String)
+                                    For Each subclinfo As XmlElement In clauseElement.ChildNodes
+                                        clauseFields.Add(subclinfo.InnerText)
+                                        subclausesNode = subclinfo
                                     Next
 
                                     ' Only clause entries with exactly four child elements are
                                     ' searched. The last of them holds the sub-clauses, and item 1
                                     ' is the clause number.
-                                    If subclNo.Count = 4 Then
-                                        For Each subclauseNode As XmlNode In subclNode.ChildNodes
-                                            Dim lClauseI As New List(Of String)
+                                    If clauseFields.Count = 4 Then
+                                        For Each subclauseNode As XmlNode In subclausesNode.ChildNodes
+                                            Dim subclauseFields As New List(Of String)
                                             For Each subclauseInfo As XmlElement In subclauseNode.ChildNodes
-                                                lClauseI.Add(subclauseInfo.InnerText)
+                                                subclauseFields.Add(subclauseInfo.InnerText)
                                             Next
-                                            If lClauseI.Item(0) = CL_GUID Then
+                                            If subclauseFields.Item(0) = CL_GUID Then
                                                 If subclause = True Then
                                                     ' The expected keynote is clause items 1 and 2, then
                                                     ' "_4.", the clause number, a space and sub-clause
@@ -67,13 +67,13 @@ Partial Public Class frm_mewMainUI
                                                     ' sub-clause "a" give "0410_4.3 a". Both sides pass
                                                     ' through txtFormater, so differences that
                                                     ' txtFormater removes are not reported.
-                                                    If SharedCode.txtFormater(CL_No) <> SharedCode.txtFormater(lClauseInfo.Item(1) & lClauseInfo.Item(2) & "_4." & subclNo.Item(1) & " " & lClauseI.Item(2)) Then
+                                                    If SharedCode.txtFormater(CL_No) <> SharedCode.txtFormater(worksectionFields.Item(1) & worksectionFields.Item(2) & "_4." & clauseFields.Item(1) & " " & subclauseFields.Item(2)) Then
                                                         ' Each change adds five entries in this order: GUID,
                                                         ' new keynote, empty text, "Sub Clause", "UpdateNo".
                                                         ' Anything reading the list relies on this
                                                         ' five-entry stride.
                                                         SharedVars.clausestoBeUpdated.Add(CL_GUID)
-                                                        SharedVars.clausestoBeUpdated.Add(SharedCode.txtFormater(lClauseInfo.Item(1) & lClauseInfo.Item(2) & "_4." & subclNo.Item(1) & " " & lClauseI.Item(2)))
+                                                        SharedVars.clausestoBeUpdated.Add(SharedCode.txtFormater(worksectionFields.Item(1) & worksectionFields.Item(2) & "_4." & clauseFields.Item(1) & " " & subclauseFields.Item(2)))
                                                         SharedVars.clausestoBeUpdated.Add("")
                                                         SharedVars.clausestoBeUpdated.Add("Sub Clause")
                                                         SharedVars.clausestoBeUpdated.Add("UpdateNo")
@@ -86,7 +86,7 @@ Partial Public Class frm_mewMainUI
                                                         newRow.Item(1) = "Sub Clause"
                                                         newRow.Item(2) = CL_No
                                                         newRow.Item(3) = ""
-                                                        newRow.Item(4) = SharedCode.txtFormater(lClauseInfo.Item(1) & lClauseInfo.Item(2) & "_4." & subclNo.Item(1) & " " & lClauseI.Item(2))
+                                                        newRow.Item(4) = SharedCode.txtFormater(worksectionFields.Item(1) & worksectionFields.Item(2) & "_4." & clauseFields.Item(1) & " " & subclauseFields.Item(2))
                                                         newRow.Item(5) = ""
                                                         SharedVars.updateReportDT.Rows.Add(newRow)
                                                         Return True
@@ -95,9 +95,9 @@ Partial Public Class frm_mewMainUI
 
                                                     ' This is the same comparison, but this branch
                                                     ' stores the new keynote without txtFormater.
-                                                    If SharedCode.txtFormater(CL_No) <> SharedCode.txtFormater(lClauseInfo.Item(1) & lClauseInfo.Item(2) & "_4." & subclNo.Item(1) & " " & lClauseI.Item(2)) Then
+                                                    If SharedCode.txtFormater(CL_No) <> SharedCode.txtFormater(worksectionFields.Item(1) & worksectionFields.Item(2) & "_4." & clauseFields.Item(1) & " " & subclauseFields.Item(2)) Then
                                                         SharedVars.clausestoBeUpdated.Add(CL_GUID)
-                                                        SharedVars.clausestoBeUpdated.Add(lClauseInfo.Item(1) & lClauseInfo.Item(2) & "_4." & subclNo.Item(1) & " " & lClauseI.Item(2))
+                                                        SharedVars.clausestoBeUpdated.Add(worksectionFields.Item(1) & worksectionFields.Item(2) & "_4." & clauseFields.Item(1) & " " & subclauseFields.Item(2))
                                                         SharedVars.clausestoBeUpdated.Add("")
                                                         SharedVars.clausestoBeUpdated.Add("Sub Clause")
                                                         SharedVars.clausestoBeUpdated.Add("UpdateNo")
@@ -106,7 +106,7 @@ Partial Public Class frm_mewMainUI
                                                         newRow.Item(1) = "Sub Clause"
                                                         newRow.Item(2) = CL_No
                                                         newRow.Item(3) = ""
-                                                        newRow.Item(4) = lClauseInfo.Item(1) & lClauseInfo.Item(2) & "_4." & subclNo.Item(1) & " " & lClauseI.Item(2)
+                                                        newRow.Item(4) = worksectionFields.Item(1) & worksectionFields.Item(2) & "_4." & clauseFields.Item(1) & " " & subclauseFields.Item(2)
                                                         newRow.Item(5) = ""
                                                         SharedVars.updateReportDT.Rows.Add(newRow)
                                                         Return True
@@ -592,18 +592,18 @@ Partial Public Class frm_mewMainUI
 
             Dim parentNode As DevComponents.AdvTree.Node = selNode.Parent
 
-            Dim ktnote As New frm_addKN
-            Dim knum As String = ktnote.addKN(allKNLines)
+            Dim addKNForm As New frm_addKN
+            Dim knum As String = addKNForm.addKN(allKNLines)
 
             If Not knum Is Nothing Then
 
                 ' knum has the form "value*text*level". Fewer than three parts throws, and
                 ' errorReport handles it. Level 1 attaches the node to the grandparent, level 2 to
                 ' the selected node, and any other level to the selected node's parent.
-                Dim knvOLUE() As String = Split(knum, "*")
-                Dim KeyValue As String = knvOLUE(0)
-                Dim KeyText As String = knvOLUE(1)
-                Dim knLevel As String = knvOLUE(2)
+                Dim knParts() As String = Split(knum, "*")
+                Dim KeyValue As String = knParts(0)
+                Dim KeyText As String = knParts(1)
+                Dim knLevel As String = knParts(2)
 
                 If knLevel = "1" Then
                     Dim grandparentNode As DevComponents.AdvTree.Node = parentNode.Parent
