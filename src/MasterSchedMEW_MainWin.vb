@@ -47,16 +47,16 @@ Partial Public Class frm_mewMainUI
         selNode.Cells(1).Text = selNode.Cells(1).Text.Replace("</strike></i></font>", "")
 
 
-        Dim vpKeyInfo_2 As cl_kn_NextGenDoc = selNode.Tag
+        Dim oldKeyInfo As cl_kn_NextGenDoc = selNode.Tag
         ' The Tag is replaced by a new object with KeynoteDeleted False. Only the fields listed
         ' here carry over from the old Tag.
         Dim newkeyInfo As New cl_kn_NextGenDoc With {
                 .KeynoteDeleted = False,
-                .KeynoteGUID = vpKeyInfo_2.KeynoteGUID,
-                .KeynoteNo = vpKeyInfo_2.KeynoteNo,
-                .KeynoteParant = vpKeyInfo_2.KeynoteParant,
-                .KeynoteText = vpKeyInfo_2.KeynoteText,
-                .KeynoteType = vpKeyInfo_2.KeynoteType
+                .KeynoteGUID = oldKeyInfo.KeynoteGUID,
+                .KeynoteNo = oldKeyInfo.KeynoteNo,
+                .KeynoteParant = oldKeyInfo.KeynoteParant,
+                .KeynoteText = oldKeyInfo.KeynoteText,
+                .KeynoteType = oldKeyInfo.KeynoteType
                 }
 
         selNode.Tag = newkeyInfo
@@ -133,7 +133,7 @@ Partial Public Class frm_mewMainUI
             ' names that user only when the status says another user holds it.
             Dim status As CheckoutStatus = WorksharingUtils.GetCheckoutStatus(formapp.ActiveUIDocument.Document, ktbl.Id, userName)
 
-            Dim thereDateMsg As String = "The MasterKey Addin and NextGen2 server are currently out of synchronisation and you may note that parts of the Revit and MasterKey keynotes do not current match." +
+            Dim outOfSyncMessage As String = "The MasterKey Addin and NextGen2 server are currently out of synchronisation and you may note that parts of the Revit and MasterKey keynotes do not current match." +
                 vbCrLf + vbCrLf +
                 If(status = CheckoutStatus.OwnedByOtherUser, "This is because user – " + userName + " currently owns the central model keynote table and other team members cannot write to it until it is released." +
                 vbCrLf + vbCrLf, "") +
@@ -141,7 +141,7 @@ Partial Public Class frm_mewMainUI
                 vbCrLf + vbCrLf +
                 "Please save to central at regular intervals to safeguard your work."
 
-            myMessage = MessageBox.Show(thereDateMsg,
+            myMessage = MessageBox.Show(outOfSyncMessage,
             "MasterKey Status.", MessageBoxButtons.OK, MessageBoxIcon.Information)
 
         End If
@@ -173,8 +173,8 @@ Partial Public Class frm_mewMainUI
     Private Sub HideNodeTooltip()
         Try
             If m_LastMouseOverNode IsNot Nothing Then
-                Dim vpKeyInfo_2 As cl_kn_NextGenDoc = m_LastMouseOverNode.Tag
-                Dim provider2 As NodeSuperTooltipProvider = vpKeyInfo_2.superToolTipProv
+                Dim keyInfo As cl_kn_NextGenDoc = m_LastMouseOverNode.Tag
+                Dim provider2 As NodeSuperTooltipProvider = keyInfo.superToolTipProv
                 provider2.Hide()
                 m_LastMouseOverNode = Nothing
             End If
@@ -198,9 +198,9 @@ Partial Public Class frm_mewMainUI
     Private Sub ShowNodeTooltip(ByVal node As DevComponents.AdvTree.Node)
         Try
             If node Is Nothing Then Return
-            Dim vpKeyInfo_2 As cl_kn_NextGenDoc = node.Tag
+            Dim keyInfo As cl_kn_NextGenDoc = node.Tag
 
-            Dim provider2 As NodeSuperTooltipProvider = vpKeyInfo_2.superToolTipProv
+            Dim provider2 As NodeSuperTooltipProvider = keyInfo.superToolTipProv
             provider2.Show()
             m_LastMouseOverNode = node
 
