@@ -174,8 +174,7 @@ Partial Public Class frm_mewMainUI
         Try
             If m_LastMouseOverNode IsNot Nothing Then
                 Dim keyInfo As cl_kn_NextGenDoc = m_LastMouseOverNode.Tag
-                Dim provider2 As NodeSuperTooltipProvider = keyInfo.superToolTipProv
-                provider2.Hide()
+                keyInfo.superToolTipProv.Hide()
                 m_LastMouseOverNode = Nothing
             End If
         Catch ex As Exception
@@ -200,8 +199,7 @@ Partial Public Class frm_mewMainUI
             If node Is Nothing Then Return
             Dim keyInfo As cl_kn_NextGenDoc = node.Tag
 
-            Dim provider2 As NodeSuperTooltipProvider = keyInfo.superToolTipProv
-            provider2.Show()
+            keyInfo.superToolTipProv.Show()
             m_LastMouseOverNode = node
 
         Catch ex As Exception

@@ -332,7 +332,7 @@ Partial Public Class frm_mewMainUI
                 Try
 
 
-                    If CType(args, Autodesk.Revit.DB.Events.RevitAPIPostDocEventArgs).Document.IsFamilyDocument Then
+                    If args.Document.IsFamilyDocument Then
                         SharedCode.Logger("Family Document found so exiting")
                         SharedVars.ViewActivatedProcessing = False
                         Exit Sub
@@ -394,8 +394,8 @@ Partial Public Class frm_mewMainUI
                                 SharedCode.Logger("File Found => " & xmlPathstr & "\full_" & PgUIDVal & ".xml")
 
                                 Dim xdoc As XElement = XElement.Load(xmlPathstr & "\updatedCheck-" & PgUIDVal & ".xml")
-                                SharedVars.mk_ServerSideDataUpdated = xdoc.Element("DateUpdated").Value.ToString
-                                SharedVars.mk_LocalSideDataUpdated = xdoc.Element("DateUpdated").Value.ToString
+                                SharedVars.mk_ServerSideDataUpdated = xdoc.Element("DateUpdated").Value
+                                SharedVars.mk_LocalSideDataUpdated = xdoc.Element("DateUpdated").Value
                                 SharedCode.Logger("Going to set kn_NextGenDoc")
                                 SharedVars.kn_NextGenDoc = SharedCode.get_KN_NextGenDoc(PgUIDVal)
                                 SharedVars.wasReloadSucessfull = True
@@ -410,8 +410,8 @@ Partial Public Class frm_mewMainUI
                                     SharedCode.Logger("returned from downloadNextGenProjectKN")
                                     If SharedCode.downloadNextGenProjectKNSmall(PgUIDVal, reloadSucceeded) Then
                                         Dim xdoc As XElement = XElement.Load(xmlPathstr & "\updatedCheck-" & PgUIDVal & ".xml")
-                                        SharedVars.mk_ServerSideDataUpdated = xdoc.Element("DateUpdated").Value.ToString
-                                        SharedVars.mk_LocalSideDataUpdated = xdoc.Element("DateUpdated").Value.ToString
+                                        SharedVars.mk_ServerSideDataUpdated = xdoc.Element("DateUpdated").Value
+                                        SharedVars.mk_LocalSideDataUpdated = xdoc.Element("DateUpdated").Value
                                         SharedCode.Logger("Going to set kn_NextGenDoc")
                                         SharedVars.kn_NextGenDoc = SharedCode.get_KN_NextGenDoc(PgUIDVal)
                                         SharedVars.wasReloadSucessfull = True
@@ -427,7 +427,7 @@ Partial Public Class frm_mewMainUI
                             End If
 
 
-                            If Not CType(args, Autodesk.Revit.DB.Events.RevitAPIPostDocEventArgs).Document.IsWorkshared Then
+                            If Not args.Document.IsWorkshared Then
                                 Btn_Linked.Visible = False
                             Else
                                 Btn_Linked.Visible = True
@@ -448,7 +448,7 @@ Partial Public Class frm_mewMainUI
                             SuperTabControl1.SelectedTab = SuperTabItem1
                             tab1Click()
 
-                            If Not CType(args, Autodesk.Revit.DB.Events.RevitAPIPostDocEventArgs).Document.IsWorkshared Then
+                            If Not args.Document.IsWorkshared Then
                                 Btn_Linked.Visible = False
                             Else
                                 Btn_Linked.Visible = True
@@ -523,9 +523,7 @@ Partial Public Class frm_mewMainUI
             Dim pDataSchema As Schema = SharedCode.createPDataSchema()
             Dim pEntity As Entity = pinfo.GetEntity(pDataSchema)
             ' This returns Nothing when the schema entity or field cannot be read.
-            Dim Wk_Guid As String = pEntity.Get(Of String)(pDataSchema.GetField("WS_GUID"))
-
-            Return Wk_Guid
+            Return pEntity.Get(Of String)(pDataSchema.GetField("WS_GUID"))
 
         Catch ex As Exception
             Return Nothing
@@ -542,8 +540,7 @@ Partial Public Class frm_mewMainUI
                     ' falls through and returns Nothing.
                     If textLine.StartsWith("#DortedexGUID = ") Then
 
-                        Dim strGuid As String = textLine.Replace("#DortedexGUID = ", "")
-                        Return strGuid
+                        Return textLine.Replace("#DortedexGUID = ", "")
                     End If
                     textLine = reader.ReadLine()
                 End While
@@ -569,8 +566,7 @@ Partial Public Class frm_mewMainUI
         myStyle.Class = ""
         myStyle.CornerType = DevComponents.DotNetBar.eCornerType.Square
         myStyle.Name = "ElementStyleRoot"
-        Dim newFont As New System.Drawing.Font("Arial", 10, System.Drawing.FontStyle.Bold)
-        myStyle.Font = newFont
+        myStyle.Font = New System.Drawing.Font("Arial", 10, System.Drawing.FontStyle.Bold)
 
         Return myStyle
 
@@ -580,9 +576,8 @@ Partial Public Class frm_mewMainUI
 
     End Sub
     Private Sub AdvTree_KNTree_BeforeExpand(sender As Object, e As AdvTreeNodeCancelEventArgs)
-        Dim checkNode As DevComponents.AdvTree.Node = e.Node
         ' This removes all children before expansion, including the placeholder child.
-        checkNode.Nodes.Clear()
+        e.Node.Nodes.Clear()
     End Sub
     Private Sub addKNOLD()
 
@@ -606,8 +601,7 @@ Partial Public Class frm_mewMainUI
                 Dim knLevel As String = knParts(2)
 
                 If knLevel = "1" Then
-                    Dim grandparentNode As DevComponents.AdvTree.Node = parentNode.Parent
-                    parentNode = grandparentNode
+                    parentNode = parentNode.Parent
                 ElseIf knLevel = "2" Then
                     parentNode = selNode
                 End If

@@ -298,7 +298,7 @@ Partial Public Class frm_mewMainUI
             ' later.
             Dim nosp As New NodeSuperTooltipProvider(tnode)
             knode.superToolTipProv = nosp
-            SuperTooltip1.SetSuperTooltip(nosp, New SuperTooltipInfo(knode.KeynoteNo, PersonModified(knode.PersonModified) & " - " & knode.dateModified & statusdisplay, knode.KeynoteText, My.Resources.MasterKeyIconS, Nothing, eTooltipColor.Info, True, False, New Size(0, 0)))
+            SuperTooltip1.SetSuperTooltip(nosp, New SuperTooltipInfo(knode.KeynoteNo, PersonModified(knode.PersonModified) & " - " & knode.dateModified & statusdisplay, knode.KeynoteText, My.Resources.MasterKeyIconS, Nothing, eTooltipColor.Info, True, False, Size.Empty))
 
 
             tnode.Tag = knode

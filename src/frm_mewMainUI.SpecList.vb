@@ -131,7 +131,7 @@ Partial Public Class frm_mewMainUI
                                     doesProJNameExist(docNode, projectName, getStatus(retL(4)))
                                     If foundDocNode IsNot Nothing Then
                                         specNode.Text = retL(3)
-                                        specNode.Tag = retL(0).ToString
+                                        specNode.Tag = retL(0)
                                         AddHandler specNode.NodeDoubleClick, AddressOf docNodeClick
                                         foundDocNode.Nodes.Add(specNode)
                                     Else
@@ -146,7 +146,7 @@ Partial Public Class frm_mewMainUI
                                             docNodeArch.Nodes.Add(projectNode)
                                         End If
                                         specNode.Text = retL(3)
-                                        specNode.Tag = retL(0).ToString
+                                        specNode.Tag = retL(0)
                                         AddHandler specNode.NodeDoubleClick, AddressOf docNodeClick
                                         projectNode.Nodes.Add(specNode)
                                     End If
