@@ -22,7 +22,6 @@ Imports DevComponents.DotNetBar.SuperGrid
 
 
 Partial Public Class frm_mewMainUI
-    Inherits System.Windows.Forms.Form
 
     Private Sub ReinstateToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles ReinstateToolStripMenuItem.Click
         ' With no connection, nothing is changed and the menu action does nothing. When the

@@ -16,7 +16,6 @@ Imports System.Xml
 Imports System.Threading.Thread
 
 Partial Public Class frm_mewMainUI
-    Inherits System.Windows.Forms.Form
 
     Private Function doesSubClauseStillExit(CL_GUID As String, CL_No As String, CL_Text As String, leftString As String, subclause As Boolean, kParent As String) As Boolean
         Dim xmlPathstr As String = My.Computer.FileSystem.SpecialDirectories.Temp & "\masterKey\" & SharedVars.RevitInstanceGUID.Replace(" ", "*")
@@ -212,9 +211,9 @@ Partial Public Class frm_mewMainUI
         Try
 
             ' These handlers are added on each Load and are not removed here.
-            AddHandler SharedVars.sharedUIApp.ControlledApplication.DocumentSynchronizingWithCentral, New EventHandler(Of DocumentSynchronizingWithCentralEventArgs)(AddressOf Me.Application_DocumentSyncingWithCentral)
+            AddHandler SharedVars.sharedUIApp.ControlledApplication.DocumentSynchronizingWithCentral, AddressOf Application_DocumentSyncingWithCentral
 
-            AddHandler SharedVars.sharedUIApp.ControlledApplication.DocumentSynchronizedWithCentral, New EventHandler(Of DocumentSynchronizedWithCentralEventArgs)(AddressOf Me.Application_DocumentSyncedWithCentral)
+            AddHandler SharedVars.sharedUIApp.ControlledApplication.DocumentSynchronizedWithCentral, AddressOf Application_DocumentSyncedWithCentral
 
             Bar1.UseHook = True
 

@@ -12,7 +12,6 @@ Imports DevComponents.DotNetBar.Controls
 Imports System.Xml
 
 Partial Public Class frm_mewMainUI
-    Inherits System.Windows.Forms.Form
 
 
     ''' <summary>

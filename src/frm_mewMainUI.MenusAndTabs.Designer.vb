@@ -1,5 +1,4 @@
 Partial Class frm_mewMainUI
-    Inherits System.Windows.Forms.Form
 
     Friend WithEvents ContextMenuStrip1 As System.Windows.Forms.ContextMenuStrip
     Friend WithEvents RefreshToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem

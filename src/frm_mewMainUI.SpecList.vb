@@ -8,10 +8,7 @@ Imports System.IO
 Imports System.Xml.XPath
 
 Partial Public Class frm_mewMainUI
-    Inherits System.Windows.Forms.Form
 
-#Region "Set up External Events for Revit commands"
-#End Region
 
     Private Sub getSpecsList(forceRefresh As Boolean)
         If AdvTree_SpecList.Nodes.Count = 0 Then

@@ -1,5 +1,4 @@
 Partial Class frm_mewMainUI
-    Inherits System.Windows.Forms.Form
 
     Friend WithEvents Node36 As DevComponents.AdvTree.Node
     Friend WithEvents Node37 As DevComponents.AdvTree.Node
