@@ -155,9 +155,9 @@ nextLine:
             For Each rn As DevComponents.AdvTree.Node In AdvTree_KNTree.Nodes
 
 
-                For Each cenNode As String In currentExpNodes
+                For Each expandedName As String In currentExpNodes
 
-                    If rn.Name = cenNode Then
+                    If rn.Name = expandedName Then
                         rn.Expand()
                         refreshCurrentlyExpandedChildNodes(rn)
                     End If
@@ -173,9 +173,9 @@ nextLine:
     Private Sub refreshCurrentlyExpandedChildNodes(cNode As DevComponents.AdvTree.Node)
         For Each cjNode As DevComponents.AdvTree.Node In cNode.Nodes
 
-            For Each cenNode As String In currentExpNodes
+            For Each expandedName As String In currentExpNodes
 
-                If cjNode.Name = cenNode Then
+                If cjNode.Name = expandedName Then
                     cjNode.Expand()
                     refreshCurrentlyExpandedChildNodes(cjNode)
                 End If
@@ -233,19 +233,19 @@ nextLine:
         Dim sr As New StreamReader(SharedVars.docKNPathLoc)
 
         Dim rl As String = sr.ReadLine
-        Dim customKN_Line As Boolean = False
+        Dim inUserSection As Boolean = False
 
         Do While rl IsNot Nothing
 
 
-            If customKN_Line Then
+            If inUserSection Then
                 KNlines.Add(rl)
             End If
 
             ' The flag is set after the add check, so the marker line is excluded. A second marker
             ' line would be returned as data.
             If rl = "#User Specific Keynotes" Then
-                customKN_Line = True
+                inUserSection = True
             End If
 
             rl = sr.ReadLine
@@ -263,13 +263,13 @@ nextLine:
     ''' </summary>
     Private Sub searchMSKN(n As System.Windows.Controls.TreeViewItem, ByVal searchStr As String)
 
-        Dim t As DevComponents.AdvTree.Node
+        Dim placeholderNode As DevComponents.AdvTree.Node
 
         For Each item As System.Windows.Controls.TreeViewItem In n.Items
 
-            Dim tmpItemStr As String = item.Header
-            tmpItemStr = tmpItemStr.ToLower
-            If tmpItemStr.Contains(searchStr.ToLower) Then
+            Dim headerText As String = item.Header
+            headerText = headerText.ToLower
+            If headerText.Contains(searchStr.ToLower) Then
                 Dim pnode As System.Windows.Controls.TreeViewItem = CType(item.Parent, System.Windows.Controls.TreeViewItem)
                 pnode.Visibility = Windows.Visibility.Visible
             Else
@@ -283,9 +283,9 @@ nextLine:
         ' This runs at every recursion level, so the user node always ends with only this one
         ' placeholder item.
         UserKNNode.Nodes.Clear()
-        t = New DevComponents.AdvTree.Node
-        t.Text = "Search not available for user keynotes yet!"
-        UserKNNode.Nodes.Add(t)
+        placeholderNode = New DevComponents.AdvTree.Node
+        placeholderNode.Text = "Search not available for user keynotes yet!"
+        UserKNNode.Nodes.Add(placeholderNode)
 
     End Sub
     ''' <summary>
@@ -299,20 +299,20 @@ nextLine:
 
         Dim searchStr As String = ""
 
-        Dim tmpMSearch As DevComponents.DotNetBar.Controls.MaskedTextBoxAdv
+        Dim searchBox As DevComponents.DotNetBar.Controls.MaskedTextBoxAdv
         If isProject Then
 
-            tmpMSearch = MaskedTextBoxAdv2
-            searchStr = tmpMSearch.Text
-            cNode.Text = cNode.Text.Replace(tmpMSearch.Text.ToLower, "<font color='blue'><b>" + tmpMSearch.Text.ToLower + "</b></font>")
-            If tmpMSearch.Text.ToUpper <> tmpMSearch.Text.ToLower Then cNode.Text = cNode.Text.Replace(tmpMSearch.Text.ToUpper, "<font color='blue'><b>" + tmpMSearch.Text.ToUpper + "</b></font>")
-            If StrConv(tmpMSearch.Text, vbProperCase) <> tmpMSearch.Text.ToLower And StrConv(tmpMSearch.Text, vbProperCase) <> tmpMSearch.Text.ToUpper Then cNode.Text = cNode.Text.Replace(StrConv(tmpMSearch.Text, vbProperCase), "<font color='blue'><b>" + StrConv(tmpMSearch.Text, vbProperCase) + "</b></font>")
+            searchBox = MaskedTextBoxAdv2
+            searchStr = searchBox.Text
+            cNode.Text = cNode.Text.Replace(searchBox.Text.ToLower, "<font color='blue'><b>" + searchBox.Text.ToLower + "</b></font>")
+            If searchBox.Text.ToUpper <> searchBox.Text.ToLower Then cNode.Text = cNode.Text.Replace(searchBox.Text.ToUpper, "<font color='blue'><b>" + searchBox.Text.ToUpper + "</b></font>")
+            If StrConv(searchBox.Text, vbProperCase) <> searchBox.Text.ToLower And StrConv(searchBox.Text, vbProperCase) <> searchBox.Text.ToUpper Then cNode.Text = cNode.Text.Replace(StrConv(searchBox.Text, vbProperCase), "<font color='blue'><b>" + StrConv(searchBox.Text, vbProperCase) + "</b></font>")
 
 
         Else
 
-            tmpMSearch = MaskedTextBoxAdv1
-            searchStr = tmpMSearch.Text
+            searchBox = MaskedTextBoxAdv1
+            searchStr = searchBox.Text
 
 
             ' Cells 1 and 2 are checked separately. Cell 2 wraps the lower, typed and proper-case
@@ -391,11 +391,11 @@ nextLine:
 
         ' 134501 gives ((134501*7-442)*8+3044)*24 = 180757536. The largest value, 235959, gives
         ' 317117088, which is still within Integer.
-        Dim tmpNum As Integer = ((todString * 7 - 442) * 8 + 3044) * 24
+        Dim timeCode As Integer = ((todString * 7 - 442) * 8 + 3044) * 24
         Dim rnd As New Random()
-        ' The random part, 0 to 9999, is placed in front of tmpNum as text, not added to it.
+        ' The random part, 0 to 9999, is placed in front of timeCode as text, not added to it.
         Dim ranNum As Integer = rnd.Next(10000)
-        Process.Start("http://www.dortedex.example/mslink.aspx?pl=212&mk=" + My.Settings.sUserName + "&mkid=" + ranNum.ToString + tmpNum.ToString)
+        Process.Start("http://www.dortedex.example/mslink.aspx?pl=212&mk=" + My.Settings.sUserName + "&mkid=" + ranNum.ToString + timeCode.ToString)
 
     End Sub
 
@@ -440,24 +440,24 @@ nextLine:
                 ' Retrieve current KeynoteTable
                 Dim KNtable As KeynoteTable = KeynoteTable.GetKeynoteTable(SharedVars.formdoc)
                 ' Get its path
-                Dim kntableERRR As Autodesk.Revit.DB.ExternalResourceReference = KNtable.GetExternalResourceReference(ExternalResourceTypes.BuiltInExternalResourceTypes.KeynoteTable)
+                Dim knTableRef As Autodesk.Revit.DB.ExternalResourceReference = KNtable.GetExternalResourceReference(ExternalResourceTypes.BuiltInExternalResourceTypes.KeynoteTable)
 
                 ' A new in-session keynote path forces a full rebuild on this tick.
-                If kntableERRR.InSessionPath <> insessionKNPath Then
+                If knTableRef.InSessionPath <> insessionKNPath Then
                     SharedVars.frm_Ini = False
-                    insessionKNPath = kntableERRR.InSessionPath
+                    insessionKNPath = knTableRef.InSessionPath
                 End If
 
                 If SharedVars.frm_Ini = False Then
 
                     ' Only a keynote table with this in-session path prefix gets the keynote tree.
                     ' Any other table leaves the tree empty and shows the unassigned label.
-                    If kntableERRR.InSessionPath.StartsWith("MasterKey 2016://") Then
+                    If knTableRef.InSessionPath.StartsWith("MasterKey 2016://") Then
                         'Keynote table is loaded as it is a master key 2016 file
 
                         AdvTree_KNTree.Nodes.Clear()
 
-                        LabelX1.Text = kntableERRR.GetResourceShortDisplayName.Replace(".txt", "")
+                        LabelX1.Text = knTableRef.GetResourceShortDisplayName.Replace(".txt", "")
 
                         Dim mNode = New DevComponents.AdvTree.Node
                         mNode.Text = "Dortedex Keynotes"
@@ -469,24 +469,24 @@ nextLine:
 
                         'load in tree list all the MK categories
 
-                        Dim cNode As New DevComponents.AdvTree.Node
+                        Dim specPlaceholder As New DevComponents.AdvTree.Node
                         ' An empty child gives the master node an expander.
-                        mNode.Nodes.Add(cNode)
+                        mNode.Nodes.Add(specPlaceholder)
 
 
                         'Add the user Node
 
-                        Dim myNode2 As New DevComponents.AdvTree.Node
-                        myNode2.Text = SharedCode.txtFormater("Project Keynotes")
-                        myNode2.Style = nodeStyleBold()
-                        myNode2.ContextMenu = CMS_LoadCustomKeynotes
-                        UserKNNode = myNode2
+                        Dim projectNode As New DevComponents.AdvTree.Node
+                        projectNode.Text = SharedCode.txtFormater("Project Keynotes")
+                        projectNode.Style = nodeStyleBold()
+                        projectNode.ContextMenu = CMS_LoadCustomKeynotes
+                        UserKNNode = projectNode
                         AdvTree_KNTree.Nodes.Add(UserKNNode)
 
                         'we need to create a dummy node in here in order for the node to have an expander; we fill the nodes in
 
-                        Dim uNode As New DevComponents.AdvTree.Node
-                        UserKNNode.nodes.add(uNode)
+                        Dim projectPlaceholder As New DevComponents.AdvTree.Node
+                        UserKNNode.nodes.add(projectPlaceholder)
 
 
                         'Build a Keynote Tag Node this node allows user to insert a custom DorteDexNZ keynote tag
@@ -497,15 +497,15 @@ nextLine:
 
                         AdvTree_KNTree.Nodes.Add(TagMainNode)
 
-                        Dim myNode As New DevComponents.AdvTree.Node
-                        myNode.Text = "Dortedex_KN_Tag.RFA"
-                        myNode.Tooltip = "Drag and Drop to load and insert Sample Keynote Tag."
+                        Dim tagFamilyNode As New DevComponents.AdvTree.Node
+                        tagFamilyNode.Text = "Dortedex_KN_Tag.RFA"
+                        tagFamilyNode.Tooltip = "Drag and Drop to load and insert Sample Keynote Tag."
 
                         ' The tag node is handled on mouse down, separately from the tree's drag
                         ' start.
-                        AddHandler myNode.NodeMouseDown, AddressOf KNTagNodeClick
+                        AddHandler tagFamilyNode.NodeMouseDown, AddressOf KNTagNodeClick
 
-                        TagMainNode.Nodes.Add(myNode)
+                        TagMainNode.Nodes.Add(tagFamilyNode)
 
                         ' Everything starts collapsed, so no placeholder child is expanded until
                         ' the user asks.
