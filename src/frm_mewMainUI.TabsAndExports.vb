@@ -119,51 +119,51 @@ Partial Public Class frm_mewMainUI
 
         AdvTree_KNTree.Nodes.Clear()
 
-        Dim n As New Node
-        n.Text = "Dortedex Keynotes"
+        Dim specRootNode As New Node
+        specRootNode.Text = "Dortedex Keynotes"
 
-        n.Style = nodeStyleBold
+        specRootNode.Style = nodeStyleBold
 
-        n.ContextMenu = CMS_MSRMCMenu
+        specRootNode.ContextMenu = CMS_MSRMCMenu
 
 
-        AdvTree_KNTree.Nodes.Add(n)
+        AdvTree_KNTree.Nodes.Add(specRootNode)
 
-        masterKNNode = n
+        masterKNNode = specRootNode
 
         ' The empty child makes the root expandable, so BeforeExpand can fill it when the user
         ' opens it.
-        Dim n1 As New Node
-        n.Nodes.Add(n1)
+        Dim specPlaceholder As New Node
+        specRootNode.Nodes.Add(specPlaceholder)
 
-        Dim n2 As New Node
-        n2.Text = txtFormater("Project Keynotes")
+        Dim projectNode As New Node
+        projectNode.Text = txtFormater("Project Keynotes")
 
-        n2.Style = nodeStyleBold
+        projectNode.Style = nodeStyleBold
 
-        n2.ContextMenu = CMS_LoadCustomKeynotes
+        projectNode.ContextMenu = CMS_LoadCustomKeynotes
 
-        UserKNNode = n2
+        UserKNNode = projectNode
 
         AdvTree_KNTree.Nodes.Add(UserKNNode)
 
-        Dim n4 As New Node
-        UserKNNode.nodes.add(n4)
+        Dim projectPlaceholder As New Node
+        UserKNNode.nodes.add(projectPlaceholder)
 
 
-        Dim n5 As New Node
-        n5.Text = "Dortedex Keynote Tag"
+        Dim tagGroupNode As New Node
+        tagGroupNode.Text = "Dortedex Keynote Tag"
 
-        n5.Style = nodeStyleBold
+        tagGroupNode.Style = nodeStyleBold
 
-        AdvTree_KNTree.Nodes.Add(n5)
+        AdvTree_KNTree.Nodes.Add(tagGroupNode)
 
-        Dim n6 As New Node
-        n6.Text = "Dortedex_KN_Tag.RFA"
-        n6.Tooltip = "Drag and Drop to load and insert Sample Keynote Tag."
+        Dim tagFamilyNode As New Node
+        tagFamilyNode.Text = "Dortedex_KN_Tag.RFA"
+        tagFamilyNode.Tooltip = "Drag and Drop to load and insert Sample Keynote Tag."
 
-        AddHandler n6.NodeMouseDown, AddressOf KNTagNodeClick
-        n5.Nodes.Add(n6)
+        AddHandler tagFamilyNode.NodeMouseDown, AddressOf KNTagNodeClick
+        tagGroupNode.Nodes.Add(tagFamilyNode)
 
 
         AdvTree_KNTree.CollapseAll()
@@ -199,8 +199,8 @@ Partial Public Class frm_mewMainUI
 
     Private Sub ButtonItem3_Click(sender As Object, e As EventArgs)
 
-        Dim dbHelpForm As New frm_settings
-        dbHelpForm.ShowDialog()
+        Dim settingsForm As New frm_settings
+        settingsForm.ShowDialog()
 
         Return
 
@@ -535,12 +535,12 @@ Partial Public Class frm_mewMainUI
 
                 Dim btnList As New List(Of String)
 
-                Dim revitVer = SharedCode.get_cDoc.Application.VersionName
+                Dim versionName = SharedCode.get_cDoc.Application.VersionName
 
                 ' Spaces become "|", so "Autodesk Revit 2022" is passed as "Autodesk|Revit|2022".
-                revitVer = revitVer.Replace(" ", "|")
+                versionName = versionName.Replace(" ", "|")
 
-                btnList.Add(revitVer)
+                btnList.Add(versionName)
 
                 btnList.Add("&Cancel")
 
@@ -598,24 +598,24 @@ Partial Public Class frm_mewMainUI
         ResizeControls()
 
         If Me.LabelX1.Text = "Project Unassigned to Specification" Then
-            Dim wsGUID = ""
-            Dim Secret = readPGUIDData(wsGUID)
+            Dim specDocName = ""
+            Dim specGUID = readPGUIDData(specDocName)
 
-            If Secret IsNot Nothing Then
+            If specGUID IsNot Nothing Then
 
-                Me.LabelX1.Text = wsGUID
+                Me.LabelX1.Text = specDocName
 
             End If
 
         Else
 
 
-            Dim wsGUID = ""
-            Dim Secret = readPGUIDData(wsGUID)
+            Dim specDocName = ""
+            Dim specGUID = readPGUIDData(specDocName)
 
-            If Secret IsNot Nothing Then
+            If specGUID IsNot Nothing Then
 
-                Me.LabelX1.Text = wsGUID
+                Me.LabelX1.Text = specDocName
 
             End If
         End If
@@ -624,9 +624,9 @@ Partial Public Class frm_mewMainUI
         ' Without a stored user name the settings form runs first. If it returns False, the worker
         ' is never started.
         If My.Settings.sUserName = "" Then
-            Dim shr As New frm_settings
+            Dim settingsForm As New frm_settings
 
-            If Not shr.run Then
+            If Not settingsForm.run Then
                 Return
             End If
 
@@ -661,12 +661,12 @@ Partial Public Class frm_mewMainUI
 
         ResizeControls()
 
-        Dim wsGUID = ""
-        Dim Secret = readPGUIDData(wsGUID)
+        Dim specDocName = ""
+        Dim specGUID = readPGUIDData(specDocName)
 
-        If Secret IsNot Nothing Then
+        If specGUID IsNot Nothing Then
 
-            Me.LabelX1.Text = wsGUID
+            Me.LabelX1.Text = specDocName
 
         End If
 
@@ -715,28 +715,28 @@ Partial Public Class frm_mewMainUI
 
 
         If Me.LabelX1.Text = "Project Unassigned to Specification" Then
-            Dim wsGUID = ""
-            Dim Secret = readPGUIDData(wsGUID)
+            Dim specDocName = ""
+            Dim specGUID = readPGUIDData(specDocName)
 
-            If Secret IsNot Nothing Then
-                Dim wsGUID1 = ""
-                Dim Secret1 = readPGUIDData(wsGUID1)
+            If specGUID IsNot Nothing Then
+                Dim specDocName2 = ""
+                Dim specGUID2 = readPGUIDData(specDocName2)
 
-                Me.LabelX1.Text = wsGUID1
+                Me.LabelX1.Text = specDocName2
 
             End If
 
         Else
 
 
-            Dim wsGUID = ""
-            Dim Secret = readPGUIDData(wsGUID)
+            Dim specDocName = ""
+            Dim specGUID = readPGUIDData(specDocName)
 
-            If Secret IsNot Nothing Then
-                Dim wsGUID1 = ""
-                Dim Secret1 = readPGUIDData(wsGUID1)
+            If specGUID IsNot Nothing Then
+                Dim specDocName2 = ""
+                Dim specGUID2 = readPGUIDData(specDocName2)
 
-                Me.LabelX1.Text = wsGUID1
+                Me.LabelX1.Text = specDocName2
 
             End If
 
@@ -825,10 +825,10 @@ Partial Public Class frm_mewMainUI
             Dim usrName = ""
             ' GetCheckoutStatus fills usrName with the user who holds the keynote table, and that
             ' name is shown below when the status says another user holds it.
-            Dim s As CheckoutStatus = WorksharingUtils.GetCheckoutStatus(formapp.ActiveUIDocument.Document, KT.Id, usrName)
+            Dim checkoutState As CheckoutStatus = WorksharingUtils.GetCheckoutStatus(formapp.ActiveUIDocument.Document, KT.Id, usrName)
 
             Dim msg1 = "The MasterKey Addin and NextGen2 server are currently out of synchronisation and you may note that parts of the Revit and MasterKey keynotes do not current match." & vbCrLf & vbCrLf &
-            If(s = CheckoutStatus.OwnedByOtherUser, "This is because user – " & usrName & " currently owns the central model keynote table and other team members cannot write to it until it is released." & vbCrLf & vbCrLf, "") &
+            If(checkoutState = CheckoutStatus.OwnedByOtherUser, "This is because user – " & usrName & " currently owns the central model keynote table and other team members cannot write to it until it is released." & vbCrLf & vbCrLf, "") &
             "However, MasterKey continues to allow you to add, edit and place keynotes as it will save your changes and then update them to the project models and drawing views when you complete a save to central." & vbCrLf & vbCrLf &
             "Please save to central at regular intervals to safeguard your work."
 
