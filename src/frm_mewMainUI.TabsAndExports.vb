@@ -711,7 +711,7 @@ Partial Public Class frm_mewMainUI
 
     End Sub
 
-    Private Sub TxtBX_SpecName_MouseEnter(sender As Object, e As EventArgs) Handles LabelX1.MouseEnter
+    Private Sub LabelX1_MouseEnter(sender As Object, e As EventArgs) Handles LabelX1.MouseEnter
 
 
         If Me.LabelX1.Text = "Project Unassigned to Specification" Then
@@ -746,7 +746,7 @@ Partial Public Class frm_mewMainUI
     End Sub
 
 
-    Private Sub TxtBX_SpecName_SizeChanged(sender As Object, e As EventArgs) Handles LabelX1.SizeChanged
+    Private Sub LabelX1_SizeChanged(sender As Object, e As EventArgs) Handles LabelX1.SizeChanged
 
         ResizeControls()
 
