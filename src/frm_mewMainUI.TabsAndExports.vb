@@ -211,11 +211,7 @@ Partial Public Class frm_mewMainUI
         ' When showErrorDialog(1) returns False, the palette pane is hidden and nothing else runs.
         If Not showErrorDialog(1) Then
 
-            Dim DW2 As DockablePane
-
-            DW2 = formapp.GetDockablePane(SharedVars.docPaneID)
-
-            DW2.Hide()
+            formapp.GetDockablePane(SharedVars.docPaneID).Hide()
 
             Exit Sub
 

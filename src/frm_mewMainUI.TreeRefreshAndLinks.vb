@@ -111,12 +111,7 @@ nextLine:
                 File.Delete(Path.GetDirectoryName(SharedVars.docKNPathLoc) + "\tmp.txt")
                 sw.Close()
 
-                Dim MainvwnNode As DevComponents.AdvTree.Node
-
-
-                MainvwnNode = cNode.Parent
-
-                MainvwnNode.Nodes.Remove(cNode)
+                cNode.Parent.Nodes.Remove(cNode)
 
                 ' The keynote table Revit has loaded still holds the deleted entries until it is
                 ' reloaded.
