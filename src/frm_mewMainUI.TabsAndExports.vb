@@ -27,7 +27,6 @@ Imports Autodesk.Revit.DB.Events
 
 
 Partial Public Class frm_mewMainUI
-    Inherits System.Windows.Forms.Form
 
 #Region "Declarations"
 

@@ -13,7 +13,6 @@ Imports Microsoft.VisualBasic.FileIO
 Imports MasterKeyver2_2022.FindReplaceFunctionality
 
 Partial Public Class frm_mewMainUI
-    Inherits System.Windows.Forms.Form
 
     ''Event Handlers
 #Region "Events Handlers"

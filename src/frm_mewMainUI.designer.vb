@@ -17,7 +17,7 @@ Partial Class frm_mewMainUI
         Dim SuperTabLinearGradientColorTable4 As DevComponents.DotNetBar.Rendering.SuperTabLinearGradientColorTable = New DevComponents.DotNetBar.Rendering.SuperTabLinearGradientColorTable()
         Dim SuperTabItemStateColorTable4 As DevComponents.DotNetBar.Rendering.SuperTabItemStateColorTable = New DevComponents.DotNetBar.Rendering.SuperTabItemStateColorTable()
         Dim SuperTabLinearGradientColorTable2 As DevComponents.DotNetBar.Rendering.SuperTabLinearGradientColorTable = New DevComponents.DotNetBar.Rendering.SuperTabLinearGradientColorTable()
-        Dim ComponentResourceManager As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(frm_mewMainUI))
+        Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(frm_mewMainUI))
         Dim SuperTabItemColorTable2 As DevComponents.DotNetBar.Rendering.SuperTabItemColorTable = New DevComponents.DotNetBar.Rendering.SuperTabItemColorTable()
         Dim SuperTabColorStates2 As DevComponents.DotNetBar.Rendering.SuperTabColorStates = New DevComponents.DotNetBar.Rendering.SuperTabColorStates()
         Dim SuperTabItemStateColorTable9 As DevComponents.DotNetBar.Rendering.SuperTabItemStateColorTable = New DevComponents.DotNetBar.Rendering.SuperTabItemStateColorTable()
@@ -319,7 +319,7 @@ Partial Class frm_mewMainUI
         '
         Me.MaskedTextBoxAdv2.ButtonClear.Shortcut = CType(327768, DevComponents.DotNetBar.eShortcut)
         Me.MaskedTextBoxAdv2.ButtonClear.Visible = True
-        Me.MaskedTextBoxAdv2.ButtonCustom.Image = CType(ComponentResourceManager.GetObject("MaskedTextBoxAdv2.ButtonCustom.Image"), System.Drawing.Image)
+        Me.MaskedTextBoxAdv2.ButtonCustom.Image = CType(resources.GetObject("MaskedTextBoxAdv2.ButtonCustom.Image"), System.Drawing.Image)
         Me.MaskedTextBoxAdv2.ButtonCustom.Shortcut = CType(327770, DevComponents.DotNetBar.eShortcut)
         Me.MaskedTextBoxAdv2.ButtonCustom.Visible = True
         Me.MaskedTextBoxAdv2.Dock = System.Windows.Forms.DockStyle.Bottom
@@ -453,7 +453,7 @@ Partial Class frm_mewMainUI
         '
         Me.MaskedTextBoxAdv1.ButtonClear.Shortcut = CType(327768, DevComponents.DotNetBar.eShortcut)
         Me.MaskedTextBoxAdv1.ButtonClear.Visible = True
-        Me.MaskedTextBoxAdv1.ButtonCustom.Image = CType(ComponentResourceManager.GetObject("MaskedTextBoxAdv1.ButtonCustom.Image"), System.Drawing.Image)
+        Me.MaskedTextBoxAdv1.ButtonCustom.Image = CType(resources.GetObject("MaskedTextBoxAdv1.ButtonCustom.Image"), System.Drawing.Image)
         Me.MaskedTextBoxAdv1.ButtonCustom.Shortcut = CType(327770, DevComponents.DotNetBar.eShortcut)
         Me.MaskedTextBoxAdv1.ButtonCustom.Visible = True
         Me.MaskedTextBoxAdv1.Dock = System.Windows.Forms.DockStyle.Bottom
@@ -929,7 +929,7 @@ Partial Class frm_mewMainUI
         '
         'ButtonItem2
         '
-        Me.ButtonItem2.Image = CType(ComponentResourceManager.GetObject("ButtonItem2.Image"), System.Drawing.Image)
+        Me.ButtonItem2.Image = CType(resources.GetObject("ButtonItem2.Image"), System.Drawing.Image)
         Me.ButtonItem2.ImageFixedSize = New System.Drawing.Size(16, 16)
         Me.ButtonItem2.Name = "ButtonItem2"
         Me.ButtonItem2.Text = "ButtonItem2"
@@ -937,7 +937,7 @@ Partial Class frm_mewMainUI
         '
         'ButtonItem3
         '
-        Me.ButtonItem3.Image = CType(ComponentResourceManager.GetObject("ButtonItem3.Image"), System.Drawing.Image)
+        Me.ButtonItem3.Image = CType(resources.GetObject("ButtonItem3.Image"), System.Drawing.Image)
         Me.ButtonItem3.Name = "ButtonItem3"
         Me.ButtonItem3.Text = "Settings"
         Me.ButtonItem3.Tooltip = "Settings"
@@ -945,28 +945,28 @@ Partial Class frm_mewMainUI
         'SPlitBtn_Host
         '
         Me.SPlitBtn_Host.AutoExpandOnClick = True
-        Me.SPlitBtn_Host.Image = CType(ComponentResourceManager.GetObject("SPlitBtn_Host.Image"), System.Drawing.Image)
+        Me.SPlitBtn_Host.Image = CType(resources.GetObject("SPlitBtn_Host.Image"), System.Drawing.Image)
         Me.SPlitBtn_Host.Name = "SPlitBtn_Host"
         Me.SPlitBtn_Host.SplitButton = True
         Me.SPlitBtn_Host.SubItems.AddRange(New DevComponents.DotNetBar.BaseItem() {Me.SplitBtn_Element, Me.SplitBtn_Material, Me.PlitBtn_User})
         '
         'SplitBtn_Element
         '
-        Me.SplitBtn_Element.Image = CType(ComponentResourceManager.GetObject("SplitBtn_Element.Image"), System.Drawing.Image)
+        Me.SplitBtn_Element.Image = CType(resources.GetObject("SplitBtn_Element.Image"), System.Drawing.Image)
         Me.SplitBtn_Element.Name = "SplitBtn_Element"
         Me.SplitBtn_Element.Text = "Element Keynote"
         '
         'SplitBtn_Material
         '
         Me.SplitBtn_Material.ColorTable = DevComponents.DotNetBar.eButtonColor.Flat
-        Me.SplitBtn_Material.Image = CType(ComponentResourceManager.GetObject("SplitBtn_Material.Image"), System.Drawing.Image)
+        Me.SplitBtn_Material.Image = CType(resources.GetObject("SplitBtn_Material.Image"), System.Drawing.Image)
         Me.SplitBtn_Material.Name = "SplitBtn_Material"
         Me.SplitBtn_Material.Text = "Material Keynote"
         '
         'PlitBtn_User
         '
         Me.PlitBtn_User.ColorTable = DevComponents.DotNetBar.eButtonColor.Magenta
-        Me.PlitBtn_User.Image = CType(ComponentResourceManager.GetObject("PlitBtn_User.Image"), System.Drawing.Image)
+        Me.PlitBtn_User.Image = CType(resources.GetObject("PlitBtn_User.Image"), System.Drawing.Image)
         Me.PlitBtn_User.Name = "PlitBtn_User"
         Me.PlitBtn_User.Text = "User Keynotes"
         '
