@@ -18,11 +18,11 @@ Partial Public Class frm_mewMainUI
         End If
         ' Poll up to 20 times at 100 ms, which is about 2 seconds, for Revit to become idle before
         ' giving up with a warning.
-        Dim w As Integer = 0
-        Do Until w = 20
+        Dim idlePolls As Integer = 0
+        Do Until idlePolls = 20
             Threading.Thread.Sleep(100)
             If isRevitIdol = True Then Exit Do
-            w += 1
+            idlePolls += 1
         Loop
         Logger("finished loop => " + isRevitIdol.ToString)
         If isRevitIdol = False Then
@@ -178,11 +178,11 @@ Partial Public Class frm_mewMainUI
             Dim orginalCell = editedCell
             If createCBICustomXMLData(orginalCell, readPGUIDData(""), Nothing) = True Then
                 If uploadloadCBIKNInfo() = True Then
-                    Dim el As cl_kn_NextGenDoc
+                    Dim editedKN As cl_kn_NextGenDoc
                     Dim parentKN = orginalCell.Parent.Parent
                     Dim parentKNMK As cl_kn_NextGenDoc = parentKN.Tag
                     Dim knNode = orginalCell.Parent
-                    el = knNode.Tag
+                    editedKN = knNode.Tag
 
                     Dim parentKNGUID = CType(parentKN.Tag, cl_kn_NextGenDoc).KeynoteGUID
 
@@ -212,7 +212,7 @@ Partial Public Class frm_mewMainUI
                             keyNoteNodeList = xmlDoc.DocumentElement.SelectNodes("/SynchKeynotesUpResponse/SynchKeynotesUp/Keynotes_Custom/Keynote_Custom")
                             For Each keyNote As XmlNode In keyNoteNodeList
                                 ' IDs are compared case-insensitively but stored in upper case.
-                                If keyNote.SelectSingleNode("KeynoteID_Custom").InnerText.ToLower = el.KeynoteNo.ToLower Then
+                                If keyNote.SelectSingleNode("KeynoteID_Custom").InnerText.ToLower = editedKN.KeynoteNo.ToLower Then
                                     Dim keyN As New cl_kn_NextGenDoc
                                     keyN.KeynoteGUID = keyNote.SelectSingleNode("KeynoteGUID_Custom").InnerText
                                     keyN.KeynoteNo = keyNote.SelectSingleNode("KeynoteID_Custom").InnerText.ToUpper
@@ -228,10 +228,10 @@ Partial Public Class frm_mewMainUI
                                     ' the entry with the same GUID is updated, the node keeps that
                                     ' entry, and the scan over the response stops. Otherwise the
                                     ' new keynote is appended and the scan goes on.
-                                    Dim kn2Count = (From kn2 In kn_NextGenDoc Where kn2.KeynoteNo = el.KeynoteNo Select kn2)
-                                    If kn2Count.Count > 0 Then
-                                        For Each kn2 As cl_kn_NextGenDoc In kn2Count
-                                            If kn2.KeynoteGUID = el.KeynoteGUID Then
+                                    Dim sameNumberKNs = (From kn2 In kn_NextGenDoc Where kn2.KeynoteNo = editedKN.KeynoteNo Select kn2)
+                                    If sameNumberKNs.Count > 0 Then
+                                        For Each kn2 As cl_kn_NextGenDoc In sameNumberKNs
+                                            If kn2.KeynoteGUID = editedKN.KeynoteGUID Then
                                                 kn2.KeynoteDeleted = keyNote.SelectSingleNode("IsDeleted_Custom").InnerText
                                                 knNode.Tag = kn2
                                                 Exit For
@@ -315,8 +315,8 @@ Partial Public Class frm_mewMainUI
             killSuppressProcess()
         End If
         If e.Result IsNot Nothing Then
-            Dim s() As String = Split(CStr(e.Result), "|")
-            MsgBox(s(0), MsgBoxStyle.OkOnly, s(1))
+            Dim resultParts() As String = Split(CStr(e.Result), "|")
+            MsgBox(resultParts(0), MsgBoxStyle.OkOnly, resultParts(1))
         End If
         ProgressBarX1.ProgressType = DevComponents.DotNetBar.eProgressItemType.Standard
         ProgressBarX1.Value = 100
@@ -364,7 +364,7 @@ Partial Public Class frm_mewMainUI
         End If
         SharedBol = False
         Dim parentKN As Node = Nothing
-        Dim parentkn1 As cl_kn_NextGenDoc
+        Dim parentKNData As cl_kn_NextGenDoc
         ' Editable cells sit on keynote nodes under a clause. A top-level node, which has no node
         ' above it, or any error while reaching that clause cancels the edit.
         Try
@@ -377,9 +377,9 @@ Partial Public Class frm_mewMainUI
             e.Cancel = True
             Exit Sub
         End If
-        parentkn1 = parentKN.Tag
+        parentKNData = parentKN.Tag
         ' A clause without text allows only its Reinstate and Add Keynote cells to be edited.
-        If parentkn1.KeynoteText = "" Then
+        If parentKNData.KeynoteText = "" Then
             If e.Cell.Text.StartsWith("<font color='blue'><u>  Reinstate") Then
             ElseIf e.Cell.Text.StartsWith("<font color='blue'><u><i>Add Keynote") Then
             Else
@@ -397,7 +397,7 @@ Partial Public Class frm_mewMainUI
         End If
         ' Keynote text cells start with " - " in blue or in orange #FC973D.
         If e.Cell.Text.StartsWith("<font color='blue'> - ") Or e.Cell.Text.StartsWith("<font color=" & Chr(34) & "#FC973D" & Chr(34) & "> - ") Then
-            If parentkn1.KeynoteType <> "UserRoot" Then
+            If parentKNData.KeynoteType <> "UserRoot" Then
                 ' Strip the display markup so the in-place editor starts from plain text.
                 e.Cell.Text = e.Cell.Text.Replace("<font color='blue'> - ", "")
                 e.Cell.Text = e.Cell.Text.Replace("<font color='red'>", "")
@@ -495,15 +495,15 @@ Partial Public Class frm_mewMainUI
                 e.Cell.Parent.Cells(1).Text = e.Cell.Parent.Cells(1).Text.Replace("<font color='silver'><i><strike>", "")
                 e.Cell.Parent.Cells(1).Text = e.Cell.Parent.Cells(1).Text.Replace("</strike></i></font>", "")
                 e.Cancel = True
-                Dim kn2 As cl_kn_NextGenDoc = e.Cell.Parent.Tag
-                Dim kn As New cl_kn_NextGenDoc
-                kn.KeynoteDeleted = False
-                kn.KeynoteGUID = kn2.KeynoteGUID
-                kn.KeynoteNo = kn2.KeynoteNo
-                kn.KeynoteParant = kn2.KeynoteParant
-                kn.KeynoteText = kn2.KeynoteText
-                kn.KeynoteType = kn2.KeynoteType
-                e.Cell.Parent.Tag = kn
+                Dim deletedKN As cl_kn_NextGenDoc = e.Cell.Parent.Tag
+                Dim reinstatedKN As New cl_kn_NextGenDoc
+                reinstatedKN.KeynoteDeleted = False
+                reinstatedKN.KeynoteGUID = deletedKN.KeynoteGUID
+                reinstatedKN.KeynoteNo = deletedKN.KeynoteNo
+                reinstatedKN.KeynoteParant = deletedKN.KeynoteParant
+                reinstatedKN.KeynoteText = deletedKN.KeynoteText
+                reinstatedKN.KeynoteType = deletedKN.KeynoteType
+                e.Cell.Parent.Tag = reinstatedKN
                 ' editedCell must be set before RunWorkerAsync, because the upload branch reads it
                 ' and its two parents. It is set only when the worker is free to run this job.
                 Dim textCell = e.Cell.Parent.Cells(2)
@@ -512,13 +512,13 @@ Partial Public Class frm_mewMainUI
 
                 If BackgroundWorker1.IsBusy <> True Then
                     editedCell = textCell
-                    editedCellGUID = kn.KeynoteGUID
+                    editedCellGUID = reinstatedKN.KeynoteGUID
                     BGWType = 3
                     BackgroundWorker1.RunWorkerAsync()
                 End If
             Else
                 SharedBol = True
-                If parentkn1.KeynoteType = "UserRoot" Then
+                If parentKNData.KeynoteType = "UserRoot" Then
                     Dim exsitngKeynotes As New List(Of String)
                     ' Adding checks against every cached number, including all existing ones.
                     For Each KnM In kn_NextGenDoc
@@ -548,14 +548,14 @@ Partial Public Class frm_mewMainUI
                         celT.Editable = True
                         newNode.Cells.Add(cel)
                         newNode.Cells.Add(celT)
-                        Dim kn2 As New cl_kn_NextGenDoc
-                        kn2.KeynoteNo = keyNote
-                        kn2.KeynoteText = keyNoteText
-                        kn2.KeynoteParant = parentKN.Name
-                        kn2.KeynoteType = "UserCustom"
+                        Dim newKN As New cl_kn_NextGenDoc
+                        newKN.KeynoteNo = keyNote
+                        newKN.KeynoteText = keyNoteText
+                        newKN.KeynoteParant = parentKN.Name
+                        newKN.KeynoteType = "UserCustom"
                         ' A new custom keynote gets its GUID here, before any upload.
-                        kn2.KeynoteGUID = Guid.NewGuid.ToString
-                        newNode.Tag = kn2
+                        newKN.KeynoteGUID = Guid.NewGuid.ToString
+                        newNode.Tag = newKN
                         formatNodeTxt(newNode, "")
                         ' Insert at Count - 1 so the current last child stays at the bottom.
                         parentKN.Nodes.Insert(parentKN.Nodes.Count - 1, newNode)
@@ -563,7 +563,7 @@ Partial Public Class frm_mewMainUI
                         ' keynote node and its clause through editedCell.Parent and Parent.Parent.
                         If BackgroundWorker1.IsBusy <> True Then
                             editedCell = newNode.Cells(2)
-                            editedCellGUID = kn2.KeynoteGUID
+                            editedCellGUID = newKN.KeynoteGUID
                             BGWType = 3
                             BackgroundWorker1.RunWorkerAsync()
                         End If
