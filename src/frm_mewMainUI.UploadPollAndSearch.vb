@@ -15,31 +15,31 @@ Partial Public Class frm_mewMainUI
     ''' <summary>
     ''' Writes one keynote, nested under its specification, worksection and clause, to
     ''' CBIkeyNoteUpload.xml in the temp folder for this Revit instance. Returns True once the file
-    ''' is written and False on any exception. If c is Nothing it also returns False, the default
+    ''' is written and False on any exception. If keynoteCell is Nothing it also returns False, the default
     ''' Boolean result.
     ''' </summary>
-    Private Function createCBICustomXMLData(ByVal c As DevComponents.AdvTree.Cell, ByVal SpecGUID As String, ByVal editedNode As DevComponents.AdvTree.Node) As Boolean
+    Private Function createCBICustomXMLData(ByVal keynoteCell As DevComponents.AdvTree.Cell, ByVal SpecGUID As String, ByVal editedNode As DevComponents.AdvTree.Node) As Boolean
         Try
-            If Not IsNothing(c) Then
+            If Not IsNothing(keynoteCell) Then
                 Dim isUserDefined As Boolean = False
-                Dim editedNodeParent As DevComponents.AdvTree.Node = c.Parent
-                Dim editedNodeData As cl_kn_NextGenDoc = editedNodeParent.Tag
-                Dim selectedNode As DevComponents.AdvTree.Node = editedNodeParent.Parent
-                Dim selectedNodeParent As DevComponents.AdvTree.Node = selectedNode.Parent
+                Dim keynoteNode As DevComponents.AdvTree.Node = keynoteCell.Parent
+                Dim editedNodeData As cl_kn_NextGenDoc = keynoteNode.Tag
+                Dim clauseNode As DevComponents.AdvTree.Node = keynoteNode.Parent
+                Dim worksectionNode As DevComponents.AdvTree.Node = clauseNode.Parent
 
                 Dim nodeWorksectionGUID As String = ""
                 ' If the clause node has no parent, or that parent's Tag is not a keynote doc,
                 ' this throws. The worksection GUID then stays "" and the keynote is treated as
                 ' user defined.
                 Try
-                    Dim selectedNodeParentData As cl_kn_NextGenDoc = selectedNodeParent.Tag
-                    nodeWorksectionGUID = selectedNodeParentData.KeynoteGUID
+                    Dim worksectionData As cl_kn_NextGenDoc = worksectionNode.Tag
+                    nodeWorksectionGUID = worksectionData.KeynoteGUID
                 Catch ex As Exception
                     isUserDefined = True
                 End Try
 
-                Dim selectedNodeData As cl_kn_NextGenDoc = selectedNode.Tag
-                Dim nodeClauseGUID As String = selectedNodeData.KeynoteGUID
+                Dim clauseData As cl_kn_NextGenDoc = clauseNode.Tag
+                Dim nodeClauseGUID As String = clauseData.KeynoteGUID
 
                 'Setting up the XMLExport settings.
                 Dim writerSettings As XmlWriterSettings = New XmlWriterSettings With {
@@ -119,9 +119,9 @@ Partial Public Class frm_mewMainUI
     Private Sub AdvTree_KNTree_AfterCellEditComplete(sender As Object, e As DevComponents.AdvTree.CellEditEventArgs) Handles AdvTree_KNTree.AfterCellEditComplete
         Dim editedNode As DevComponents.AdvTree.Node = e.Cell.Parent
         Dim editedNodeParent As DevComponents.AdvTree.Node = editedNode.Parent
-        Dim tempData As cl_kn_NextGenDoc = editedNodeParent.Tag
+        Dim parentData As cl_kn_NextGenDoc = editedNodeParent.Tag
         ' Only keynotes directly under a Clause node are uploaded. Edits elsewhere are ignored.
-        If tempData.KeynoteType = "Clause" Then
+        If parentData.KeynoteType = "Clause" Then
             ' A cell named "new" is a keynote being created. Its empty GUID makes the upload
             ' generate a fresh one.
             If e.Cell.Name = "new" Then
@@ -165,8 +165,8 @@ Partial Public Class frm_mewMainUI
 
                 If SharedCode.downloadNextGenProjectKNSmall(PGUID, ischecking) = True Then
 
-                    Dim rootAssyNode As XElement = XElement.Load(loc_Temp_masterKey & "\updatedCheck-" & PGUID & ".xml")
-                    mk_ServerSideDataUpdated = rootAssyNode.Element("DateUpdated").Value.ToString
+                    Dim updatedCheck As XElement = XElement.Load(loc_Temp_masterKey & "\updatedCheck-" & PGUID & ".xml")
+                    mk_ServerSideDataUpdated = updatedCheck.Element("DateUpdated").Value.ToString
 
 
                     ' Timestamps are compared as strings, so any difference triggers a full
@@ -336,17 +336,17 @@ Partial Public Class frm_mewMainUI
             Dim n As New DevComponents.AdvTree.Node
 
             n.Name = r.KeynoteNo
-            Dim c1 As New DevComponents.AdvTree.Cell
-            c1.Text = r.KeynoteNo
-            Dim c2 As New DevComponents.AdvTree.Cell
-            c2.Text = ""
+            Dim numberCell As New DevComponents.AdvTree.Cell
+            numberCell.Text = r.KeynoteNo
+            Dim textCell As New DevComponents.AdvTree.Cell
+            textCell.Text = ""
             If r.KeynoteText <> "" Then
-                c2.Text = " - " & r.KeynoteText
+                textCell.Text = " - " & r.KeynoteText
             End If
 
-            c1.Editable = False
-            n.Cells.Add(c1)
-            n.Cells.Add(c2)
+            numberCell.Editable = False
+            n.Cells.Add(numberCell)
+            n.Cells.Add(textCell)
             n.Tag = r
             n.Tooltip = r.KeynoteNo & " - " & r.KeynoteText
             formatNodeTxt(n, "")
@@ -356,7 +356,7 @@ Partial Public Class frm_mewMainUI
 
             ' The parent is only created when no node with its name is already in the tree. This
             ' keeps matches that share a parent from adding it twice.
-            If doesPNode2(n) = False Then
+            If parentNodeExists(n) = False Then
                 createPnode(n)
             End If
         Next
@@ -396,7 +396,7 @@ Partial Public Class frm_mewMainUI
         Return nodeData
     End Function
 
-    Private Function doesPNode2(n As DevComponents.AdvTree.Node) As Boolean
+    Private Function parentNodeExists(n As DevComponents.AdvTree.Node) As Boolean
 
         Dim nodeData As cl_kn_NextGenDoc = n.Tag
 
@@ -425,17 +425,17 @@ Partial Public Class frm_mewMainUI
             Dim n As New DevComponents.AdvTree.Node
 
             n.Name = r.KeynoteNo
-            Dim c1 As New DevComponents.AdvTree.Cell
-            c1.Text = r.KeynoteNo
-            Dim c2 As New DevComponents.AdvTree.Cell
-            c2.Text = ""
+            Dim numberCell As New DevComponents.AdvTree.Cell
+            numberCell.Text = r.KeynoteNo
+            Dim textCell As New DevComponents.AdvTree.Cell
+            textCell.Text = ""
             If r.KeynoteText <> "" Then
-                c2.Text = " - " & r.KeynoteText
+                textCell.Text = " - " & r.KeynoteText
             End If
 
-            c1.Editable = False
-            n.Cells.Add(c1)
-            n.Cells.Add(c2)
+            numberCell.Editable = False
+            n.Cells.Add(numberCell)
+            n.Cells.Add(textCell)
             n.Tag = r
             n.Tooltip = r.KeynoteNo & " - " & r.KeynoteText
             formatNodeTxt(n, "")
@@ -443,7 +443,7 @@ Partial Public Class frm_mewMainUI
             searchNodes.Add(n)
             AdvTree_KNTree.Nodes.Add(n)
 
-            If doesPNode2(n) = False Then
+            If parentNodeExists(n) = False Then
                 createPnode(n)
             End If
         Next
@@ -465,9 +465,9 @@ Partial Public Class frm_mewMainUI
 
         Dim myNodeData As cl_kn_NextGenDoc = n.Tag
 
-        Dim Sdata = kn_NextGenDoc.Where(Function(e) e.KeynoteNo = myNodeData.KeynoteNo).Select(Function(vp) vp)
+        Dim sameNumberKNs = kn_NextGenDoc.Where(Function(e) e.KeynoteNo = myNodeData.KeynoteNo).Select(Function(vp) vp)
 
-        For Each kn In Sdata
+        For Each kn In sameNumberKNs
             kn.KeynoteDeleted = isDeleted
         Next
 
