@@ -68,12 +68,12 @@ Partial Public Class frm_mewMainUI
                     statusNodes.First(Function(s) s.Text = getStatus(retL(4))).Nodes.Add(foundDocNode)
                 End If
 
-                Dim docNodeName As New Node
-                docNodeName.ContextMenu = ContextMenuStrip1
-                docNodeName.Text = retL(3)
-                docNodeName.Tag = retL(0)
-                AddHandler docNodeName.NodeDoubleClick, AddressOf docNodeClick
-                foundDocNode.Nodes.Add(docNodeName)
+                Dim specNode As New Node
+                specNode.ContextMenu = ContextMenuStrip1
+                specNode.Text = retL(3)
+                specNode.Tag = retL(0)
+                AddHandler specNode.NodeDoubleClick, AddressOf docNodeClick
+                foundDocNode.Nodes.Add(specNode)
             Next
 
             ' Matches are marked once the tree is built, since doesProJNameExist compares plain
