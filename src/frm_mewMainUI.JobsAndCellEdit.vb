@@ -262,8 +262,8 @@ Partial Public Class frm_mewMainUI
                                     keyN.KeynoteText = txtFormater(keyNoteP.SelectSingleNode("KeynoteText").InnerText)
                                     keyN.KeynoteType = "CBICustom"
                                     keyN.KeynoteDeleted = keyNoteP.SelectSingleNode("IsDeleted").InnerText
-                                    keyN.dateModified = keyNoteP.SelectSingleNode("DateLastUpdated").InnerText.ToString
-                                    keyN.PersonModified = keyNoteP.SelectSingleNode("PeopleGUID_UpdatedBy").InnerText.ToString
+                                    keyN.dateModified = keyNoteP.SelectSingleNode("DateLastUpdated").InnerText
+                                    keyN.PersonModified = keyNoteP.SelectSingleNode("PeopleGUID_UpdatedBy").InnerText
                                     keyNoteCusotm.Add(keyN)
                                 Next
                                 Exit For
@@ -274,8 +274,7 @@ Partial Public Class frm_mewMainUI
                         ' checked. Every cached keynote under this clause is then replaced by the
                         ' list the server returned.
                         For i = kn_NextGenDoc.Count - 1 To 0 Step -1
-                            Dim kn2 = kn_NextGenDoc(i)
-                            If kn2.KeynoteParant = parentKNMK.KeynoteNo Then
+                            If kn_NextGenDoc(i).KeynoteParant = parentKNMK.KeynoteNo Then
                                 kn_NextGenDoc.RemoveAt(i)
                             End If
                         Next
@@ -396,7 +395,7 @@ Partial Public Class frm_mewMainUI
             End If
         End If
         ' Keynote text cells start with " - " in blue or in orange #FC973D.
-        If e.Cell.Text.StartsWith("<font color='blue'> - ") Or e.Cell.Text.StartsWith("<font color=" & Chr(34) & "#FC973D" & Chr(34) & "> - ") Then
+        If e.Cell.Text.StartsWith("<font color='blue'> - ") Or e.Cell.Text.StartsWith("<font color=""#FC973D""> - ") Then
             If parentKNData.KeynoteType <> "UserRoot" Then
                 ' Strip the display markup so the in-place editor starts from plain text.
                 e.Cell.Text = e.Cell.Text.Replace("<font color='blue'> - ", "")
@@ -406,8 +405,8 @@ Partial Public Class frm_mewMainUI
                 e.Cell.Text = e.Cell.Text.Replace("</b>", "")
                 e.Cell.Text = e.Cell.Text.Replace("</i>", "")
                 e.Cell.Text = e.Cell.Text.Replace("<FONT COLOR='BLUE'> - ", "")
-                e.Cell.Text = e.Cell.Text.Replace("<font color=" & Chr(34) & "#FC973D" & Chr(34) & "> - ", "")
-                e.Cell.Text = e.Cell.Text.Replace("<FONT COLOR=" & Chr(34) & "#FC973D" & Chr(34) & "> - ", "")
+                e.Cell.Text = e.Cell.Text.Replace("<font color=""#FC973D""> - ", "")
+                e.Cell.Text = e.Cell.Text.Replace("<FONT COLOR=""#FC973D""> - ", "")
                 e.Cell.Text = e.Cell.Text.Replace("</font>", "")
                 e.Cell.Text = e.Cell.Text.Replace("</FONT>", "")
             Else
@@ -415,8 +414,8 @@ Partial Public Class frm_mewMainUI
                 Dim editKNfrm As New frm_editKN
                 Dim keynoteString As String = e.Cell.Parent.Cells(1).Text.Replace("<font color='blue'>", "")
                 keynoteString = keynoteString.Replace("<FONT COLOR='BLUE'>", "")
-                keynoteString = keynoteString.Replace("<font color=" & Chr(34) & "#FC973D" & Chr(34) & ">", "")
-                keynoteString = keynoteString.Replace("<FONT COLOR=" & Chr(34) & "#FC973D" & Chr(34) & ">", "")
+                keynoteString = keynoteString.Replace("<font color=""#FC973D"">", "")
+                keynoteString = keynoteString.Replace("<FONT COLOR=""#FC973D"">", "")
                 keynoteString = keynoteString.Replace("</font>", "")
                 keynoteString = keynoteString.Replace("</FONT>", "")
                 keynoteString = keynoteString.Replace("<font color='red'><b><i>", "")
@@ -424,8 +423,8 @@ Partial Public Class frm_mewMainUI
 
                 Dim keynoteTextString As String = e.Cell.Parent.Cells(2).Text.Replace("<font color='blue'> - ", "")
                 keynoteTextString = keynoteTextString.Replace("<FONT COLOR='BLUE'> - ", "")
-                keynoteTextString = keynoteTextString.Replace("<font color=" & Chr(34) & "#FC973D" & Chr(34) & "> - ", "")
-                keynoteTextString = keynoteTextString.Replace("<FONT COLOR=" & Chr(34) & "#FC973D" & Chr(34) & "> - ", "")
+                keynoteTextString = keynoteTextString.Replace("<font color=""#FC973D""> - ", "")
+                keynoteTextString = keynoteTextString.Replace("<FONT COLOR=""#FC973D""> - ", "")
                 keynoteTextString = keynoteTextString.Replace("</font>", "")
                 keynoteTextString = keynoteTextString.Replace("</FONT>", "")
                 keynoteTextString = keynoteTextString.Replace("<font color='red'><b><i>", "")
@@ -460,21 +459,20 @@ Partial Public Class frm_mewMainUI
                     celT.Text = " - " & keyNoteText
                     cel.Editable = True
                     celT.Editable = True
-                    Dim kn2 As cl_kn_NextGenDoc = editNode.Tag
+                    Dim editNodeData As cl_kn_NextGenDoc = editNode.Tag
                     ' The tag's own keynote is edited, as the menu's Edit does, so the cached
                     ' entry takes the new number and text.
-                    Dim kn3 As cl_kn_NextGenDoc = kn2
-                    kn3.KeynoteNo = keyNote
-                    kn3.KeynoteText = keyNoteText
-                    kn3.KeynoteParant = parentKN.Name
-                    kn3.KeynoteType = "UserCustom"
+                    editNodeData.KeynoteNo = keyNote
+                    editNodeData.KeynoteText = keyNoteText
+                    editNodeData.KeynoteParant = parentKN.Name
+                    editNodeData.KeynoteType = "UserCustom"
                     editedSpecKN = editNode
 
                     ' When the worker is already busy, nothing is queued and this request is not
                     ' run; the running job's cell and type are left as they are.
                     If BackgroundWorker1.IsBusy <> True Then
                         editedCell = celT
-                        editedCellGUID = kn3.KeynoteGUID
+                        editedCellGUID = editNodeData.KeynoteGUID
                         BGWType = 4
                         BackgroundWorker1.RunWorkerAsync()
                     End If

@@ -170,7 +170,7 @@ Partial Public Class frm_mewMainUI
 
                 Dim nosp As New NodeSuperTooltipProvider(knNd)
                 item.superToolTipProv = nosp
-                SuperTooltip1.SetSuperTooltip(nosp, New SuperTooltipInfo(item.KeynoteNo, PersonModified(item.PersonModified) & " - " & item.dateModified & statusdisplay, item.KeynoteText, My.Resources.MasterKeyIconS, Nothing, eTooltipColor.Info, True, False, New Size(0, 0)))
+                SuperTooltip1.SetSuperTooltip(nosp, New SuperTooltipInfo(item.KeynoteNo, PersonModified(item.PersonModified) & " - " & item.dateModified & statusdisplay, item.KeynoteText, My.Resources.MasterKeyIconS, Nothing, eTooltipColor.Info, True, False, Size.Empty))
 
                 currNd.Nodes.Add(knNd)
             Next

@@ -166,7 +166,7 @@ Partial Public Class frm_mewMainUI
                 If SharedCode.downloadNextGenProjectKNSmall(PGUID, ischecking) = True Then
 
                     Dim updatedCheck As XElement = XElement.Load(loc_Temp_masterKey & "\updatedCheck-" & PGUID & ".xml")
-                    mk_ServerSideDataUpdated = updatedCheck.Element("DateUpdated").Value.ToString
+                    mk_ServerSideDataUpdated = updatedCheck.Element("DateUpdated").Value
 
 
                     ' Timestamps are compared as strings, so any difference triggers a full
