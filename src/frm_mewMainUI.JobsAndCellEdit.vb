@@ -5,7 +5,6 @@ Imports DevComponents.AdvTree
 Imports DevComponents.DotNetBar
 
 Partial Public Class frm_mewMainUI
-    Inherits System.Windows.Forms.Form
 
     Private Sub BackgroundWorker1_DoWork(sender As Object, e As System.ComponentModel.DoWorkEventArgs) Handles BackgroundWorker1.DoWork
         Logger("In BkGroundWorker")
@@ -578,9 +577,5 @@ Partial Public Class frm_mewMainUI
 
         End If
     End Sub
-
-
-#Region "Windows Form Designer generated code "
-#End Region
 
 End Class

@@ -2,7 +2,6 @@ Imports DevComponents.AdvTree
 Imports DevComponents.DotNetBar
 
 Partial Public Class frm_mewMainUI
-    Inherits System.Windows.Forms.Form
 
     ''' <summary>
     ''' Fills the Specification Library tree from the account's specifications (the records of

@@ -5,12 +5,6 @@ Imports System.Xml
 
 
 Partial Public Class frm_mewMainUI
-    Inherits Form
-
-
-
-#Region "Globals"
-#End Region
 
     ''' <summary>
     ''' Writes one keynote, nested under its specification, worksection and clause, to
@@ -330,7 +324,7 @@ Partial Public Class frm_mewMainUI
         Dim searchTxt As String = MaskedTextBoxAdv1.Text
         searchNodes = New List(Of DevComponents.AdvTree.Node)
 
-        Dim results = kn_NextGenDoc.Where(Function(x) x.KeynoteNo.ToLower.Contains(searchTxt.ToLower) Or x.KeynoteText.ToLower.Contains(searchTxt.ToLower)).Select(Function(vp) vp)
+        Dim results = kn_NextGenDoc.Where(Function(x) x.KeynoteNo.ToLower.Contains(searchTxt.ToLower) Or x.KeynoteText.ToLower.Contains(searchTxt.ToLower))
 
         For Each r In results
             Dim n As New DevComponents.AdvTree.Node
@@ -419,7 +413,7 @@ Partial Public Class frm_mewMainUI
         Dim cnodeData As cl_kn_NextGenDoc = cNode.Tag
 
         Dim nParent As String = cnodeData.KeynoteParant
-        Dim results = kn_NextGenDoc.Where(Function(x) x.KeynoteNo.ToLower.Equals(nParent.ToLower)).Select(Function(vp) vp)
+        Dim results = kn_NextGenDoc.Where(Function(x) x.KeynoteNo.ToLower.Equals(nParent.ToLower))
 
         For Each r In results
             Dim n As New DevComponents.AdvTree.Node
@@ -465,7 +459,7 @@ Partial Public Class frm_mewMainUI
 
         Dim myNodeData As cl_kn_NextGenDoc = n.Tag
 
-        Dim sameNumberKNs = kn_NextGenDoc.Where(Function(e) e.KeynoteNo = myNodeData.KeynoteNo).Select(Function(vp) vp)
+        Dim sameNumberKNs = kn_NextGenDoc.Where(Function(e) e.KeynoteNo = myNodeData.KeynoteNo)
 
         For Each kn In sameNumberKNs
             kn.KeynoteDeleted = isDeleted
