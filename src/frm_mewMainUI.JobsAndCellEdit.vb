@@ -5,7 +5,6 @@ Imports DevComponents.AdvTree
 Imports DevComponents.DotNetBar
 
 Partial Public Class frm_mewMainUI
-    Inherits System.Windows.Forms.Form
 
     Private Sub BackgroundWorker1_DoWork(sender As Object, e As System.ComponentModel.DoWorkEventArgs) Handles BackgroundWorker1.DoWork
         Logger("In BkGroundWorker")
@@ -18,11 +17,11 @@ Partial Public Class frm_mewMainUI
         End If
         ' Poll up to 20 times at 100 ms, which is about 2 seconds, for Revit to become idle before
         ' giving up with a warning.
-        Dim w As Integer = 0
-        Do Until w = 20
+        Dim idlePolls As Integer = 0
+        Do Until idlePolls = 20
             Threading.Thread.Sleep(100)
             If isRevitIdol = True Then Exit Do
-            w += 1
+            idlePolls += 1
         Loop
         Logger("finished loop => " + isRevitIdol.ToString)
         If isRevitIdol = False Then
@@ -178,11 +177,11 @@ Partial Public Class frm_mewMainUI
             Dim orginalCell = editedCell
             If createCBICustomXMLData(orginalCell, readPGUIDData(""), Nothing) = True Then
                 If uploadloadCBIKNInfo() = True Then
-                    Dim el As cl_kn_NextGenDoc
+                    Dim editedKN As cl_kn_NextGenDoc
                     Dim parentKN = orginalCell.Parent.Parent
                     Dim parentKNMK As cl_kn_NextGenDoc = parentKN.Tag
                     Dim knNode = orginalCell.Parent
-                    el = knNode.Tag
+                    editedKN = knNode.Tag
 
                     Dim parentKNGUID = CType(parentKN.Tag, cl_kn_NextGenDoc).KeynoteGUID
 
@@ -212,7 +211,7 @@ Partial Public Class frm_mewMainUI
                             keyNoteNodeList = xmlDoc.DocumentElement.SelectNodes("/SynchKeynotesUpResponse/SynchKeynotesUp/Keynotes_Custom/Keynote_Custom")
                             For Each keyNote As XmlNode In keyNoteNodeList
                                 ' IDs are compared case-insensitively but stored in upper case.
-                                If keyNote.SelectSingleNode("KeynoteID_Custom").InnerText.ToLower = el.KeynoteNo.ToLower Then
+                                If keyNote.SelectSingleNode("KeynoteID_Custom").InnerText.ToLower = editedKN.KeynoteNo.ToLower Then
                                     Dim keyN As New cl_kn_NextGenDoc
                                     keyN.KeynoteGUID = keyNote.SelectSingleNode("KeynoteGUID_Custom").InnerText
                                     keyN.KeynoteNo = keyNote.SelectSingleNode("KeynoteID_Custom").InnerText.ToUpper
@@ -228,10 +227,10 @@ Partial Public Class frm_mewMainUI
                                     ' the entry with the same GUID is updated, the node keeps that
                                     ' entry, and the scan over the response stops. Otherwise the
                                     ' new keynote is appended and the scan goes on.
-                                    Dim kn2Count = (From kn2 In kn_NextGenDoc Where kn2.KeynoteNo = el.KeynoteNo Select kn2)
-                                    If kn2Count.Count > 0 Then
-                                        For Each kn2 As cl_kn_NextGenDoc In kn2Count
-                                            If kn2.KeynoteGUID = el.KeynoteGUID Then
+                                    Dim sameNumberKNs = (From kn2 In kn_NextGenDoc Where kn2.KeynoteNo = editedKN.KeynoteNo Select kn2)
+                                    If sameNumberKNs.Count > 0 Then
+                                        For Each kn2 As cl_kn_NextGenDoc In sameNumberKNs
+                                            If kn2.KeynoteGUID = editedKN.KeynoteGUID Then
                                                 kn2.KeynoteDeleted = keyNote.SelectSingleNode("IsDeleted_Custom").InnerText
                                                 knNode.Tag = kn2
                                                 Exit For
@@ -262,8 +261,8 @@ Partial Public Class frm_mewMainUI
                                     keyN.KeynoteText = txtFormater(keyNoteP.SelectSingleNode("KeynoteText").InnerText)
                                     keyN.KeynoteType = "CBICustom"
                                     keyN.KeynoteDeleted = keyNoteP.SelectSingleNode("IsDeleted").InnerText
-                                    keyN.dateModified = keyNoteP.SelectSingleNode("DateLastUpdated").InnerText.ToString
-                                    keyN.PersonModified = keyNoteP.SelectSingleNode("PeopleGUID_UpdatedBy").InnerText.ToString
+                                    keyN.dateModified = keyNoteP.SelectSingleNode("DateLastUpdated").InnerText
+                                    keyN.PersonModified = keyNoteP.SelectSingleNode("PeopleGUID_UpdatedBy").InnerText
                                     keyNoteCusotm.Add(keyN)
                                 Next
                                 Exit For
@@ -274,8 +273,7 @@ Partial Public Class frm_mewMainUI
                         ' checked. Every cached keynote under this clause is then replaced by the
                         ' list the server returned.
                         For i = kn_NextGenDoc.Count - 1 To 0 Step -1
-                            Dim kn2 = kn_NextGenDoc(i)
-                            If kn2.KeynoteParant = parentKNMK.KeynoteNo Then
+                            If kn_NextGenDoc(i).KeynoteParant = parentKNMK.KeynoteNo Then
                                 kn_NextGenDoc.RemoveAt(i)
                             End If
                         Next
@@ -315,8 +313,8 @@ Partial Public Class frm_mewMainUI
             killSuppressProcess()
         End If
         If e.Result IsNot Nothing Then
-            Dim s() As String = Split(CStr(e.Result), "|")
-            MsgBox(s(0), MsgBoxStyle.OkOnly, s(1))
+            Dim resultParts() As String = Split(CStr(e.Result), "|")
+            MsgBox(resultParts(0), MsgBoxStyle.OkOnly, resultParts(1))
         End If
         ProgressBarX1.ProgressType = DevComponents.DotNetBar.eProgressItemType.Standard
         ProgressBarX1.Value = 100
@@ -364,7 +362,7 @@ Partial Public Class frm_mewMainUI
         End If
         SharedBol = False
         Dim parentKN As Node = Nothing
-        Dim parentkn1 As cl_kn_NextGenDoc
+        Dim parentKNData As cl_kn_NextGenDoc
         ' Editable cells sit on keynote nodes under a clause. A top-level node, which has no node
         ' above it, or any error while reaching that clause cancels the edit.
         Try
@@ -377,9 +375,9 @@ Partial Public Class frm_mewMainUI
             e.Cancel = True
             Exit Sub
         End If
-        parentkn1 = parentKN.Tag
+        parentKNData = parentKN.Tag
         ' A clause without text allows only its Reinstate and Add Keynote cells to be edited.
-        If parentkn1.KeynoteText = "" Then
+        If parentKNData.KeynoteText = "" Then
             If e.Cell.Text.StartsWith("<font color='blue'><u>  Reinstate") Then
             ElseIf e.Cell.Text.StartsWith("<font color='blue'><u><i>Add Keynote") Then
             Else
@@ -396,8 +394,8 @@ Partial Public Class frm_mewMainUI
             End If
         End If
         ' Keynote text cells start with " - " in blue or in orange #FC973D.
-        If e.Cell.Text.StartsWith("<font color='blue'> - ") Or e.Cell.Text.StartsWith("<font color=" & Chr(34) & "#FC973D" & Chr(34) & "> - ") Then
-            If parentkn1.KeynoteType <> "UserRoot" Then
+        If e.Cell.Text.StartsWith("<font color='blue'> - ") Or e.Cell.Text.StartsWith("<font color=""#FC973D""> - ") Then
+            If parentKNData.KeynoteType <> "UserRoot" Then
                 ' Strip the display markup so the in-place editor starts from plain text.
                 e.Cell.Text = e.Cell.Text.Replace("<font color='blue'> - ", "")
                 e.Cell.Text = e.Cell.Text.Replace("<font color='red'>", "")
@@ -406,8 +404,8 @@ Partial Public Class frm_mewMainUI
                 e.Cell.Text = e.Cell.Text.Replace("</b>", "")
                 e.Cell.Text = e.Cell.Text.Replace("</i>", "")
                 e.Cell.Text = e.Cell.Text.Replace("<FONT COLOR='BLUE'> - ", "")
-                e.Cell.Text = e.Cell.Text.Replace("<font color=" & Chr(34) & "#FC973D" & Chr(34) & "> - ", "")
-                e.Cell.Text = e.Cell.Text.Replace("<FONT COLOR=" & Chr(34) & "#FC973D" & Chr(34) & "> - ", "")
+                e.Cell.Text = e.Cell.Text.Replace("<font color=""#FC973D""> - ", "")
+                e.Cell.Text = e.Cell.Text.Replace("<FONT COLOR=""#FC973D""> - ", "")
                 e.Cell.Text = e.Cell.Text.Replace("</font>", "")
                 e.Cell.Text = e.Cell.Text.Replace("</FONT>", "")
             Else
@@ -415,8 +413,8 @@ Partial Public Class frm_mewMainUI
                 Dim editKNfrm As New frm_editKN
                 Dim keynoteString As String = e.Cell.Parent.Cells(1).Text.Replace("<font color='blue'>", "")
                 keynoteString = keynoteString.Replace("<FONT COLOR='BLUE'>", "")
-                keynoteString = keynoteString.Replace("<font color=" & Chr(34) & "#FC973D" & Chr(34) & ">", "")
-                keynoteString = keynoteString.Replace("<FONT COLOR=" & Chr(34) & "#FC973D" & Chr(34) & ">", "")
+                keynoteString = keynoteString.Replace("<font color=""#FC973D"">", "")
+                keynoteString = keynoteString.Replace("<FONT COLOR=""#FC973D"">", "")
                 keynoteString = keynoteString.Replace("</font>", "")
                 keynoteString = keynoteString.Replace("</FONT>", "")
                 keynoteString = keynoteString.Replace("<font color='red'><b><i>", "")
@@ -424,8 +422,8 @@ Partial Public Class frm_mewMainUI
 
                 Dim keynoteTextString As String = e.Cell.Parent.Cells(2).Text.Replace("<font color='blue'> - ", "")
                 keynoteTextString = keynoteTextString.Replace("<FONT COLOR='BLUE'> - ", "")
-                keynoteTextString = keynoteTextString.Replace("<font color=" & Chr(34) & "#FC973D" & Chr(34) & "> - ", "")
-                keynoteTextString = keynoteTextString.Replace("<FONT COLOR=" & Chr(34) & "#FC973D" & Chr(34) & "> - ", "")
+                keynoteTextString = keynoteTextString.Replace("<font color=""#FC973D""> - ", "")
+                keynoteTextString = keynoteTextString.Replace("<FONT COLOR=""#FC973D""> - ", "")
                 keynoteTextString = keynoteTextString.Replace("</font>", "")
                 keynoteTextString = keynoteTextString.Replace("</FONT>", "")
                 keynoteTextString = keynoteTextString.Replace("<font color='red'><b><i>", "")
@@ -460,21 +458,20 @@ Partial Public Class frm_mewMainUI
                     celT.Text = " - " & keyNoteText
                     cel.Editable = True
                     celT.Editable = True
-                    Dim kn2 As cl_kn_NextGenDoc = editNode.Tag
+                    Dim editNodeData As cl_kn_NextGenDoc = editNode.Tag
                     ' The tag's own keynote is edited, as the menu's Edit does, so the cached
                     ' entry takes the new number and text.
-                    Dim kn3 As cl_kn_NextGenDoc = kn2
-                    kn3.KeynoteNo = keyNote
-                    kn3.KeynoteText = keyNoteText
-                    kn3.KeynoteParant = parentKN.Name
-                    kn3.KeynoteType = "UserCustom"
+                    editNodeData.KeynoteNo = keyNote
+                    editNodeData.KeynoteText = keyNoteText
+                    editNodeData.KeynoteParant = parentKN.Name
+                    editNodeData.KeynoteType = "UserCustom"
                     editedSpecKN = editNode
 
                     ' When the worker is already busy, nothing is queued and this request is not
                     ' run; the running job's cell and type are left as they are.
                     If BackgroundWorker1.IsBusy <> True Then
                         editedCell = celT
-                        editedCellGUID = kn3.KeynoteGUID
+                        editedCellGUID = editNodeData.KeynoteGUID
                         BGWType = 4
                         BackgroundWorker1.RunWorkerAsync()
                     End If
@@ -495,15 +492,15 @@ Partial Public Class frm_mewMainUI
                 e.Cell.Parent.Cells(1).Text = e.Cell.Parent.Cells(1).Text.Replace("<font color='silver'><i><strike>", "")
                 e.Cell.Parent.Cells(1).Text = e.Cell.Parent.Cells(1).Text.Replace("</strike></i></font>", "")
                 e.Cancel = True
-                Dim kn2 As cl_kn_NextGenDoc = e.Cell.Parent.Tag
-                Dim kn As New cl_kn_NextGenDoc
-                kn.KeynoteDeleted = False
-                kn.KeynoteGUID = kn2.KeynoteGUID
-                kn.KeynoteNo = kn2.KeynoteNo
-                kn.KeynoteParant = kn2.KeynoteParant
-                kn.KeynoteText = kn2.KeynoteText
-                kn.KeynoteType = kn2.KeynoteType
-                e.Cell.Parent.Tag = kn
+                Dim deletedKN As cl_kn_NextGenDoc = e.Cell.Parent.Tag
+                Dim reinstatedKN As New cl_kn_NextGenDoc
+                reinstatedKN.KeynoteDeleted = False
+                reinstatedKN.KeynoteGUID = deletedKN.KeynoteGUID
+                reinstatedKN.KeynoteNo = deletedKN.KeynoteNo
+                reinstatedKN.KeynoteParant = deletedKN.KeynoteParant
+                reinstatedKN.KeynoteText = deletedKN.KeynoteText
+                reinstatedKN.KeynoteType = deletedKN.KeynoteType
+                e.Cell.Parent.Tag = reinstatedKN
                 ' editedCell must be set before RunWorkerAsync, because the upload branch reads it
                 ' and its two parents. It is set only when the worker is free to run this job.
                 Dim textCell = e.Cell.Parent.Cells(2)
@@ -512,13 +509,13 @@ Partial Public Class frm_mewMainUI
 
                 If BackgroundWorker1.IsBusy <> True Then
                     editedCell = textCell
-                    editedCellGUID = kn.KeynoteGUID
+                    editedCellGUID = reinstatedKN.KeynoteGUID
                     BGWType = 3
                     BackgroundWorker1.RunWorkerAsync()
                 End If
             Else
                 SharedBol = True
-                If parentkn1.KeynoteType = "UserRoot" Then
+                If parentKNData.KeynoteType = "UserRoot" Then
                     Dim exsitngKeynotes As New List(Of String)
                     ' Adding checks against every cached number, including all existing ones.
                     For Each KnM In kn_NextGenDoc
@@ -548,14 +545,14 @@ Partial Public Class frm_mewMainUI
                         celT.Editable = True
                         newNode.Cells.Add(cel)
                         newNode.Cells.Add(celT)
-                        Dim kn2 As New cl_kn_NextGenDoc
-                        kn2.KeynoteNo = keyNote
-                        kn2.KeynoteText = keyNoteText
-                        kn2.KeynoteParant = parentKN.Name
-                        kn2.KeynoteType = "UserCustom"
+                        Dim newKN As New cl_kn_NextGenDoc
+                        newKN.KeynoteNo = keyNote
+                        newKN.KeynoteText = keyNoteText
+                        newKN.KeynoteParant = parentKN.Name
+                        newKN.KeynoteType = "UserCustom"
                         ' A new custom keynote gets its GUID here, before any upload.
-                        kn2.KeynoteGUID = Guid.NewGuid.ToString
-                        newNode.Tag = kn2
+                        newKN.KeynoteGUID = Guid.NewGuid.ToString
+                        newNode.Tag = newKN
                         formatNodeTxt(newNode, "")
                         ' Insert at Count - 1 so the current last child stays at the bottom.
                         parentKN.Nodes.Insert(parentKN.Nodes.Count - 1, newNode)
@@ -563,7 +560,7 @@ Partial Public Class frm_mewMainUI
                         ' keynote node and its clause through editedCell.Parent and Parent.Parent.
                         If BackgroundWorker1.IsBusy <> True Then
                             editedCell = newNode.Cells(2)
-                            editedCellGUID = kn2.KeynoteGUID
+                            editedCellGUID = newKN.KeynoteGUID
                             BGWType = 3
                             BackgroundWorker1.RunWorkerAsync()
                         End If
@@ -580,9 +577,5 @@ Partial Public Class frm_mewMainUI
 
         End If
     End Sub
-
-
-#Region "Windows Form Designer generated code "
-#End Region
 
 End Class

@@ -2,7 +2,6 @@ Imports DevComponents.AdvTree
 Imports DevComponents.DotNetBar
 
 Partial Public Class frm_mewMainUI
-    Inherits System.Windows.Forms.Form
 
     ''' <summary>
     ''' Fills the Specification Library tree from the account's specifications (the records of
@@ -68,12 +67,12 @@ Partial Public Class frm_mewMainUI
                     statusNodes.First(Function(s) s.Text = getStatus(retL(4))).Nodes.Add(foundDocNode)
                 End If
 
-                Dim docNodeName As New Node
-                docNodeName.ContextMenu = ContextMenuStrip1
-                docNodeName.Text = retL(3)
-                docNodeName.Tag = retL(0)
-                AddHandler docNodeName.NodeDoubleClick, AddressOf docNodeClick
-                foundDocNode.Nodes.Add(docNodeName)
+                Dim specNode As New Node
+                specNode.ContextMenu = ContextMenuStrip1
+                specNode.Text = retL(3)
+                specNode.Tag = retL(0)
+                AddHandler specNode.NodeDoubleClick, AddressOf docNodeClick
+                foundDocNode.Nodes.Add(specNode)
             Next
 
             ' Matches are marked once the tree is built, since doesProJNameExist compares plain
@@ -170,7 +169,7 @@ Partial Public Class frm_mewMainUI
 
                 Dim nosp As New NodeSuperTooltipProvider(knNd)
                 item.superToolTipProv = nosp
-                SuperTooltip1.SetSuperTooltip(nosp, New SuperTooltipInfo(item.KeynoteNo, PersonModified(item.PersonModified) & " - " & item.dateModified & statusdisplay, item.KeynoteText, My.Resources.MasterKeyIconS, Nothing, eTooltipColor.Info, True, False, New Size(0, 0)))
+                SuperTooltip1.SetSuperTooltip(nosp, New SuperTooltipInfo(item.KeynoteNo, PersonModified(item.PersonModified) & " - " & item.dateModified & statusdisplay, item.KeynoteText, My.Resources.MasterKeyIconS, Nothing, eTooltipColor.Info, True, False, Size.Empty))
 
                 currNd.Nodes.Add(knNd)
             Next
