@@ -137,37 +137,37 @@ Class frm_Main
                     Dim strln As String
 
                     strln = sr.ReadLine
-                    Dim tmpTVI = New TreeViewItem
-                    tmpTVI.Header = "Keynotes Loaded"
-                    tmpTVI.Tag = New List(Of String) From {"", "", ""}
-                    TView.Items.Add(tmpTVI)
-                    UserKNNode = tmpTVI
+                    Dim userRootNode = New TreeViewItem
+                    userRootNode.Header = "Keynotes Loaded"
+                    userRootNode.Tag = New List(Of String) From {"", "", ""}
+                    TView.Items.Add(userRootNode)
+                    UserKNNode = userRootNode
                     Do Until strln Is Nothing
                         If strln.StartsWith("#") Then
                         Else
 
                             Dim strlnParts() As String = Strings.Split(strln, vbTab)
-                            Dim cName As String = strlnParts(0)
-                            Dim cNumber As String = Nothing
-                            Dim cText As String = Nothing
+                            Dim knKey As String = strlnParts(0)
+                            Dim knText As String = Nothing
+                            Dim parentKey As String = Nothing
                             If strlnParts.Count > 1 Then
-                                cNumber = strlnParts(1)
-                                If strlnParts.Count > 2 Then cText = strlnParts(2)
+                                knText = strlnParts(1)
+                                If strlnParts.Count > 2 Then parentKey = strlnParts(2)
 
                             End If
 
                             ' Nothing compares equal to "" in VB string comparison. Lines with no
                             ' tab and lines with an empty second field therefore both become
                             ' top-level nodes.
-                            If cNumber = "" Then
+                            If knText = "" Then
 
                                 Dim tmpNode As New TreeViewItem
 
-                                tmpNode.Header = cName
+                                tmpNode.Header = knKey
                                 Dim tmp As New List(Of String)
-                                tmp.Add(cName)
-                                tmp.Add(cNumber)
-                                tmp.Add(cText)
+                                tmp.Add(knKey)
+                                tmp.Add(knText)
+                                tmp.Add(parentKey)
                                 tmpNode.Tag = tmp
                                 tmpNode.ContextMenu = BuildMenu()
                                 AddHandler tmpNode.Expanded, AddressOf cKNExpanded_click
@@ -175,7 +175,7 @@ Class frm_Main
 
 
 
-                                tmpTVI.Items.Add(tmpNode)
+                                userRootNode.Items.Add(tmpNode)
                                 tmpNode.Items.Add(dummyTag)
 
                             End If
@@ -260,25 +260,25 @@ Class frm_Main
 
                                 TView.Items.Add(msNode)
                                 masterKNNode = msNode
-                                For Each wsChildNode As XmlNode In sections
-                                    For Each chlounode As XmlNode In wsChildNode.ChildNodes
+                                For Each workSectionsNode As XmlNode In sections
+                                    For Each wsNode As XmlNode In workSectionsNode.ChildNodes
                                         Dim paramList As New List(Of String)
-                                        For Each paramChild As XmlElement In chlounode.ChildNodes
+                                        For Each paramChild As XmlElement In wsNode.ChildNodes
                                             paramList.Add(paramChild.InnerText)
                                         Next
-                                        Dim tmp As New TreeViewItem
-                                        tmp.Header = paramList(1) & paramList(2) & " - " & paramList(3)
+                                        Dim sectionItem As New TreeViewItem
+                                        sectionItem.Header = paramList(1) & paramList(2) & " - " & paramList(3)
 
 
-                                        tmp.Tag = paramList(1) & paramList(2)
+                                        sectionItem.Tag = paramList(1) & paramList(2)
 
-                                        msNode.Items.Add(tmp)
-                                        For Each chlounode2 As XmlNode In chlounode.ChildNodes
+                                        msNode.Items.Add(sectionItem)
+                                        For Each wsField As XmlNode In wsNode.ChildNodes
 
-                                            If chlounode2.Name = "Clauses" Then
-                                                For Each chloounone As XmlNode In chlounode2.ChildNodes
+                                            If wsField.Name = "Clauses" Then
+                                                For Each clauseNode As XmlNode In wsField.ChildNodes
                                                     Dim clauseList As New List(Of String)
-                                                    For Each paramChild As XmlElement In chloounone.ChildNodes
+                                                    For Each paramChild As XmlElement In clauseNode.ChildNodes
                                                         clauseList.Add(paramChild.InnerText)
                                                     Next
                                                     Dim tmpClause As New TreeViewItem
@@ -292,7 +292,7 @@ Class frm_Main
                                                     tagL.Add("4." & clauseList(1))
                                                     tmpClause.Tag = tagL
                                                     AddHandler tmpClause.PreviewMouseLeftButtonDown, AddressOf clauseNodeMouseDown
-                                                    tmp.Items.Add(tmpClause)
+                                                    sectionItem.Items.Add(tmpClause)
 
 
                                                 Next
@@ -301,34 +301,34 @@ Class frm_Main
                                     Next
                                 Next
 
-                                Dim tmp2 = New TreeViewItem
-                                tmp2.Header = "User Keynotes"
-                                tmp2.Tag = New List(Of String) From {"", "", ""}
-                                TView.Items.Add(tmp2)
-                                UserKNNode = tmp2
+                                Dim userRootNode = New TreeViewItem
+                                userRootNode.Header = "User Keynotes"
+                                userRootNode.Tag = New List(Of String) From {"", "", ""}
+                                TView.Items.Add(userRootNode)
+                                UserKNNode = userRootNode
 
 
                             End If
 
                             If usrKn = True Then
                                 Dim strlnParts() As String = Strings.Split(strln, vbTab)
-                                Dim cName As String = strlnParts(0)
-                                Dim cNumber As String = Nothing
-                                Dim cText As String = Nothing
+                                Dim knKey As String = strlnParts(0)
+                                Dim knText As String = Nothing
+                                Dim parentKey As String = Nothing
                                 If strlnParts.Count > 1 Then
-                                    cNumber = strlnParts(1)
-                                    If strlnParts.Count > 2 Then cText = strlnParts(2)
+                                    knText = strlnParts(1)
+                                    If strlnParts.Count > 2 Then parentKey = strlnParts(2)
                                 End If
 
-                                If cNumber = "" Then
+                                If knText = "" Then
 
                                     Dim tmpNode As New TreeViewItem
 
-                                    tmpNode.Header = cName
+                                    tmpNode.Header = knKey
                                     Dim tmp As New List(Of String)
-                                    tmp.Add(cName)
-                                    tmp.Add(cNumber)
-                                    tmp.Add(cText)
+                                    tmp.Add(knKey)
+                                    tmp.Add(knText)
+                                    tmp.Add(parentKey)
                                     tmpNode.Tag = tmp
                                     tmpNode.ContextMenu = BuildMenu()
                                     AddHandler tmpNode.Expanded, AddressOf cKNExpanded_click
@@ -487,12 +487,12 @@ skip:
             Dim parentpNode As TreeViewItem = selNode.Parent
 
             Dim afrm As New frm_addKN
-            Dim json As String = afrm.addKN(allKNLines)
-            If json IsNot Nothing Then
+            Dim addResult As String = afrm.addKN(allKNLines)
+            If addResult IsNot Nothing Then
 
-                Dim strParams() As String = Strings.Split(json, "*")
-                Dim clausetName As String = strParams(0)
-                Dim clauseNumber As String = String.Join("*", strParams, 1, strParams.Length - 2)
+                Dim strParams() As String = Strings.Split(addResult, "*")
+                Dim knKey As String = strParams(0)
+                Dim knText As String = String.Join("*", strParams, 1, strParams.Length - 2)
                 Dim level As String = strParams(strParams.Length - 1)
 
                 ' A keynote at the top has no level above it, so it gets a sibling there.
@@ -506,10 +506,10 @@ skip:
 
                 Dim tmpNode As New TreeViewItem
 
-                tmpNode.Header = clausetName & " " & clauseNumber
+                tmpNode.Header = knKey & " " & knText
                 Dim tmp As New List(Of String)
-                tmp.Add(clausetName)
-                tmp.Add(clauseNumber)
+                tmp.Add(knKey)
+                tmp.Add(knText)
                 ' The third field is the parent's key. Under the user root that key is "", which
                 ' makes the new line a root.
                 tmp.Add(parentpNode.Tag(0))
@@ -526,7 +526,7 @@ skip:
                     ' file without a user section gets its header first, or a refresh drops the line.
                     Dim sw As New StreamWriter(SharedVars.docKNPathLoc, True)
                     If allKNLines.Count > 0 AndAlso allKNLines(0) = "#Masterspec Specific Keynotes" AndAlso Not allKNLines.Contains("#User Specific Keynotes") Then sw.WriteLine("#User Specific Keynotes")
-                    sw.WriteLine(clausetName + vbTab + clauseNumber + vbTab + parentpNode.Tag(0))
+                    sw.WriteLine(knKey + vbTab + knText + vbTab + parentpNode.Tag(0))
                     sw.Close()
                     SharedCode.showKNOutOfDateDialog()
                     allKNLines = getallKNLines()
@@ -596,24 +596,24 @@ skip:
                     Else
 
 
-                        Dim cName As String = lnParts(0)
-                        Dim cNumber As String = Nothing
-                        Dim cText As String = Nothing
+                        Dim knKey As String = lnParts(0)
+                        Dim knText As String = Nothing
+                        Dim parentKey As String = Nothing
                         If lnParts.Count > 1 Then
-                            cNumber = lnParts(1)
-                            If lnParts.Count > 2 Then cText = lnParts(2)
+                            knText = lnParts(1)
+                            If lnParts.Count > 2 Then parentKey = lnParts(2)
                         End If
 
 
-                        If cNumber = "" Then
+                        If knText = "" Then
 
                             Dim tmpNode As New TreeViewItem
 
-                            tmpNode.Header = cName
+                            tmpNode.Header = knKey
                             Dim tmpL As New List(Of String)
-                            tmpL.Add(cName)
-                            tmpL.Add(cNumber)
-                            tmpL.Add(cText)
+                            tmpL.Add(knKey)
+                            tmpL.Add(knText)
+                            tmpL.Add(parentKey)
                             tmpNode.Tag = tmpL
                             tmpNode.ContextMenu = BuildMenu()
                             AddHandler tmpNode.Expanded, AddressOf cKNExpanded_click
@@ -664,27 +664,27 @@ skip:
         Try
 
 
-            For Each firstLine In allKNLines
+            For Each knLine In allKNLines
 
-                Dim lineParts() As String = Strings.Split(firstLine, vbTab)
-                Dim clausetName As String = lineParts(0)
-                Dim clauseNumber As String = Nothing
-                Dim cText As String = Nothing
+                Dim lineParts() As String = Strings.Split(knLine, vbTab)
+                Dim knKey As String = lineParts(0)
+                Dim knText As String = Nothing
+                Dim parentKey As String = Nothing
                 If lineParts.Count > 1 Then
-                    clauseNumber = lineParts(1)
-                    If lineParts.Count > 2 Then cText = lineParts(2)
+                    knText = lineParts(1)
+                    If lineParts.Count > 2 Then parentKey = lineParts(2)
                 End If
                 ' A node with an empty key, such as a blank line, has no children; "" would match
                 ' every line without a parent, the blank line itself included.
-                If pNode.Tag(0) <> "" AndAlso cText = pNode.Tag(0) Then
+                If pNode.Tag(0) <> "" AndAlso parentKey = pNode.Tag(0) Then
 
                     Dim tmpNode As New TreeViewItem
 
-                    tmpNode.Header = clausetName & " " & clauseNumber
+                    tmpNode.Header = knKey & " " & knText
                     Dim tmp As New List(Of String)
-                    tmp.Add(clausetName)
-                    tmp.Add(clauseNumber)
-                    tmp.Add(cText)
+                    tmp.Add(knKey)
+                    tmp.Add(knText)
+                    tmp.Add(parentKey)
 
                     tmpNode.Tag = tmp
                     tmpNode.ContextMenu = BuildMenu()
@@ -868,9 +868,9 @@ skip:
                 Dim msXMLDoc As New XmlDocument
                 msXMLDoc.Load(IO.Path.GetDirectoryName(SharedVars.docKNPathLoc) & "\mspecSpecexport.xml")
                 Dim sections As XmlNodeList = msXMLDoc.SelectNodes("SpecDataResponse/SpecData/Specification")
-                For Each wsChildNode As XmlNode In sections
+                For Each specNode As XmlNode In sections
                     Dim paramList As New List(Of String)
-                    For Each paramChild As XmlElement In wsChildNode.ChildNodes
+                    For Each paramChild As XmlElement In specNode.ChildNodes
                         paramList.Add(paramChild.InnerText)
                     Next
                     ' docName ends up as the fourth child of the last Specification element.
@@ -886,10 +886,10 @@ skip:
 
                 TView.Items.Add(msNode)
                 masterKNNode = msNode
-                For Each wsChildNode As XmlNode In sections
-                    For Each chlounode As XmlNode In wsChildNode.ChildNodes
+                For Each workSectionsNode As XmlNode In sections
+                    For Each wsNode As XmlNode In workSectionsNode.ChildNodes
                         Dim paramList As New List(Of String)
-                        For Each paramChild As XmlElement In chlounode.ChildNodes
+                        For Each paramChild As XmlElement In wsNode.ChildNodes
                             paramList.Add(paramChild.InnerText)
                         Next
                         ' Sections whose first number part starts with "1" are left out of both
@@ -897,22 +897,22 @@ skip:
                         If paramList(1).StartsWith("1") Then
                             GoTo skipClause
                         End If
-                        Dim tmp As New TreeViewItem
-                        tmp.Header = paramList(1) & paramList(2) & " - " & SharedCode.txtFormater(paramList(3))
+                        Dim sectionItem As New TreeViewItem
+                        sectionItem.Header = paramList(1) & paramList(2) & " - " & SharedCode.txtFormater(paramList(3))
 
 
-                        tmp.Tag = paramList(1) & paramList(2)
+                        sectionItem.Tag = paramList(1) & paramList(2)
 
-                        msNode.Items.Add(tmp)
+                        msNode.Items.Add(sectionItem)
                         ' Section line: key (number parts joined), title, then the root line's
                         ' name as parent. Parts "A" and "100" give key "A100".
                         sw.WriteLine(paramList(1) & paramList(2) & vbTab & SharedCode.txtFormater(paramList(3) & vbTab & "Masterspec Clauses"))
-                        For Each chlounode2 As XmlNode In chlounode.ChildNodes
+                        For Each wsField As XmlNode In wsNode.ChildNodes
 
-                            If chlounode2.Name = "Clauses" Then
-                                For Each chloounone As XmlNode In chlounode2.ChildNodes
+                            If wsField.Name = "Clauses" Then
+                                For Each clauseNode As XmlNode In wsField.ChildNodes
                                     Dim clauseList As New List(Of String)
-                                    For Each paramChild As XmlElement In chloounone.ChildNodes
+                                    For Each paramChild As XmlElement In clauseNode.ChildNodes
                                         clauseList.Add(paramChild.InnerText)
                                     Next
                                     Dim tmpClause As New TreeViewItem
@@ -924,11 +924,11 @@ skip:
                                     tagL.Add("4." & clauseList(1))
                                     tmpClause.Tag = tagL
                                     AddHandler tmpClause.PreviewMouseLeftButtonDown, AddressOf clauseNodeMouseDown
-                                    tmp.Items.Add(tmpClause)
+                                    sectionItem.Items.Add(tmpClause)
                                     ' Clause line: the key is the section key plus "_4." and the
                                     ' clause number, and the parent is the section key. Section
                                     ' "A100" with clause "2" gives key "A100_4.2".
-                                    sw.WriteLine(tmp.Tag + "_4." + clauseList(1) + vbTab + (SharedCode.txtFormater(clauseList(2)) & vbTab & paramList(1) & paramList(2)))
+                                    sw.WriteLine(sectionItem.Tag + "_4." + clauseList(1) + vbTab + (SharedCode.txtFormater(clauseList(2)) & vbTab & paramList(1) & paramList(2)))
 
                                 Next
                             End If
@@ -938,11 +938,11 @@ skipClause:
                 Next
                 sw.Close()
 
-                Dim tmp2 = New TreeViewItem
-                tmp2.Header = SharedCode.txtFormater("User Keynotes")
-                tmp2.Tag = New List(Of String) From {"", "", ""}
-                TView.Items.Add(tmp2)
-                UserKNNode = tmp2
+                Dim userRootNode = New TreeViewItem
+                userRootNode.Header = SharedCode.txtFormater("User Keynotes")
+                userRootNode.Tag = New List(Of String) From {"", "", ""}
+                TView.Items.Add(userRootNode)
+                UserKNNode = userRootNode
             Else
                 ' The file keeps its user section, so the lines a caller captured are not
                 ' appended to it a second time.
@@ -982,24 +982,24 @@ skipClause:
                     Do Until ln Is Nothing
 
                         Dim lnParts() As String = Strings.Split(ln, vbTab)
-                        Dim cName As String = lnParts(0)
-                        Dim cNumber As String = Nothing
-                        Dim cText As String = Nothing
+                        Dim knKey As String = lnParts(0)
+                        Dim knText As String = Nothing
+                        Dim parentKey As String = Nothing
                         If lnParts.Count > 1 Then
-                            cNumber = SharedCode.txtFormater(lnParts(1))
-                            If lnParts.Count > 2 Then cText = lnParts(2)
+                            knText = SharedCode.txtFormater(lnParts(1))
+                            If lnParts.Count > 2 Then parentKey = lnParts(2)
                         End If
 
 
-                        If cNumber = "" Then
+                        If knText = "" Then
 
                             Dim tmpNode As New TreeViewItem
 
-                            tmpNode.Header = SharedCode.txtFormater(cName)
+                            tmpNode.Header = SharedCode.txtFormater(knKey)
                             Dim tmpL As New List(Of String)
-                            tmpL.Add(cName)
-                            tmpL.Add(SharedCode.txtFormater(cNumber))
-                            tmpL.Add(cText)
+                            tmpL.Add(knKey)
+                            tmpL.Add(SharedCode.txtFormater(knText))
+                            tmpL.Add(parentKey)
                             tmpNode.Tag = tmpL
                             AddHandler tmpNode.Expanded, AddressOf cKNExpanded_click
                             AddHandler tmpNode.PreviewMouseLeftButtonDown, AddressOf clauseUserNodeMouseDown
@@ -1096,13 +1096,13 @@ skipClause:
             Dim sections As XmlNodeList = msXMLDoc.SelectNodes("SpecDataResponse/SpecData/Specification/WorkSections")
 
             'MasterSpec Check after update
-            For Each wsChildNode As XmlNode In sections
+            For Each workSectionsNode As XmlNode In sections
 
-                For Each chlounode As XmlNode In wsChildNode.ChildNodes
+                For Each wsNode As XmlNode In workSectionsNode.ChildNodes
                     ' The first child element of a section is taken as its GUID; doesWSStillExit
                     ' compares the same element.
                     Dim wsGUID As String = Nothing
-                    For Each paramChild As XmlElement In chlounode.ChildNodes
+                    For Each paramChild As XmlElement In wsNode.ChildNodes
                         wsGUID = paramChild.InnerText
                         Exit For
                     Next
@@ -1116,11 +1116,11 @@ skipClause:
                         clausestoBeUpdated.Add("Remove")
                     End If
 
-                    For Each chlounode2 As XmlNode In chlounode.ChildNodes
-                        If chlounode2.Name = "Clauses" Then
-                            For Each chloounone As XmlNode In chlounode2.ChildNodes
+                    For Each wsField As XmlNode In wsNode.ChildNodes
+                        If wsField.Name = "Clauses" Then
+                            For Each clauseNode As XmlNode In wsField.ChildNodes
                                 Dim clauseList As New List(Of String)
-                                For Each paramChild As XmlElement In chloounone.ChildNodes
+                                For Each paramChild As XmlElement In clauseNode.ChildNodes
                                     clauseList.Add(paramChild.InnerText)
                                 Next
 
@@ -1162,23 +1162,23 @@ skipClause:
         Dim msXMLDoc As New XmlDocument
         msXMLDoc.Load(IO.Path.GetDirectoryName(SharedVars.docKNPathLoc) & "\mspecSpecexport.xml")
         Dim sections As XmlNodeList = msXMLDoc.SelectNodes("SpecDataResponse/SpecData/Specification/WorkSections")
-        For Each wsChildNode As XmlNode In sections
-            For Each chlounode As XmlNode In wsChildNode.ChildNodes
+        For Each workSectionsNode As XmlNode In sections
+            For Each wsNode As XmlNode In workSectionsNode.ChildNodes
 
-                For Each paramChild As XmlElement In chlounode.ChildNodes
-                    For Each chlounode2 As XmlNode In chlounode.ChildNodes
-                        Dim paramList1 As New List(Of String)
-                        For Each paramChild1 As XmlElement In chlounode.ChildNodes
-                            paramList1.Add(paramChild1.InnerText)
+                For Each paramChild As XmlElement In wsNode.ChildNodes
+                    For Each wsField As XmlNode In wsNode.ChildNodes
+                        Dim paramList As New List(Of String)
+                        For Each paramChild1 As XmlElement In wsNode.ChildNodes
+                            paramList.Add(paramChild1.InnerText)
                         Next
 
 
-                        If chlounode2.Name = "Clauses" Then
-                            For Each chloounone As XmlNode In chlounode2.ChildNodes
+                        If wsField.Name = "Clauses" Then
+                            For Each clauseNode As XmlNode In wsField.ChildNodes
                                 Dim wsName As String = Nothing
 
                                 Dim clauseList As New List(Of String)
-                                For Each paramChild1 As XmlElement In chloounone.ChildNodes
+                                For Each paramChild1 As XmlElement In clauseNode.ChildNodes
                                     clauseList.Add(paramChild1.InnerText)
                                 Next
 
@@ -1187,7 +1187,7 @@ skipClause:
                                         'update CL_No
 
                                         clausestoBeUpdated.Add(CL_GUID)
-                                        clausestoBeUpdated.Add(paramList1(1) & paramList1(2) & "_4." & clauseList(1))
+                                        clausestoBeUpdated.Add(paramList(1) & paramList(2) & "_4." & clauseList(1))
                                         clausestoBeUpdated.Add("")
                                         clausestoBeUpdated.Add("Clause")
                                         clausestoBeUpdated.Add("Update")
@@ -1228,9 +1228,9 @@ skipClause:
         msXMLDoc.Load(IO.Path.GetDirectoryName(SharedVars.docKNPathLoc) & "\mspecSpecexport.xml")
         Dim sections As XmlNodeList = msXMLDoc.SelectNodes("SpecDataResponse/SpecData/Specification/WorkSections")
         'MasterSpec Check After Reload
-        For Each wsChildNode As XmlNode In sections
-            For Each chlounode As XmlNode In wsChildNode.ChildNodes
-                For Each paramChild As XmlElement In chlounode.ChildNodes
+        For Each workSectionsNode As XmlNode In sections
+            For Each wsNode As XmlNode In workSectionsNode.ChildNodes
+                For Each paramChild As XmlElement In wsNode.ChildNodes
                     If WS_GUID = paramChild.InnerText Then
                         Return True
                     End If
@@ -1272,7 +1272,7 @@ skipClause:
     ''' </summary>
     Private Sub btn_ProDocName_Copy_Click(sender As Object, e As RoutedEventArgs) Handles btn_ProDocName_Copy.Click
         Try
-            Dim docName As String
+            Dim wsGuid As String
             If My.Settings.sUserName = "" Or My.Settings.sPassword = "" Then
 
                 Dim frm_stgs As New frm_settings
@@ -1284,8 +1284,8 @@ skipClause:
             ' been rewritten.
             getExistingCustKN()
 
-            docName = readPI
-            If docName Is Nothing Then
+            wsGuid = readPI
+            If wsGuid Is Nothing Then
 
                 ' With no GUID stored on the project, SharedVars.failedGUID is used, still as a
                 ' refresh (newMSDoc False).
@@ -1293,7 +1293,7 @@ skipClause:
 
 
             Else
-                refreshSpecDoc(docName, False)
+                refreshSpecDoc(wsGuid, False)
 
 
             End If
@@ -1307,23 +1307,23 @@ skipClause:
                     ' Each line opens its own append writer and closes it before the next line.
                     Dim listStream As New StreamWriter(SharedVars.docKNPathLoc, True)
                     Dim strlnParts() As String = Strings.Split(strln, vbTab)
-                    Dim cName As String = strlnParts(0)
-                    Dim cNumber As String = Nothing
-                    Dim cText As String = Nothing
+                    Dim knKey As String = strlnParts(0)
+                    Dim knText As String = Nothing
+                    Dim parentKey As String = Nothing
                     If strlnParts.Count > 1 Then
-                        cNumber = SharedCode.txtFormater(strlnParts(1))
-                        If strlnParts.Count > 2 Then cText = strlnParts(2)
+                        knText = SharedCode.txtFormater(strlnParts(1))
+                        If strlnParts.Count > 2 Then parentKey = strlnParts(2)
 
                     End If
-                    If cNumber = "" Then
+                    If knText = "" Then
 
                         Dim tmpNode As New TreeViewItem
 
-                        tmpNode.Header = SharedCode.txtFormater(cName)
+                        tmpNode.Header = SharedCode.txtFormater(knKey)
                         Dim tmp As New List(Of String)
-                        tmp.Add(cName)
-                        tmp.Add(SharedCode.txtFormater(cNumber))
-                        tmp.Add(cText)
+                        tmp.Add(knKey)
+                        tmp.Add(SharedCode.txtFormater(knText))
+                        tmp.Add(parentKey)
                         tmpNode.Tag = tmp
                         AddHandler tmpNode.Expanded, AddressOf cKNExpanded_click
                         AddHandler tmpNode.PreviewMouseLeftButtonDown, AddressOf clauseUserNodeMouseDown
@@ -1336,7 +1336,7 @@ skipClause:
                     End If
 
 
-                    listStream.WriteLine(If(strlnParts.Count > 2, cName & vbTab & cNumber & vbTab & cText, strln))
+                    listStream.WriteLine(If(strlnParts.Count > 2, knKey & vbTab & knText & vbTab & parentKey, strln))
                     listStream.Close()
                 Next
             End If
@@ -1465,8 +1465,8 @@ skipClause:
 
                 ' Recursion below runs after this level's visibility is set, so a matching child
                 ' makes its parent visible again even when the parent did not match.
-                Dim x As TreeViewItem = item.Parent
-                x.Visibility = Windows.Visibility.Visible
+                Dim parentItem As TreeViewItem = item.Parent
+                parentItem.Visibility = Windows.Visibility.Visible
 
             Else
                 item.Visibility = Windows.Visibility.Collapsed
@@ -1535,15 +1535,15 @@ skipClause:
 
         For Each kn In allKNLines
             If kn.ToLower.Contains(txtbx_search.Text.ToLower) Then
-                Dim array = strings.Split(kn, vbTab)
+                Dim lineParts = strings.Split(kn, vbTab)
                 Try
                     Dim tmpNode As New TreeViewItem
 
-                    tmpNode.Header = array(0) & " " & array(1)
+                    tmpNode.Header = lineParts(0) & " " & lineParts(1)
                     Dim tmp As New List(Of String)
-                    tmp.Add(array(0))
-                    tmp.Add(array(1))
-                    tmp.Add(If(array.Length > 2, array(2), Nothing))
+                    tmp.Add(lineParts(0))
+                    tmp.Add(lineParts(1))
+                    tmp.Add(If(lineParts.Length > 2, lineParts(2), Nothing))
                     tmpNode.Tag = tmp
                     AddHandler tmpNode.PreviewMouseLeftButtonDown, AddressOf clauseUserNodeMouseDown
 
