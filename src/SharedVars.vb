@@ -118,7 +118,7 @@ Public Module SharedVars
     Public newKNSet As Boolean = False
     Public Masterspec As Boolean = False
     Public failedGUID As String = ""
-    Public ri As New Autodesk.Internal.InfoCenter.ResultItem
+    Public outOfDateResult As New Autodesk.Internal.InfoCenter.ResultItem
 #End Region
 
 End Module

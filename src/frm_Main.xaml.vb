@@ -540,16 +540,16 @@ skip:
     End Sub
     Public Shared Sub ShowBalloonTip(ByVal category As String, ByVal title As String, ByVal text As String)
 
-        SharedVars.ri.Category = "Keynote File is out of Date."
-        SharedVars.ri.Title = "Your keynote file has been modified and needs" & System.Environment.NewLine & "to be reloaded.  Click on the button below and" & System.Environment.NewLine & "then click on the Reload Button in the next Dialog."
-        SharedVars.ri.TooltipText = text
-        SharedVars.ri.IsFavorite = False
-        SharedVars.ri.IsNew = False
-        ComponentManager.InfoCenterPaletteManager.ShowBalloon(SharedVars.ri)
+        SharedVars.outOfDateResult.Category = "Keynote File is out of Date."
+        SharedVars.outOfDateResult.Title = "Your keynote file has been modified and needs" & System.Environment.NewLine & "to be reloaded.  Click on the button below and" & System.Environment.NewLine & "then click on the Reload Button in the next Dialog."
+        SharedVars.outOfDateResult.TooltipText = text
+        SharedVars.outOfDateResult.IsFavorite = False
+        SharedVars.outOfDateResult.IsNew = False
+        ComponentManager.InfoCenterPaletteManager.ShowBalloon(SharedVars.outOfDateResult)
 
     End Sub
 
-    Private Shared Sub ri_ResultClicked(ByVal sender As Object, ByVal e As Autodesk.Internal.InfoCenter.ResultClickEventArgs)
+    Private Shared Sub outOfDateResult_ResultClicked(ByVal sender As Object, ByVal e As Autodesk.Internal.InfoCenter.ResultClickEventArgs)
         SharedCode.showKNOutOfDateDialog()
 
     End Sub
