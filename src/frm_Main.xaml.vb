@@ -56,7 +56,7 @@ Class frm_Main
 
         Try
 
-            data.FrameworkElement = TryCast(Me, FrameworkElement)
+            data.FrameworkElement = Me
             data.InitialState.DockPosition = DockPosition.Bottom
 
             data.InitialState.SetFloatingRectangle(New Autodesk.Revit.DB.Rectangle(10, 10, 710, 710))
@@ -497,8 +497,7 @@ skip:
 
                 ' A keynote at the top has no level above it, so it gets a sibling there.
                 If level = "1" AndAlso TypeOf parentpNode.Parent Is TreeViewItem Then
-                    Dim tmpparent As TreeViewItem = parentpNode.Parent
-                    parentpNode = tmpparent
+                    parentpNode = parentpNode.Parent
                 ElseIf level = "2" Then
                     parentpNode = selNode
                 End If
@@ -567,9 +566,7 @@ skip:
             dlg.Multiselect = False
             dlg.Title = "Select Existing Keynote File to Import."
 
-            Dim rslt As Boolean = dlg.ShowDialog().Value
-
-            If rslt = True Then
+            If dlg.ShowDialog().Value = True Then
                 Dim sw As New StreamWriter(SharedVars.docKNPathLoc, True)
                 If Not allKNLines.Contains("#User Specific Keynotes") Then sw.WriteLine("#User Specific Keynotes")
 
@@ -649,8 +646,7 @@ skip:
     ''' opened.
     ''' </summary>
     Private Function dummyTag() As TreeViewItem
-        Dim tmp As New TreeViewItem
-        Return tmp
+        Return New TreeViewItem
     End Function
     ''' <summary>
     ''' Lazy child load. The placeholder is cleared, then every cached line whose third field equals
@@ -757,9 +753,7 @@ skip:
             Dim schema As ExtensibleStorage.Schema = SharedCode.createPDataSchema()
 
             Dim entity As ExtensibleStorage.Entity = pInfo.GetEntity(schema)
-            Dim pguid As String
-            pguid = entity.Get(Of String)(schema.GetField("WS_GUID"))
-            Return pguid
+            Return entity.Get(Of String)(schema.GetField("WS_GUID"))
         Catch ex As Exception
             Return Nothing
         End Try
@@ -772,9 +766,7 @@ skip:
             Dim schema As ExtensibleStorage.Schema = SharedCode.createPDataSchema()
 
             Dim entity As ExtensibleStorage.Entity = pInfo.GetEntity(schema)
-            Dim docNameSEC As String
-            docNameSEC = entity.Get(Of String)(schema.GetField("WS_DocName"))
-            Return docNameSEC
+            Return entity.Get(Of String)(schema.GetField("WS_DocName"))
         Catch ex As Exception
             Return Nothing
         End Try
@@ -1195,7 +1187,7 @@ skipClause:
 
                                     End If
 
-                                    If CL_Text <> clauseList(2).ToString Then
+                                    If CL_Text <> clauseList(2) Then
                                         'Clause text changed, keynote file needs a reload
                                         reloadKNFile = True
                                         Return True
@@ -1375,9 +1367,7 @@ skipClause:
         End If
 
         If lbl_2.Content.ToString().StartsWith("MS Doc: Not Reporting Yet.") Then
-            Dim docNameSEC As String
-            docNameSEC = readPIDocName()
-            lbl_2.Content = "MS Doc: " & docNameSEC
+            lbl_2.Content = "MS Doc: " & readPIDocName()
         End If
 
     End Sub
