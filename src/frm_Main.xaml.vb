@@ -371,7 +371,7 @@ Class frm_Main
             tmpTVIs.Add(kn)
         Next
 
-        Dim ordered As IEnumerable(Of TreeViewItem) = tmpTVIs.OrderBy(Function(kn) kn.Header).Select(Function(kn) kn)
+        Dim ordered As IEnumerable(Of TreeViewItem) = tmpTVIs.OrderBy(Function(kn) kn.Header)
 
         pnode.Items.Clear()
         For Each tvi In ordered
@@ -391,7 +391,7 @@ Class frm_Main
 
         Do While Not treeNode.Parent Is Nothing
 
-            If Object.ReferenceEquals(treeNode.GetType, treeNode.Parent.GetType) Then
+            If treeNode.GetType Is treeNode.Parent.GetType Then
                 treeNode = treeNode.Parent
             Else
                 Return treeNode
