@@ -29,9 +29,9 @@ Public Class ExtEvent
 
     Public PIArg1 As String = ""
     Public PIArg2 As String = ""
-    Public timer2 As Windows.Forms.Timer = Nothing
+    Public titlePollTimer As Windows.Forms.Timer = Nothing
     ''' <summary>
-    ''' Polling period of timer2 in milliseconds.
+    ''' Polling period of titlePollTimer in milliseconds.
     ''' </summary>
     Public timer_interval As Integer = 100
 
@@ -46,10 +46,10 @@ Public Class ExtEvent
             SharedBol = False
             isRevitIdol = True
             Try
-                If Not timer2 Is Nothing Then
-                    timer2.Stop()
-                    timer2.Dispose()
-                    timer2.Enabled = False
+                If Not titlePollTimer Is Nothing Then
+                    titlePollTimer.Stop()
+                    titlePollTimer.Dispose()
+                    titlePollTimer.Enabled = False
                 End If
             Catch ex As Exception
 
@@ -58,7 +58,7 @@ Public Class ExtEvent
         Catch ex As Exception
         End Try
     End Sub
-    Private Sub Timer2_Tick(sender As Object, e As EventArgs)
+    Private Sub TitlePollTimer_Tick(sender As Object, e As EventArgs)
         User32.EnumWindows(AddressOf EnumWindowsProc, 0)
     End Sub
 
@@ -99,12 +99,12 @@ Public Class ExtEvent
             AddHandler app.Idling, AddressOf revitidol
             ' The timer checks window titles on each tick while the keynote table is being
             ' switched.
-            If timer2 Is Nothing Then timer2 = New Windows.Forms.Timer()
-            timer2.Interval = timer_interval
-            RemoveHandler timer2.Tick, AddressOf Timer2_Tick
-            AddHandler timer2.Tick, AddressOf Timer2_Tick
-            timer2.Start()
-            changeResource2(app.ActiveUIDocument.Document)
+            If titlePollTimer Is Nothing Then titlePollTimer = New Windows.Forms.Timer()
+            titlePollTimer.Interval = timer_interval
+            RemoveHandler titlePollTimer.Tick, AddressOf TitlePollTimer_Tick
+            AddHandler titlePollTimer.Tick, AddressOf TitlePollTimer_Tick
+            titlePollTimer.Start()
+            loadLinkedResource(app.ActiveUIDocument.Document)
         ElseIf bttonClick = "writePGUID" Then
             Logger("ExtEvent => writePGUID")
             AddHandler app.Idling, AddressOf revitidol
@@ -121,12 +121,12 @@ Public Class ExtEvent
 
             ' The timer polls window titles while the reload runs, and it is stopped and disposed
             ' once reload and reconcile return.
-            If timer2 Is Nothing Then timer2 = New Windows.Forms.Timer()
-            timer2.Interval = timer_interval
-            RemoveHandler timer2.Tick, AddressOf Timer2_Tick
-            AddHandler timer2.Tick, AddressOf Timer2_Tick
+            If titlePollTimer Is Nothing Then titlePollTimer = New Windows.Forms.Timer()
+            titlePollTimer.Interval = timer_interval
+            RemoveHandler titlePollTimer.Tick, AddressOf TitlePollTimer_Tick
+            AddHandler titlePollTimer.Tick, AddressOf TitlePollTimer_Tick
 
-            timer2.Start()
+            titlePollTimer.Start()
             Try
                 ' The reload comes before reconcile so that reconcile reads the freshly loaded
                 ' table.
@@ -136,10 +136,10 @@ Public Class ExtEvent
             Catch ex As Exception
                 errorReport(ex)
             End Try
-            If Not timer2 Is Nothing Then
-                timer2.Stop()
-                timer2.Dispose()
-                timer2.Enabled = False
+            If Not titlePollTimer Is Nothing Then
+                titlePollTimer.Stop()
+                titlePollTimer.Dispose()
+                titlePollTimer.Enabled = False
             End If
 
         ElseIf bttonClick = "reconcileElements" Then
@@ -174,7 +174,7 @@ Public Class ExtEvent
         ' A top-level window titled with the application's version name stops the polling and
         ' marks the reload as unsuccessful.
         If value = formapp.Application.VersionName Then
-            timer2.Stop()
+            titlePollTimer.Stop()
             wasReloadSucessfull = False
             Return False
         End If
@@ -202,17 +202,17 @@ Public Class ExtEvent
                     ' Only elements whose OwnerName equals the current Revit user name are
                     ' reconciled. Elements owned by other users are left unchanged.
                     If mkel.OwnerName = formapp.Application.Username Then
-                        Dim vp = (From kne In kn_NextGenDoc
+                        Dim matchingKeynotes = (From kne In kn_NextGenDoc
                                    Where kne.KeynoteGUID = mkel.KeynoteClauseGUID Select kne)
 
                         ' The element's clause GUID is not in kn_NextGenDoc, so the element is
                         ' treated as removed.
-                        If vp.Count = 0 Then
+                        If matchingKeynotes.Count = 0 Then
 
                             mkelementsThatNeedAttention.Add(mkel)
 
                             Dim el As Autodesk.Revit.DB.Element = SharedCode.get_cDoc.GetElement(mkel.ElementID)
-                            Dim revitelexists As Boolean = False
+                            Dim alreadyOrphaned As Boolean = False
                             Try
                                 ' Each parameter write has its own Start/Commit. A parameter that
                                 ' is missing or read-only therefore rolls back only that one
@@ -221,14 +221,14 @@ Public Class ExtEvent
                                 t.Start()
                                 Dim tkcode As String = el.Parameter(Autodesk.Revit.DB.BuiltInParameter.ALL_MODEL_KEYNOTE).AsString
                                 ' An element already reading "Orphaned" in any of the three
-                                ' keynote parameters keeps that value. The revitelexists flag then
+                                ' keynote parameters keeps that value. The alreadyOrphaned flag then
                                 ' stops its GUID data from being overwritten with "Removed".
                                 If tkcode <> "Orphaned" Then
                                     el.Parameter(Autodesk.Revit.DB.BuiltInParameter.ALL_MODEL_KEYNOTE).Set("Removed")
                                     t.Commit()
                                 Else
                                     t.RollBack()
-                                    revitelexists = True
+                                    alreadyOrphaned = True
                                 End If
 
                             Catch ex As Exception
@@ -244,7 +244,7 @@ Public Class ExtEvent
                                     t.Commit()
                                 Else
                                     t.RollBack()
-                                    revitelexists = True
+                                    alreadyOrphaned = True
                                 End If
                             Catch ex As Exception
                                 t.RollBack()
@@ -258,13 +258,13 @@ Public Class ExtEvent
                                     t.Commit()
                                 Else
                                     t.RollBack()
-                                    revitelexists = True
+                                    alreadyOrphaned = True
                                 End If
                             Catch ex As Exception
                                 t.RollBack()
                             End Try
 
-                            If revitelexists = False Then
+                            If alreadyOrphaned = False Then
                                 t.Start()
                                 ' The empty parent and Nothing GUID go with "Removed" because no
                                 ' database entry exists for this element.
@@ -273,7 +273,7 @@ Public Class ExtEvent
                                 mkel.KeynoteNo = "Removed"
                             End If
                         Else
-                            For Each kne In vp
+                            For Each kne In matchingKeynotes
                                 If kne.KeynoteDeleted = True Then
 
                                     mkelementsThatNeedAttention.Add(mkel)
@@ -585,28 +585,28 @@ Public Class ExtEvent
     End Sub
 
     ''' <summary>
-    ''' Registers textDBPath + ".txt" with the external resource server identified by the fixed
+    ''' Registers linkedDocName + ".txt" with the external resource server identified by the fixed
     ''' GUID, tagged with DBKey "1" and KeynotesDatabase.CurrentVersion. It then loads the resource
     ''' named ProjectName + ".txt" into formdoc's keynote table.
     ''' </summary>
-    Private Sub changeResource2(ByVal doc As Autodesk.Revit.DB.Document)
+    Private Sub loadLinkedResource(ByVal doc As Autodesk.Revit.DB.Document)
         Dim myKT As Autodesk.Revit.DB.KeynoteTable = Autodesk.Revit.DB.KeynoteTable.GetKeynoteTable(doc)
         Dim options As New Autodesk.Revit.DB.KeyBasedTreeEntriesLoadResults
-        Dim tr4 As Autodesk.Revit.DB.Transaction
-        tr4 = New Autodesk.Revit.DB.Transaction(doc, "Reload")
-        tr4.Start()
+        Dim loadTransaction As Autodesk.Revit.DB.Transaction
+        loadTransaction = New Autodesk.Revit.DB.Transaction(doc, "Reload")
+        loadTransaction.Start()
 
         Dim externalResourceMatchOptions As New Autodesk.Revit.DB.ExternalResourceMatchOptions(Autodesk.Revit.DB.ExternalResourceTypes.BuiltInExternalResourceTypes.KeynoteTable)
         Dim erbdSave As Autodesk.Revit.DB.ExternalResourceBrowserData = New Autodesk.Revit.DB.ExternalResourceBrowserData(doc, New Guid("c0de18ec-d48b-4db5-9403-c3362db09fe9"), "/", externalResourceMatchOptions)
         Dim addintoDict As New Dictionary(Of String, String)
-        Dim textDBPath As String = ""
+        Dim linkedDocName As String = ""
 
         Try
-            Dim x As String = SharedCode.readPGUIDData(textDBPath)
+            Dim linkedSpecGUID As String = SharedCode.readPGUIDData(linkedDocName)
 
             Dim y As String = 1
             addintoDict("DBKey") = y
-            erbdSave.AddResource(textDBPath + ".txt", KeynotesDatabase.CurrentVersion, addintoDict)
+            erbdSave.AddResource(linkedDocName + ".txt", KeynotesDatabase.CurrentVersion, addintoDict)
 
         Catch ex As Exception
 
@@ -618,10 +618,10 @@ Public Class ExtEvent
                 ' Only the first resource whose short display name matches is loaded.
                 If lre.GetResourceShortDisplayName = ProjectName + ".txt" Then
                     Dim rkt As Autodesk.Revit.DB.KeynoteTable = Autodesk.Revit.DB.KeynoteTable.GetKeynoteTable(formdoc)
-                    Dim options2 As New Autodesk.Revit.DB.KeyBasedTreeEntriesLoadResults
-                    rkt.LoadFrom(lre, options2)
+                    Dim loadResults As New Autodesk.Revit.DB.KeyBasedTreeEntriesLoadResults
+                    rkt.LoadFrom(lre, loadResults)
 
-                    For Each flm As Autodesk.Revit.DB.FailureMessage In options2.GetFailureMessages
+                    For Each flm As Autodesk.Revit.DB.FailureMessage In loadResults.GetFailureMessages
                         ' Each load failure is shown to the user as its own message box.
                         MsgBox(flm.GetDescriptionText())
                     Next
@@ -636,7 +636,7 @@ Public Class ExtEvent
 
         ' Committed even when adding or loading the resource failed, because those exceptions are
         ' caught above.
-        tr4.Commit()
+        loadTransaction.Commit()
 
 
     End Sub
@@ -652,23 +652,23 @@ Public Class ExtEvent
         Try
 
             t.Start()
-            For Each el In RevitMKElements
+            For Each mkel In RevitMKElements
 
-                Dim ee As Autodesk.Revit.DB.Element = doc.GetElement(el.ElementID)
+                Dim el As Autodesk.Revit.DB.Element = doc.GetElement(mkel.ElementID)
                 Try
 
 
                     ' The stored GUID data keeps the element's clause GUID while the other stored
                     ' fields and both parameters are set to "Orphaned".
-                    writeElementGUIDData("Orphaned", el.KeynoteClauseGUID, ee, "Orphaned", "Orphaned")
+                    writeElementGUIDData("Orphaned", mkel.KeynoteClauseGUID, el, "Orphaned", "Orphaned")
 
                     Try
-                        ee.Parameter(Autodesk.Revit.DB.BuiltInParameter.ALL_MODEL_KEYNOTE_TEXT).Set("Orphaned")
+                        el.Parameter(Autodesk.Revit.DB.BuiltInParameter.ALL_MODEL_KEYNOTE_TEXT).Set("Orphaned")
                     Catch ex As Exception
 
                     End Try
                     Try
-                        ee.Parameter(Autodesk.Revit.DB.BuiltInParameter.ALL_MODEL_KEYNOTE_PARAM).Set("Orphaned")
+                        el.Parameter(Autodesk.Revit.DB.BuiltInParameter.ALL_MODEL_KEYNOTE_PARAM).Set("Orphaned")
                     Catch ex As Exception
 
                     End Try

@@ -48,7 +48,7 @@ Public Class ExtKNServer
     End Function
 
     ''' <summary>
-    ''' Lists the linked specification's keynote table, as ExtEvent.changeResource2 adds it.
+    ''' Lists the linked specification's keynote table, as ExtEvent.loadLinkedResource adds it.
     ''' </summary>
     Public Sub SetupBrowserData(ByVal browserData As ExternalResourceBrowserData) Implements IExternalResourceServer.SetupBrowserData
         Dim docName As String = ""
@@ -85,12 +85,12 @@ Public Class ExtKNServer
     ''' Loads the keynotes of the resource's "DBKey" into the keynote table's load content.
     ''' </summary>
     Public Sub LoadResource(ByVal loadRequestId As Guid, ByVal resourceType As ExternalResourceType, ByVal resourceReference As ExternalResourceReference, ByVal loadContext As ExternalResourceLoadContext, ByVal loadContent As ExternalResourceLoadContent) Implements IExternalResourceServer.LoadResource
-        Dim kdrlc As KeyBasedTreeEntriesLoadContent = CType(loadContent, KeyBasedTreeEntriesLoadContent)
+        Dim entriesContent As KeyBasedTreeEntriesLoadContent = CType(loadContent, KeyBasedTreeEntriesLoadContent)
         Dim key As String = resourceReference.GetReferenceInformation()("DBKey")
         SharedCode.Logger("Loading keynotes, version " + KeynotesDatabase.CurrentVersion)
-        KeynotesDatabase.LoadKeynoteEntries(key, kdrlc)
-        kdrlc.BuildEntries()
-        kdrlc.LoadStatus = ExternalResourceLoadStatus.Success
+        KeynotesDatabase.LoadKeynoteEntries(key, entriesContent)
+        entriesContent.BuildEntries()
+        entriesContent.LoadStatus = ExternalResourceLoadStatus.Success
     End Sub
 
 End Class
