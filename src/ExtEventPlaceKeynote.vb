@@ -12,7 +12,7 @@ Public Class ExtEventPlaceKeynote
 
     Public selNode, pNode As DevComponents.AdvTree.Node
 
-    Public timer2 As Windows.Forms.Timer
+    Public dialogCloseTimer As Windows.Forms.Timer
     Public timer_interval As Integer
 #End Region
 
@@ -121,13 +121,13 @@ Public Class ExtEventPlaceKeynote
         Dim sb As New StringBuilder(256)
 
         User32.GetWindowText(hwnd, sb, sb.Capacity)
-        Dim s As String = sb.ToString()
+        Dim title As String = sb.ToString()
 
-        If s.Length = 0 Then
+        If title.Length = 0 Then
             Return True
         End If
 
-        If s.StartsWith("Keynotes - [MasterKey ver 2://") Then
+        If title.StartsWith("Keynotes - [MasterKey ver 2://") Then
         Else
             Return True
         End If
@@ -142,13 +142,13 @@ Public Class ExtEventPlaceKeynote
 
         Dim sb As New StringBuilder(256)
         User32.GetWindowText(hwnd, sb, sb.Capacity)
-        Dim s As String = sb.ToString()
+        Dim title As String = sb.ToString()
 
-        If s.Length = 0 Then
+        If title.Length = 0 Then
             Return True
         End If
 
-        If s = "Cancel" Then
+        If title = "Cancel" Then
         Else
             Return True
         End If
@@ -158,8 +158,8 @@ Public Class ExtEventPlaceKeynote
         User32.SendMessage(hwnd, User32.WM_LBUTTONUP, 0, 0)
         User32.SendMessage(hwnd, User32.BM_SETSTATE, 1, 0)
 
-        timer2.Stop()
-        timer2 = Nothing
+        dialogCloseTimer.Stop()
+        dialogCloseTimer = Nothing
 
         Return False
     End Function
@@ -168,24 +168,24 @@ Public Class ExtEventPlaceKeynote
 
         ' Reseting the variable as it can be changed during the execution
         SharedVars.timer_attempts = 0
-        If timer2 Is Nothing Then
-            timer2 = New Timer
+        If dialogCloseTimer Is Nothing Then
+            dialogCloseTimer = New Timer
         End If
 
-        timer2.Interval = timer_interval
+        dialogCloseTimer.Interval = timer_interval
 
-        RemoveHandler timer2.Tick, AddressOf Timer2_Tick
-        AddHandler timer2.Tick, AddressOf Timer2_Tick
-        timer2.Start()
+        RemoveHandler dialogCloseTimer.Tick, AddressOf DialogCloseTimer_Tick
+        AddHandler dialogCloseTimer.Tick, AddressOf DialogCloseTimer_Tick
+        dialogCloseTimer.Start()
 
     End Sub
 
-    Private Sub Timer2_Tick(sender As Object, e As EventArgs)
+    Private Sub DialogCloseTimer_Tick(sender As Object, e As EventArgs)
 
         If SharedVars.timer_attempts < 500 Then
             User32.EnumWindows(AddressOf EnumWindowsProc, 0)
         Else
-            timer2.Stop()
+            dialogCloseTimer.Stop()
         End If
         SharedVars.timer_attempts += 1
 

@@ -24,12 +24,12 @@ Public Class IDropEvent
     Public pNode As DevComponents.AdvTree.Node
     Public user As Boolean = False
     Public editMode As Boolean = False
-    Private t As New System.Windows.Forms.Timer
+    Private idleDelayTimer As New System.Windows.Forms.Timer
     Private processIdol As Boolean = False
 
 
     ''' <summary>
-    ''' This stays attached across idle events and acts only once T_Tick has set processIdol. It
+    ''' This stays attached across idle events and acts only once IdleDelayTimer_Tick has set processIdol. It
     ''' then kills the suppress process, clears the dropped node and detaches itself, so this
     ''' happens on the first idle at least 2 seconds after the drop.
     ''' </summary>
@@ -70,12 +70,12 @@ Public Class IDropEvent
 
                 ' The family goes into SharedVars.formdoc, not into the document passed to
                 ' Execute.
-                Using m_transaction = New Transaction(SharedVars.formdoc, "Load Tag")
+                Using loadTransaction = New Transaction(SharedVars.formdoc, "Load Tag")
 
-                    m_transaction.Start()
+                    loadTransaction.Start()
 
                     SharedVars.formdoc.LoadFamily(directory + "\Dortedex_KN_Tag.RFA")
-                    m_transaction.Commit()
+                    loadTransaction.Commit()
                 End Using
 
                 MsgBox("Family Loaded into Project")
@@ -128,9 +128,9 @@ Public Class IDropEvent
 
                 AddHandler document.Application.Idling, AddressOf revitidol
 
-                t.Interval = 2000
-                AddHandler t.Tick, AddressOf T_Tick
-                t.Start()
+                idleDelayTimer.Interval = 2000
+                AddHandler idleDelayTimer.Tick, AddressOf IdleDelayTimer_Tick
+                idleDelayTimer.Start()
 
             End If
 
@@ -140,8 +140,8 @@ Public Class IDropEvent
 
     End Sub
 
-    Private Sub T_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs)
-        t.Stop()
+    Private Sub IdleDelayTimer_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs)
+        idleDelayTimer.Stop()
         processIdol = True
     End Sub
     ''' <summary>
@@ -169,7 +169,7 @@ Public Class IDropEvent
 
     ''' <summary>
     ''' Stops at the first child titled "Cancel" and presses it with button-down and button-up
-    ''' messages, then stops polling and discards timer2.
+    ''' messages, then stops polling and discards dialogCloseTimer.
     ''' </summary>
     Public Function EnumChildProc(ByVal hwnd As Integer, lParam As Integer) As Boolean
 
@@ -192,13 +192,13 @@ Public Class IDropEvent
         User32.SendMessage(hwnd, User32.WM_LBUTTONDOWN, 0, 0)
         User32.SendMessage(hwnd, User32.WM_LBUTTONUP, 0, 0)
         User32.SendMessage(hwnd, User32.BM_SETSTATE, 1, 0)
-        timer2.Stop()
-        timer2 = Nothing
+        dialogCloseTimer.Stop()
+        dialogCloseTimer = Nothing
 
         Return False
     End Function
 
-    Public timer2 As System.Windows.Forms.Timer
+    Public dialogCloseTimer As System.Windows.Forms.Timer
     Public timer_interval As Integer = 100
     ''' <summary>
     ''' Polls every timer_interval ms. At 100 ms and 500 attempts it gives up after about 50
@@ -207,18 +207,18 @@ Public Class IDropEvent
     Public Sub closeKNDialog()
 
         SharedVars.timer_attempts = 0
-        If timer2 Is Nothing Then
-            timer2 = New System.Windows.Forms.Timer
+        If dialogCloseTimer Is Nothing Then
+            dialogCloseTimer = New System.Windows.Forms.Timer
         End If
-        timer2.Interval = timer_interval
-        AddHandler timer2.Tick, AddressOf Timer2_Tick
-        timer2.Start()
+        dialogCloseTimer.Interval = timer_interval
+        AddHandler dialogCloseTimer.Tick, AddressOf DialogCloseTimer_Tick
+        dialogCloseTimer.Start()
     End Sub
-    Private Sub Timer2_Tick(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub DialogCloseTimer_Tick(ByVal sender As Object, ByVal e As System.EventArgs)
         If SharedVars.timer_attempts < 500 Then
             User32.EnumWindows(AddressOf EnumWindowsProc, 0)
         Else
-            timer2.Stop()
+            dialogCloseTimer.Stop()
         End If
         SharedVars.timer_attempts += 1
     End Sub
