@@ -432,8 +432,8 @@ Public Class ExtApp
         prjBtn1.Image = BmpImageSource("MasterKeyver2_" + SharedVars.revitVer + ".MasterKey-IconS.png")
         prjBtn1.ToolTip = "Show/Hide MasterKey"
 
-        Dim settingsBtn1 As New PushButtonData("Settings", "Settings", thisAssmPath, "MasterKeyver2_" + SharedVars.revitVer + ".settings")
-        Dim btnSettings As PushButton = RibbonPanel.AddItem(settingsBtn1)
+        Dim settingsBtnData As New PushButtonData("Settings", "Settings", thisAssmPath, "MasterKeyver2_" + SharedVars.revitVer + ".settings")
+        Dim btnSettings As PushButton = RibbonPanel.AddItem(settingsBtnData)
         btnSettings.LargeImage = BmpImageSource("MasterKeyver2_" + SharedVars.revitVer + ".settings.png")
         btnSettings.ToolTip = "Settings Dialoge"
 

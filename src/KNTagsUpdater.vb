@@ -116,10 +116,10 @@ Public Class KNTagsUpdater
                             If skp.AsString = "User" Then
                                 ' The link data is read from the tag after the number has been
                                 ' written above.
-                                Dim kinfo2 As cl_kn_NextGenDoc = getKNInfoFromTag(oid)
+                                Dim tagKeynoteInfo As cl_kn_NextGenDoc = getKNInfoFromTag(oid)
                                 Try
-                                    If Not kinfo2 Is Nothing Then
-                                        writeElementGUIDData(kinfo2.KeynoteParant, kinfo2.KeynoteGUID, doc.GetElement(oid), kinfo2.KeynoteNo, kinfo2.KeynoteText)
+                                    If Not tagKeynoteInfo Is Nothing Then
+                                        writeElementGUIDData(tagKeynoteInfo.KeynoteParant, tagKeynoteInfo.KeynoteGUID, doc.GetElement(oid), tagKeynoteInfo.KeynoteNo, tagKeynoteInfo.KeynoteText)
                                     Else
                                         writeElementGUIDData("custom", Nothing, doc.GetElement(oid), "", "")
                                     End If
