@@ -604,8 +604,7 @@ Public Class ExtEvent
         Try
             Dim linkedSpecGUID As String = SharedCode.readPGUIDData(linkedDocName)
 
-            Dim y As String = 1
-            addintoDict("DBKey") = y
+            addintoDict("DBKey") = "1"
             erbdSave.AddResource(linkedDocName + ".txt", KeynotesDatabase.CurrentVersion, addintoDict)
 
         Catch ex As Exception
