@@ -256,7 +256,7 @@ Public Class ExtApp
 
                     If args.DialogId.ToString.StartsWith("TaskDialog_External_Resource_Missing_Addins") Then
                         Dim result As Boolean
-                        result = args.OverrideResult(1)
+                        result = args.OverrideResult(TaskDialogResult.Ok)
                         SharedCode.Logger("Dialog was closed => " + result.ToString)
                     End If
                 Catch ex As Exception
@@ -267,7 +267,7 @@ Public Class ExtApp
                 Try
                     If args.DialogId.ToString.StartsWith("TaskDialog_Update_Resource") Then
                         Dim result As Boolean
-                        result = args.OverrideResult(1001)
+                        result = args.OverrideResult(TaskDialogResult.CommandLink1)
                         SharedCode.Logger("Dialog TaskDialog_Update_Resource was closed => " + result.ToString)
                     End If
                 Catch ex As Exception

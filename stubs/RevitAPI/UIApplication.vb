@@ -431,6 +431,7 @@ Namespace Autodesk.Revit.UI
         Yes = 6
         No = 7
         Close = 8
+        CommandLink1 = 1001
     End Enum
 
     ''' <summary>The common buttons a task dialog may show.</summary>
