@@ -442,8 +442,8 @@ Public Class ExtApp
 
 
     Private Function BmpImageSource(ByVal embeddedPath As String) As System.Windows.Media.ImageSource
-        Dim stream As Stream = Me.[GetType]().Assembly.GetManifestResourceStream(embeddedPath)
-        Dim decoder As New PngBitmapDecoder(stream, BitmapCreateOptions.PreservePixelFormat, BitmapCacheOption.[Default])
+        Dim stream As Stream = Me.GetType().Assembly.GetManifestResourceStream(embeddedPath)
+        Dim decoder As New PngBitmapDecoder(stream, BitmapCreateOptions.PreservePixelFormat, BitmapCacheOption.Default)
         Return decoder.Frames(0)
     End Function
 End Class

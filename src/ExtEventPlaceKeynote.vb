@@ -89,19 +89,19 @@ Public Class ExtEventPlaceKeynote
 
 
             Try
-                el.get_Parameter(BuiltInParameter.TYPE_KEYNOTE_TEXT).Set(selNode.Name)
+                el.Parameter(BuiltInParameter.TYPE_KEYNOTE_TEXT).Set(selNode.Name)
             Catch ex As Exception
 
             End Try
 
             Try
-                el.get_Parameter(BuiltInParameter.TYPE_UNIFORMAT_CODE).Set(selNode.Name)
+                el.Parameter(BuiltInParameter.TYPE_UNIFORMAT_CODE).Set(selNode.Name)
             Catch ex As Exception
 
             End Try
 
             Try
-                el.get_Parameter(BuiltInParameter.TYPE_OMNICLASS_CODE).Set(selNode.Name)
+                el.Parameter(BuiltInParameter.TYPE_OMNICLASS_CODE).Set(selNode.Name)
             Catch ex As Exception
 
             End Try

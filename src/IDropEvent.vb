@@ -247,17 +247,17 @@ Public Class IDropEvent
             Dim elem As Element = document.Document.GetElement(r)
             t.Start()
             Try
-                elem.Parameter(CType(-1140418, DB.BuiltInParameter)).Set(Me.selNode.Name)
+                elem.Parameter(CType(-1140418, DB.BuiltInParameter)).Set(selNode.Name)
             Catch ex As Exception
 
             End Try
             Try
-                elem.Parameter(CType(-1140421, DB.BuiltInParameter)).Set(Me.selNode.Name)
+                elem.Parameter(CType(-1140421, DB.BuiltInParameter)).Set(selNode.Name)
             Catch ex As Exception
 
             End Try
             Try
-                elem.Parameter(CType(-1140422, DB.BuiltInParameter)).Set(Me.selNode.Name)
+                elem.Parameter(CType(-1140422, DB.BuiltInParameter)).Set(selNode.Name)
             Catch ex As Exception
 
             End Try
