@@ -256,7 +256,7 @@ Public Class ExtApp
 
                     If args.DialogId.ToString.StartsWith("TaskDialog_External_Resource_Missing_Addins") Then
                         Dim result As Boolean
-                        result = args.OverrideResult(1)
+                        result = args.OverrideResult(TaskDialogResult.Ok)
                         SharedCode.Logger("Dialog was closed => " + result.ToString)
                     End If
                 Catch ex As Exception
@@ -267,7 +267,7 @@ Public Class ExtApp
                 Try
                     If args.DialogId.ToString.StartsWith("TaskDialog_Update_Resource") Then
                         Dim result As Boolean
-                        result = args.OverrideResult(1001)
+                        result = args.OverrideResult(TaskDialogResult.CommandLink1)
                         SharedCode.Logger("Dialog TaskDialog_Update_Resource was closed => " + result.ToString)
                     End If
                 Catch ex As Exception
@@ -432,8 +432,8 @@ Public Class ExtApp
         prjBtn1.Image = BmpImageSource("MasterKeyver2_" + SharedVars.revitVer + ".MasterKey-IconS.png")
         prjBtn1.ToolTip = "Show/Hide MasterKey"
 
-        Dim settingsBtn1 As New PushButtonData("Settings", "Settings", thisAssmPath, "MasterKeyver2_" + SharedVars.revitVer + ".settings")
-        Dim btnSettings As PushButton = RibbonPanel.AddItem(settingsBtn1)
+        Dim settingsBtnData As New PushButtonData("Settings", "Settings", thisAssmPath, "MasterKeyver2_" + SharedVars.revitVer + ".settings")
+        Dim btnSettings As PushButton = RibbonPanel.AddItem(settingsBtnData)
         btnSettings.LargeImage = BmpImageSource("MasterKeyver2_" + SharedVars.revitVer + ".settings.png")
         btnSettings.ToolTip = "Settings Dialoge"
 
@@ -442,8 +442,8 @@ Public Class ExtApp
 
 
     Private Function BmpImageSource(ByVal embeddedPath As String) As System.Windows.Media.ImageSource
-        Dim stream As Stream = Me.[GetType]().Assembly.GetManifestResourceStream(embeddedPath)
-        Dim decoder As New PngBitmapDecoder(stream, BitmapCreateOptions.PreservePixelFormat, BitmapCacheOption.[Default])
+        Dim stream As Stream = Me.GetType().Assembly.GetManifestResourceStream(embeddedPath)
+        Dim decoder As New PngBitmapDecoder(stream, BitmapCreateOptions.PreservePixelFormat, BitmapCacheOption.Default)
         Return decoder.Frames(0)
     End Function
 End Class
