@@ -1,7 +1,7 @@
 Imports System.Windows
 
 Public Class frm_addKN
-    Dim str As String = Nothing
+    Dim result As String = Nothing
     Dim kValue As New List(Of String)
     Dim uniqueNo As Boolean = True
     Dim orgonalKey As String = ""
@@ -15,7 +15,7 @@ Public Class frm_addKN
         ComboBox1.SelectedIndex = 0
         AddHandler TextBox_Value.TextChanged, AddressOf TextBox_Value_TextChanged
         Me.ShowDialog()
-        Return str
+        Return result
     End Function
 
     Private Sub Button_Cancel_Click(sender As Object, e As EventArgs) Handles Button_Cancel.Click
@@ -29,7 +29,7 @@ Public Class frm_addKN
         End If
         ' The result is "key*text*placement", where placement is the ComboBox index: 0 same level,
         ' 1 above, 2 below. For example, key "A1", text "WALL" and index 2 give "A1*WALL*2".
-        str = TextBox_Value.Text & "*" & Txtbox_Text.Text & "*" & ComboBox1.SelectedIndex.ToString
+        result = TextBox_Value.Text & "*" & Txtbox_Text.Text & "*" & ComboBox1.SelectedIndex.ToString
         Me.Close()
     End Sub
 
@@ -44,8 +44,8 @@ Public Class frm_addKN
             For Each kn In kValue
                 ' Each entry is tab-separated, and only its first field is compared as the key.
                 ' The match is exact and case-sensitive.
-                Dim sp1() As String = Split(kn, vbTab)
-                If TextBox_Value.Text = sp1(0) Then
+                Dim fields() As String = Split(kn, vbTab)
+                If TextBox_Value.Text = fields(0) Then
                     TextBox_Value.BackColor = System.Drawing.Color.Red
                     CheckBox1.Visible = False
                     Label_error.Visible = True
@@ -71,11 +71,11 @@ Public Class frm_addKN
             RemoveHandler Txtbox_Text.TextChanged, AddressOf TextBox_text_TextChanged
             ' Replacing Text resets the caret, so the selection is saved here and restored after
             ' formatting.
-            Dim ss As Integer = Txtbox_Text.SelectionStart
-            Dim sl As Integer = Txtbox_Text.SelectionLength
+            Dim selStart As Integer = Txtbox_Text.SelectionStart
+            Dim selLength As Integer = Txtbox_Text.SelectionLength
             Txtbox_Text.Text = SharedCode.txtFormater(Txtbox_Text.Text)
-            Txtbox_Text.SelectionStart = ss
-            Txtbox_Text.SelectionLength = sl
+            Txtbox_Text.SelectionStart = selStart
+            Txtbox_Text.SelectionLength = selLength
             Txtbox_Text.ToolTip = Txtbox_Text.Text
             AddHandler Txtbox_Text.TextChanged, AddressOf TextBox_text_TextChanged
         End If

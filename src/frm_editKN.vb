@@ -1,7 +1,7 @@
 Imports System.Windows.Forms
 Imports System.Windows
 Public Class frm_editKN
-    Dim str As String = Nothing
+    Dim result As String = Nothing
     Dim kValue As New List(Of String)
     Dim uniqueNo As Boolean = True
     Dim orgonalKey As String = ""
@@ -55,7 +55,7 @@ Public Class frm_editKN
         AddHandler TextBox_Value.TextChanged, AddressOf TextBox_Value_TextChanged
         ShowDialog()
         ' Stays Nothing unless OK was accepted.
-        Return str
+        Return result
     End Function
 
     Private Sub Button_Cancel_Click(sender As Object, e As EventArgs) Handles Button_Cancel.Click
@@ -65,7 +65,7 @@ Public Class frm_editKN
         If TextBox_Value.Text = "" Then
             MsgBox("You must enter a value into the Key Number field.")
         Else
-            str = TextBox_Value.Text & "*" & Txtbox_Text.Text
+            result = TextBox_Value.Text & "*" & Txtbox_Text.Text
             Close()
         End If
     End Sub
@@ -104,11 +104,11 @@ Public Class frm_editKN
             RemoveHandler Txtbox_Text.TextChanged, AddressOf Me.TextBox_text_TextChanged
             ' Assigning Text resets the caret, so the selection is saved here and restored after
             ' formatting.
-            Dim i As Integer = Txtbox_Text.SelectionStart
-            Dim j As Integer = Txtbox_Text.SelectionLength
+            Dim selStart As Integer = Txtbox_Text.SelectionStart
+            Dim selLength As Integer = Txtbox_Text.SelectionLength
             Txtbox_Text.Text = SharedCode.txtFormater(Txtbox_Text.Text)
-            Txtbox_Text.SelectionStart = i
-            Txtbox_Text.SelectionLength = j
+            Txtbox_Text.SelectionStart = selStart
+            Txtbox_Text.SelectionLength = selLength
             Txtbox_Text.ToolTip = Txtbox_Text.Text
             AddHandler Txtbox_Text.TextChanged, AddressOf Me.TextBox_text_TextChanged
         End If
