@@ -79,10 +79,10 @@ Public Class frm_reconcile
                         row.Tag = Nothing
                         row.Tag = splitArr(0) & "|" & "Leave Unassigned"
                     Else
-                        Dim tagVar As ElementId = row.Tag
+                        Dim rowElementId As ElementId = row.Tag
                         row.Tag = Nothing
 
-                        row.Tag = tagVar.ToString & "|" & "Leave Unassigned"
+                        row.Tag = rowElementId.ToString & "|" & "Leave Unassigned"
 
                     End If
                 ElseIf AdvTree_KNTree.SelectedNode.Text = "<b>REMOVE KEYNOTE</b>" Then
@@ -92,10 +92,10 @@ Public Class frm_reconcile
                         row.Tag = Nothing
                         row.Tag = splitArr(0) & "|" & "Remove Keynote"
                     Else
-                        Dim tagVar As ElementId = row.Tag
+                        Dim rowElementId As ElementId = row.Tag
                         row.Tag = Nothing
 
-                        row.Tag = tagVar.ToString & "|" & "Remove Keynote"
+                        row.Tag = rowElementId.ToString & "|" & "Remove Keynote"
 
                     End If
 
@@ -110,9 +110,9 @@ Public Class frm_reconcile
                         row.Tag = splitArr(0) & "|" & AdvTree_KNTree.SelectedNode.Cells(1).Text
 
                     Else
-                        Dim tagVar As ElementId = row.Tag
+                        Dim rowElementId As ElementId = row.Tag
                         row.Tag = Nothing
-                        row.Tag = tagVar.ToString & "|" & AdvTree_KNTree.SelectedNode.Cells(1).Text
+                        row.Tag = rowElementId.ToString & "|" & AdvTree_KNTree.SelectedNode.Cells(1).Text
 
                     End If
                 End If
@@ -131,7 +131,7 @@ Public Class frm_reconcile
     End Sub
 
     Public Sub refreshKBPalletteNew()
-        Dim callouts = From vp In kn_NextGenDoc Where vp.KeynoteParant = "Root"
+        Dim rootKeynotes = From vp In kn_NextGenDoc Where vp.KeynoteParant = "Root"
                         Select vp
         ' Clearing runs before BeginUpdate so a refresh does not duplicate the special nodes or
         ' the root keynotes.
@@ -143,11 +143,11 @@ Public Class frm_reconcile
         removeNoTeNd.Text = "<b>REMOVE KEYNOTE</b>"
         removeNoTeNd.Tag = Nothing
         AdvTree_KNTree.Nodes.Add(removeNoTeNd)
-        Dim nobineNd = New DevComponents.AdvTree.Node
-        nobineNd.Text = "<b>LEAVE UNASSIGNED</b>"
-        nobineNd.Tag = Nothing
-        AdvTree_KNTree.Nodes.Add(nobineNd)
-        For Each item In callouts
+        Dim leaveUnassignedNd = New DevComponents.AdvTree.Node
+        leaveUnassignedNd.Text = "<b>LEAVE UNASSIGNED</b>"
+        leaveUnassignedNd.Tag = Nothing
+        AdvTree_KNTree.Nodes.Add(leaveUnassignedNd)
+        For Each item In rootKeynotes
             Dim rootNd = New DevComponents.AdvTree.Node
             rootNd.Name = item.KeynoteNo
 
@@ -204,15 +204,15 @@ Public Class frm_reconcile
                 ' keynotes.
                 If currKN.KeynoteStatus = "DuplicateWS" Then
                     currNd.Nodes.Clear()
-                    Dim loadKNNd = New DevComponents.AdvTree.Node
+                    Dim duplicateMsgNd = New DevComponents.AdvTree.Node
                     Dim textCell As New DevComponents.AdvTree.Cell
 
 
                     textCell.Text = "Duplicate – Either remove or renumber section in NG2"
                     textCell.Text = textCell.Text.Replace(textCell.Text, "<font color='blue'>" & textCell.Text & "</font>")
                     textCell.Editable = False
-                    loadKNNd.Cells.Add(textCell)
-                    currNd.Nodes.Add(loadKNNd)
+                    duplicateMsgNd.Cells.Add(textCell)
+                    currNd.Nodes.Add(duplicateMsgNd)
                     Exit Sub
                 End If
                 Dim kns = From vp In kn_NextGenDoc Where vp.KeynoteParant = currKN.KeynoteNo
@@ -256,9 +256,9 @@ Public Class frm_reconcile
                         ' children. Leaf keynotes therefore show no expand arrow.
                         If parant.KeynoteType = "WS" Then
 
-                            Dim checkforViewKNW = From vp In kn_NextGenDoc Where vp.KeynoteParant = item.KeynoteNo
+                            Dim childKNs = From vp In kn_NextGenDoc Where vp.KeynoteParant = item.KeynoteNo
                                                     Select vp
-                            If checkforViewKNW.Count > 0 Then
+                            If childKNs.Count > 0 Then
                                 Dim loadKNNd = New DevComponents.AdvTree.Node
                                 knNd.Nodes.Add(loadKNNd)
                             End If
@@ -320,23 +320,23 @@ Public Class frm_reconcile
     End Sub
 
     Private Function getremovedCount() As Integer
-        Dim countVar = 0
+        Dim removeCount = 0
         For Each row As GridRow In SuperGridControl1.PrimaryGrid.Rows
             ' Only rows set to Remove Keynote are counted. Assigned keynote numbers do not add to
             ' this total.
             If row.Cells(3).Value = "Remove Keynote" Then
-                countVar = countVar + 1
+                removeCount = removeCount + 1
             End If
         Next
-        Return countVar
+        Return removeCount
     End Function
 
     Private Sub Button1_Click(sender As Object, e As EventArgs) Handles Button1.Click
         Try
 
             If keynotesAssigned = False Then
-                Dim workaround As System.Windows.MessageBoxResult = System.Windows.MessageBox.Show("No changes were assigned. Do want to exit?", "MasterKey", System.Windows.MessageBoxButton.YesNo, System.Windows.MessageBoxImage.Warning)
-                If workaround = System.Windows.MessageBoxResult.Yes Then
+                Dim exitAnswer As System.Windows.MessageBoxResult = System.Windows.MessageBox.Show("No changes were assigned. Do want to exit?", "MasterKey", System.Windows.MessageBoxButton.YesNo, System.Windows.MessageBoxImage.Warning)
+                If exitAnswer = System.Windows.MessageBoxResult.Yes Then
 
                     Me.Close()
                 Else
