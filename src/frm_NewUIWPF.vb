@@ -42,7 +42,7 @@ Public Class frm_NewUIWPF
     ''' </summary>
     Public Sub SetupDockablePane(data As DockablePaneProviderData) Implements IDockablePaneProvider.SetupDockablePane
         Try
-            data.FrameworkElement = TryCast(Me, FrameworkElement)
+            data.FrameworkElement = Me
             data.InitialState.DockPosition = DockPosition.Bottom
             data.InitialState.SetFloatingRectangle(New Autodesk.Revit.DB.Rectangle(10, 10, 710, 710))
             SharedVars.handler = New ExtEvent

@@ -223,7 +223,6 @@ Public Class frm_reconcile
                 currNd.Nodes.Clear()
 
 
-                Dim parant As cl_kn_NextGenDoc = currNd.Tag
                 For Each item In kns
                     ' Deleted keynotes are never listed, so they cannot be assigned.
                     If item.KeynoteDeleted = True Then
@@ -237,10 +236,10 @@ Public Class frm_reconcile
                     Dim NodeCell2 As New DevComponents.AdvTree.Cell
                     NodeCell2.Text = ""
                     If item.KeynoteText <> "" Then
-                        NodeCell2.Text = " - " & item.KeynoteText.ToString
+                        NodeCell2.Text = " - " & item.KeynoteText
                     End If
                     NodeCell.Editable = False
-                    If parant.KeynoteType = "WS" Then
+                    If currKN.KeynoteType = "WS" Then
 
                         NodeCell2.Editable = False
 
@@ -254,7 +253,7 @@ Public Class frm_reconcile
                     Try
                         ' Under a worksection, a child gets a placeholder only when it has its own
                         ' children. Leaf keynotes therefore show no expand arrow.
-                        If parant.KeynoteType = "WS" Then
+                        If currKN.KeynoteType = "WS" Then
 
                             Dim childKNs = From vp In kn_NextGenDoc Where vp.KeynoteParant = item.KeynoteNo
                                                     Select vp
@@ -279,7 +278,7 @@ Public Class frm_reconcile
 
                         Dim NodeSuperToolTip As New NodeSuperTooltipProvider(knNd)
                         item.superToolTipProv = NodeSuperToolTip
-                        If parant.KeynoteType = "Clause" Or parant.KeynoteType = "UserRoot" Then
+                        If currKN.KeynoteType = "Clause" Or currKN.KeynoteType = "UserRoot" Then
                             Try
 
 
@@ -301,7 +300,7 @@ Public Class frm_reconcile
                         errorReport(ex)
                     End Try
 
-                    If parant.KeynoteType = "Clause" Or parant.KeynoteType = "UserRoot" Then
+                    If currKN.KeynoteType = "Clause" Or currKN.KeynoteType = "UserRoot" Then
                     Else
                     End If
 
