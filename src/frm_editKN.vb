@@ -13,8 +13,8 @@ Public Class frm_editKN
         Try
             knNumber = knNumber.Replace("<font color='blue'>", "")
             knNumber = knNumber.Replace("<FONT COLOR='BLUE'>", "")
-            knNumber = knNumber.Replace("<font color=" & Chr(34) & "#FC973D" & Chr(34) & ">", "")
-            knNumber = knNumber.Replace("<FONT COLOR=" & Chr(34) & "#FC973D" & Chr(34) & ">", "")
+            knNumber = knNumber.Replace("<font color=""#FC973D"">", "")
+            knNumber = knNumber.Replace("<FONT COLOR=""#FC973D"">", "")
             knNumber = knNumber.Replace("</font>", "")
             knNumber = knNumber.Replace("</FONT>", "")
 
@@ -22,8 +22,8 @@ Public Class frm_editKN
             ' color='blue'> - Wall" becomes "Wall".
             knText = knText.Replace("<font color='blue'> - ", "")
             knText = knText.Replace("<FONT COLOR='BLUE'> - ", "")
-            knText = knText.Replace("<font color=" & Chr(34) & "#FC973D" & Chr(34) & "> - ", "")
-            knText = knText.Replace("<FONT COLOR=" & Chr(34) & "#FC973D" & Chr(34) & "> - ", "")
+            knText = knText.Replace("<font color=""#FC973D""> - ", "")
+            knText = knText.Replace("<FONT COLOR=""#FC973D""> - ", "")
             knText = knText.Replace("</font>", "")
             knText = knText.Replace("</FONT>", "")
         Catch ex As Exception
