@@ -27,8 +27,8 @@ Public Class ExtEvent
     Public ProjectSPecificLocation As String = ""
     Dim sharedApp As Autodesk.Revit.UI.UIApplication
 
-    Public PIArg1 As String = ""
-    Public PIArg2 As String = ""
+    Public linkSpecGUID As String = ""
+    Public linkDocName As String = ""
     Public titlePollTimer As Windows.Forms.Timer = Nothing
     ''' <summary>
     ''' Polling period of titlePollTimer in milliseconds.
@@ -109,7 +109,7 @@ Public Class ExtEvent
             Logger("ExtEvent => writePGUID")
             AddHandler app.Idling, AddressOf revitidol
             Try
-                setSpecGUIDtoProject(PIArg1, PIArg2)
+                setSpecGUIDtoProject(linkSpecGUID, linkDocName)
             Catch ex As Exception
                 errorReport(ex)
             End Try

@@ -175,7 +175,7 @@ Partial Public Module SharedCode
                         keyN.KeynoteGUID = kn.Element("KeynoteGUID").Value
                         keyN.KeynoteType = "CBICustom"
                         keyN.KeynoteDeleted = CBool(kn.Element("IsDeleted").Value)
-                        keyN.PersonModified = kn.Element("PeopleGUID_UpdatedBy").Value
+                        keyN.PersonModifiedGUID = kn.Element("PeopleGUID_UpdatedBy").Value
                         keyN.dateModified = kn.Element("DateLastUpdated").Value
                         knList.Add(keyN)
                     Next
@@ -200,7 +200,7 @@ Partial Public Module SharedCode
                 keyN.KeynoteGUID = kn.Element("KeynoteGUID_Custom").Value
                 keyN.KeynoteType = "UserCustom"
                 keyN.KeynoteDeleted = CBool(kn.Element("IsDeleted_Custom").Value)
-                keyN.PersonModified = kn.Element("PeopleGUID_UpdatedBy_Custom").Value
+                keyN.PersonModifiedGUID = kn.Element("PeopleGUID_UpdatedBy_Custom").Value
                 keyN.dateModified = kn.Element("DateLastUpdated_Custom").Value
                 knList.Add(keyN)
             Next

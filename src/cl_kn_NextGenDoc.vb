@@ -22,7 +22,7 @@ Public Class cl_kn_NextGenDoc
     ''' <summary>
     ''' GUID of the person who changed the keynote last.
     ''' </summary>
-    Public Property PersonModified As String = ""
+    Public Property PersonModifiedGUID As String = ""
     Public Property dateModified As String = ""
     Public Property KeynoteClauseGUID As String = ""
     Public Property ID As String = ""

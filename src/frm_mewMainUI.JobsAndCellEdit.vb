@@ -85,10 +85,10 @@ Partial Public Class frm_mewMainUI
                 progressMessageTxt = "Writing Project GUID."
                 BackgroundWorker1.ReportProgress(0)
                 SharedBol = True
-                ' PIArg2 is "Project - Spec" with the search highlight markup removed from both
+                ' linkDocName is "Project - Spec" with the search highlight markup removed from both
                 ' names.
-                handler.PIArg1 = CStr(SpecNode.Tag)
-                handler.PIArg2 = removeSeachFormat(ProjectNode.Text) & " - " & removeSeachFormat(SpecNode.Text)
+                handler.linkSpecGUID = CStr(SpecNode.Tag)
+                handler.linkDocName = removeSeachFormat(ProjectNode.Text) & " - " & removeSeachFormat(SpecNode.Text)
                 handler.bttonClick = "writePGUID"
                 ExEvent.Raise()
                 i = 0
@@ -220,7 +220,7 @@ Partial Public Class frm_mewMainUI
                                     keyN.KeynoteText = txtFormater(keyNote.SelectSingleNode("KeynoteText_Custom").InnerText)
                                     keyN.KeynoteType = "UserCustom"
                                     keyN.KeynoteDeleted = keyNote.SelectSingleNode("IsDeleted_Custom").InnerText
-                                    keyN.PersonModified = keyNote.SelectSingleNode("PeopleGUID_UpdatedBy_Custom").InnerText
+                                    keyN.PersonModifiedGUID = keyNote.SelectSingleNode("PeopleGUID_UpdatedBy_Custom").InnerText
                                     keyN.dateModified = keyNote.SelectSingleNode("DateLastUpdated_Custom").InnerText
                                     knNode.Tag = keyN
                                     ' If the number is already cached, only the deleted flag of
@@ -262,7 +262,7 @@ Partial Public Class frm_mewMainUI
                                     keyN.KeynoteType = "CBICustom"
                                     keyN.KeynoteDeleted = keyNoteP.SelectSingleNode("IsDeleted").InnerText
                                     keyN.dateModified = keyNoteP.SelectSingleNode("DateLastUpdated").InnerText
-                                    keyN.PersonModified = keyNoteP.SelectSingleNode("PeopleGUID_UpdatedBy").InnerText
+                                    keyN.PersonModifiedGUID = keyNoteP.SelectSingleNode("PeopleGUID_UpdatedBy").InnerText
                                     keyNoteCusotm.Add(keyN)
                                 Next
                                 Exit For

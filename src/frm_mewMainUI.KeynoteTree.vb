@@ -219,7 +219,7 @@ Partial Public Class frm_mewMainUI
                     Dim tagFamilyNode As New DevComponents.AdvTree.Node
                     tagFamilyNode.Text = "Masterspec_KN_Tag.RFA"
                     tagFamilyNode.Tooltip = "Drag and Drop to load and insert Sample Keynote Tag."
-                    AddHandler tagFamilyNode.NodeMouseDown, AddressOf KNTagNodeClick
+                    AddHandler tagFamilyNode.NodeMouseDown, AddressOf KNTagNodeMouseDown
                     tagGroupNode.Nodes.Add(tagFamilyNode)
 
                 End If
@@ -297,7 +297,7 @@ Partial Public Class frm_mewMainUI
             ' later.
             Dim nosp As New NodeSuperTooltipProvider(tnode)
             knode.superToolTipProv = nosp
-            SuperTooltip1.SetSuperTooltip(nosp, New SuperTooltipInfo(knode.KeynoteNo, PersonModified(knode.PersonModified) & " - " & knode.dateModified & statusdisplay, knode.KeynoteText, My.Resources.MasterKeyIconS, Nothing, eTooltipColor.Info, True, False, Size.Empty))
+            SuperTooltip1.SetSuperTooltip(nosp, New SuperTooltipInfo(knode.KeynoteNo, PersonModified(knode.PersonModifiedGUID) & " - " & knode.dateModified & statusdisplay, knode.KeynoteText, My.Resources.MasterKeyIconS, Nothing, eTooltipColor.Info, True, False, Size.Empty))
 
 
             tnode.Tag = knode

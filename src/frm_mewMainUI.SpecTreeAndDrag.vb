@@ -169,7 +169,7 @@ Partial Public Class frm_mewMainUI
 
                 Dim nosp As New NodeSuperTooltipProvider(knNd)
                 item.superToolTipProv = nosp
-                SuperTooltip1.SetSuperTooltip(nosp, New SuperTooltipInfo(item.KeynoteNo, PersonModified(item.PersonModified) & " - " & item.dateModified & statusdisplay, item.KeynoteText, My.Resources.MasterKeyIconS, Nothing, eTooltipColor.Info, True, False, Size.Empty))
+                SuperTooltip1.SetSuperTooltip(nosp, New SuperTooltipInfo(item.KeynoteNo, PersonModified(item.PersonModifiedGUID) & " - " & item.dateModified & statusdisplay, item.KeynoteText, My.Resources.MasterKeyIconS, Nothing, eTooltipColor.Info, True, False, Size.Empty))
 
                 currNd.Nodes.Add(knNd)
             Next
@@ -228,7 +228,7 @@ Partial Public Class frm_mewMainUI
     ''' <summary>
     ''' The keynote tag family node: dragged onto the Revit view, IDropEvent loads the family.
     ''' </summary>
-    Private Sub KNTagNodeClick(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub KNTagNodeMouseDown(ByVal sender As Object, ByVal e As EventArgs)
         dragToView(CType(sender, Node), False)
     End Sub
 

@@ -161,7 +161,7 @@ Partial Public Class frm_mewMainUI
         tagFamilyNode.Text = "Dortedex_KN_Tag.RFA"
         tagFamilyNode.Tooltip = "Drag and Drop to load and insert Sample Keynote Tag."
 
-        AddHandler tagFamilyNode.NodeMouseDown, AddressOf KNTagNodeClick
+        AddHandler tagFamilyNode.NodeMouseDown, AddressOf KNTagNodeMouseDown
         tagGroupNode.Nodes.Add(tagFamilyNode)
 
 

@@ -497,7 +497,7 @@ nextLine:
 
                         ' The tag node is handled on mouse down, separately from the tree's drag
                         ' start.
-                        AddHandler tagFamilyNode.NodeMouseDown, AddressOf KNTagNodeClick
+                        AddHandler tagFamilyNode.NodeMouseDown, AddressOf KNTagNodeMouseDown
 
                         TagMainNode.Nodes.Add(tagFamilyNode)
 

@@ -80,8 +80,8 @@ Public Class ServiceTests
                          kns.Select(Line).ToArray)
             Dim kn = kns(2)
             Assert.Equal({"d1e2f3a4-4211-4101-8000-000000000001", fmt("Corrugated steel roofing 0.55 BMT"), "2024-04-12T14:05:00.0000000", "Anna Reid"},
-                         {kn.KeynoteGUID, kn.KeynoteText, kn.dateModified, SharedCode.PersonModified(kn.PersonModified)})
-            Assert.Equal("Tom Walker", SharedCode.PersonModified(kns(3).PersonModified))
+                         {kn.KeynoteGUID, kn.KeynoteText, kn.dateModified, SharedCode.PersonModified(kn.PersonModifiedGUID)})
+            Assert.Equal("Tom Walker", SharedCode.PersonModified(kns(3).PersonModifiedGUID))
         End Using
     End Sub
 
@@ -225,7 +225,7 @@ Public Class ServiceTests
             Assert.True(SharedCode.downloadNextGenProjectKN(SpecA))
             kns = SharedCode.get_KN_NextGenDoc(SpecA)
             Assert.Contains(kns, Function(k) k.KeynoteNo = SharedCode.txtFormater("4211.1.3") And k.KeynoteParant = "4211.1")
-            Assert.Contains(kns, Function(k) k.KeynoteNo = "P02" And k.KeynoteType = "UserCustom" And SharedCode.PersonModified(k.PersonModified) = "anna@example.com")
+            Assert.Contains(kns, Function(k) k.KeynoteNo = "P02" And k.KeynoteType = "UserCustom" And SharedCode.PersonModified(k.PersonModifiedGUID) = "anna@example.com")
         End Using
     End Sub
 
