@@ -141,7 +141,7 @@ Public Class RevitSideTests
         s.UIApp.Idle()
 
         For Each bip In {BuiltInParameter.TYPE_KEYNOTE_TEXT, BuiltInParameter.TYPE_UNIFORMAT_CODE, BuiltInParameter.TYPE_OMNICLASS_CODE}
-            Assert.Equal("04.10", tag.get_Parameter(bip).AsString())
+            Assert.Equal("04.10", tag.Parameter(bip).AsString())
         Next
     End Sub
 

@@ -169,11 +169,6 @@ Namespace Autodesk.Revit.DB
             Return p
         End Function
 
-        ''' <summary>The same as Parameter(parameterId).</summary>
-        Public Function get_Parameter(parameterId As BuiltInParameter) As Autodesk.Revit.DB.Parameter
-            Return Parameter(parameterId)
-        End Function
-
         ''' <summary>A copy of the entity stored for the schema; an invalid entity when there is none.</summary>
         Public Function GetEntity(schema As ExtensibleStorage.Schema) As ExtensibleStorage.Entity
             Dim values As Dictionary(Of String, Object) = Nothing
